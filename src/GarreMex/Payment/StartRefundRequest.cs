@@ -1,0 +1,3 @@
+namespace GarreMex.Payment;
+
+public record StartRefundRequest(string IdPayment, RefundInfo Info);

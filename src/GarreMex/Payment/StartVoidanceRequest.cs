@@ -1,0 +1,3 @@
+namespace GarreMex.Payment;
+
+public record StartVoidanceRequest(VoidanceInfo Info);

@@ -30,7 +30,8 @@ public enum PaymentMethod
   Sofort,
   BankTransfer,
   SEPA,
-  GiroPay
+  GiroPay,
+  Unknown
 }
 
 public interface IGateway

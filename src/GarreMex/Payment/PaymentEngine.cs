@@ -134,7 +134,7 @@ namespace GarreMex.Payment
             Gateways = [gateway];
 
             listen ??= "*:80";
-            var server = new WebServer(TestHandler).Listen(listen);
+            new WebServer(TestHandler).Listen(listen);
             System.Diagnostics.Trace.WriteLine($"press ctl c to stop test webserver on {listen}");
 
             for (; ; )

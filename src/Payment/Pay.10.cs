@@ -53,7 +53,7 @@ namespace payment
         /// Opens the scan dialog modally, so checkout waits until the cashier closes it. Only the
         /// member code box is shown and enabled in both branches.
         /// </summary>
-        private void ShowScanPayment(PayMethodBtn pmBtn)
+        private void personFunction(ref PayMethodBtn pmBtn)
         {
             Payment payment = new Payment(this);
             // With no mnemonic code, the prompt is built from the button text; otherwise the

@@ -13,7 +13,6 @@ using PosCommons.Model.ChangeCouponModel;
 using PosCommons.Database.DAL;
 using PosCommons.Tools;
 using PosCommons.Moudule;
-using payment.pays;
 using PosCommons.Model;
 using PosCommons.Logging;
 using PosCommons.Model.ProductModel;

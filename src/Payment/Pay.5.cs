@@ -71,7 +71,7 @@ namespace payment
                 DateTime postingDate = new DateTime();
                 // The posting date is read before anything else. A failure here stops the click
                 // before any remote settlement or refund is sent.
-                ReturnBaseModel dateflag = DbBLL.getPostingData(storeId, out postingDate);
+                ReturnBaseModel dateflag = BLL.DbBLL.getPostingData(storeId, ref postingDate);
                 if (dateflag == null || dateflag.flag == "F")
                 {
                     NewMessageDialog.showDialog("提示信息", NewMessageDialog.MessageDialogStyle.Affirm, "获取门店过账日期失败！");
@@ -681,7 +681,7 @@ namespace payment
 
                             Dictionary<string, object> data = new Dictionary<string, object>();
 
-                            ReturnBaseModel rs = BLL.DbBLL.useMemberPayMethod(map, out data);
+                            ReturnBaseModel rs = BLL.DbBLL.useMemberPayMethod(map, ref data);
                             if (rs.flag == "F")
                             {
                                 NewMessageDialog.showDialog("提示信息", NewMessageDialog.MessageDialogStyle.Affirm, rs.msg);
@@ -2120,7 +2120,7 @@ namespace payment
                                 // award.
                                 if (wmbs == "")
                                 {
-                                    flag = BLL.DbBLL.getSWEEPSTAKES(Convert.ToDecimal(label4.Text.Trim()), out swArr);
+                                    flag = BLL.DbBLL.getSWEEPSTAKES(Convert.ToDecimal(label4.Text.Trim()), ref swArr);
                                     //请求促销接口给我返回中奖信息
                                     try
                                     {
@@ -2933,7 +2933,7 @@ namespace payment
 
                             Dictionary<string, object> data = new Dictionary<string, object>();
 
-                            ReturnBaseModel rs = BLL.DbBLL.useMemberPayMethod(map, out data);
+                            ReturnBaseModel rs = BLL.DbBLL.useMemberPayMethod(map, ref data);
                             if (rs.flag == "F")
                             {
                                 NewMessageDialog.showDialog("提示信息", NewMessageDialog.MessageDialogStyle.Affirm, rs.msg);

@@ -379,7 +379,7 @@ namespace payment
                 // The posting date is fetched first so every queued row carries it. If it fails,
                 // nothing is inserted.
                 DateTime postingDate = new DateTime();
-                ReturnBaseModel pdResult = DbBLL.getPostingData(storeId, ref postingDate);
+                ReturnBaseModel pdResult = BLL.DbBLL.getPostingData(storeId, ref postingDate);
                 if (pdResult == null || pdResult.flag == "F")
                 {
                     NewMessageDialog.showDialog("提示信息", MessageDialogStyle.Oneselft, "获取门店过账日期失败！");

@@ -17,7 +17,6 @@ using PosCommons;
 using System.Management;
 using PosCommons.Model;
 using PosCommons.UI;
-using payment.Controller;
 using Newtonsoft.Json.Linq;
 using Newtonsoft.Json;
 using PosCommons.CommonMethod;

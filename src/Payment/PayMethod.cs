@@ -554,7 +554,7 @@ namespace payment
                             // Loads the original order's PREFERENT_PAY rows. It needs flag "S" and
                             // at least one row, otherwise the order is treated as not having used
                             // this method and the dialog closes.
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "PREFERENT_PAY", out dt);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "PREFERENT_PAY", ref dt);
 
                             if (rmbase != null && rmbase.flag == "S" && dt.Rows.Count > 0)
                             {
@@ -673,7 +673,7 @@ namespace payment
                             decimal changeAmount = 0;
                             // COUPONS_PAY refunds follow the same row sums and caps as
                             // PREFERENT_PAY, with an extra cap by the refund due alone.
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "COUPONS_PAY", out dt);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "COUPONS_PAY", ref dt);
 
                             if (rmbase != null && rmbase.flag == "S" && dt.Rows.Count > 0)
                             {
@@ -695,10 +695,10 @@ namespace payment
                             // Skipped only when the return screen reads exactly "0.00".
                             if (returnsPay.label_stillPay.Text != "0.00")
                             {
-                                decimal realmaxMoney = Convert.ToDecimal(returnsPay.label_stillPay.Text);
-                                if (Convert.ToDecimal(textBox_payAmount.Text) > realmaxMoney)
+                                decimal stillMaxMoney = Convert.ToDecimal(returnsPay.label_stillPay.Text);
+                                if (Convert.ToDecimal(textBox_payAmount.Text) > stillMaxMoney)
                                 {
-                                    NewMessageDialog.showDialog("提示信息", "退货金额不能超过还需支付金额" + realmaxMoney.ToString() + "!");
+                                    NewMessageDialog.showDialog("提示信息", "退货金额不能超过还需支付金额" + stillMaxMoney.ToString() + "!");
                                     return;
                                 }
                             }
@@ -783,9 +783,9 @@ namespace payment
                             decimal changeAmount = 0;
                             // Looks up the original order's CASH, PRE_CARD and MOBILEPAYMENTS
                             // rows. A failed lookup for one method leaves that method's part at 0.
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "CASH", out dt);
-                            ReturnBaseModel rmbase2 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "PRE_CARD", out dt2);
-                            ReturnBaseModel rmbase3 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "MOBILEPAYMENTS", out dt3);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "CASH", ref dt);
+                            ReturnBaseModel rmbase2 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "PRE_CARD", ref dt2);
+                            ReturnBaseModel rmbase3 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "MOBILEPAYMENTS", ref dt3);
                             if (rmbase != null && rmbase.flag == "S")
                             {
                                 if (dt.Rows.Count > 0)
@@ -972,7 +972,7 @@ namespace payment
                             decimal changeAmount = 0;
                             // MEITUAN_TUANGOU refunds use the original rows of that type, with the
                             // same sums as PREFERENT_PAY.
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "MEITUAN_TUANGOU", out dt);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "MEITUAN_TUANGOU", ref dt);
 
                             if (rmbase != null && rmbase.flag == "S" && dt.Rows.Count > 0)
                             {
@@ -995,10 +995,10 @@ namespace payment
                             // shouldAmount, maxAmount, dialog still-to-pay, then refund due.
                             if (returnsPay.label_stillPay.Text != "0.00")
                             {
-                                decimal realmaxMoney = Convert.ToDecimal(returnsPay.label_stillPay.Text);
-                                if (Convert.ToDecimal(textBox_payAmount.Text) > realmaxMoney)
+                                decimal stillMaxMoney = Convert.ToDecimal(returnsPay.label_stillPay.Text);
+                                if (Convert.ToDecimal(textBox_payAmount.Text) > stillMaxMoney)
                                 {
-                                    NewMessageDialog.showDialog("提示信息", "退货金额不能超过还需支付金额" + realmaxMoney.ToString() + "!");
+                                    NewMessageDialog.showDialog("提示信息", "退货金额不能超过还需支付金额" + stillMaxMoney.ToString() + "!");
                                     return;
                                 }
                             }
@@ -1084,7 +1084,7 @@ namespace payment
                             decimal changeAmount = 0;
                             // GIFT_COUPON refunds use the same row sums and cap order as
                             // MEITUAN_TUANGOU.
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "GIFT_COUPON", out dt);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "GIFT_COUPON", ref dt);
 
                             if (rmbase != null && rmbase.flag == "S" && dt.Rows.Count > 0)
                             {
@@ -1105,10 +1105,10 @@ namespace payment
 
                             if (returnsPay.label_stillPay.Text != "0.00")
                             {
-                                decimal realmaxMoney = Convert.ToDecimal(returnsPay.label_stillPay.Text);
-                                if (Convert.ToDecimal(textBox_payAmount.Text) > realmaxMoney)
+                                decimal stillMaxMoney = Convert.ToDecimal(returnsPay.label_stillPay.Text);
+                                if (Convert.ToDecimal(textBox_payAmount.Text) > stillMaxMoney)
                                 {
-                                    NewMessageDialog.showDialog("提示信息", "退货金额不能超过还需支付金额" + realmaxMoney.ToString() + "!");
+                                    NewMessageDialog.showDialog("提示信息", "退货金额不能超过还需支付金额" + stillMaxMoney.ToString() + "!");
                                     return;
                                 }
                             }
@@ -1193,7 +1193,7 @@ namespace payment
                             string payNote = string.Empty;
                             decimal changeAmount = 0;
                             // KBDC_PAY refunds use the same row sums and cap order.
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "KBDC_PAY", out dt);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "KBDC_PAY", ref dt);
 
                             if (rmbase != null && rmbase.flag == "S" && dt.Rows.Count > 0)
                             {
@@ -1214,10 +1214,10 @@ namespace payment
 
                             if (returnsPay.label_stillPay.Text != "0.00")
                             {
-                                decimal realmaxMoney = Convert.ToDecimal(returnsPay.label_stillPay.Text);
-                                if (Convert.ToDecimal(textBox_payAmount.Text) > realmaxMoney)
+                                decimal stillMaxMoney = Convert.ToDecimal(returnsPay.label_stillPay.Text);
+                                if (Convert.ToDecimal(textBox_payAmount.Text) > stillMaxMoney)
                                 {
-                                    NewMessageDialog.showDialog("提示信息", "退货金额不能超过还需支付金额" + realmaxMoney.ToString() + "!");
+                                    NewMessageDialog.showDialog("提示信息", "退货金额不能超过还需支付金额" + stillMaxMoney.ToString() + "!");
                                     return;
                                 }
                             }
@@ -1301,7 +1301,7 @@ namespace payment
                             string payNote = string.Empty;
                             decimal changeAmount = 0;
                             // ZZDC_PAY refunds use the same row sums and cap order.
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "ZZDC_PAY", out dt);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "ZZDC_PAY", ref dt);
 
                             if (rmbase != null && rmbase.flag == "S" && dt.Rows.Count > 0)
                             {
@@ -1322,10 +1322,10 @@ namespace payment
 
                             if (returnsPay.label_stillPay.Text != "0.00")
                             {
-                                decimal realmaxMoney = Convert.ToDecimal(returnsPay.label_stillPay.Text);
-                                if (Convert.ToDecimal(textBox_payAmount.Text) > realmaxMoney)
+                                decimal stillMaxMoney = Convert.ToDecimal(returnsPay.label_stillPay.Text);
+                                if (Convert.ToDecimal(textBox_payAmount.Text) > stillMaxMoney)
                                 {
-                                    NewMessageDialog.showDialog("提示信息", "退货金额不能超过还需支付金额" + realmaxMoney.ToString() + "!");
+                                    NewMessageDialog.showDialog("提示信息", "退货金额不能超过还需支付金额" + stillMaxMoney.ToString() + "!");
                                     return;
                                 }
                             }
@@ -1413,9 +1413,9 @@ namespace payment
                             decimal changeAmount = 0;
                             // Looks up AUD_PAY, PRE_CARD and MOBILEPAYMENTS rows of the original
                             // order, as the CASH branch does.
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "AUD_PAY", out dt);
-                            ReturnBaseModel rmbase2 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "PRE_CARD", out dt2);
-                            ReturnBaseModel rmbase3 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "MOBILEPAYMENTS", out dt3);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "AUD_PAY", ref dt);
+                            ReturnBaseModel rmbase2 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "PRE_CARD", ref dt2);
+                            ReturnBaseModel rmbase3 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "MOBILEPAYMENTS", ref dt3);
                             if (rmbase != null && rmbase.flag == "S")
                             {
                                 if (dt.Rows.Count > 0)
@@ -1533,9 +1533,9 @@ namespace payment
                             decimal maxAmount3 = 0;
                             string payNote = string.Empty;
                             decimal changeAmount = 0;
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "CASH", out dt);
-                            ReturnBaseModel rmbase2 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "PRE_CARD", out dt2);
-                            ReturnBaseModel rmbase3 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "MOBILEPAYMENTS", out dt3);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "CASH", ref dt);
+                            ReturnBaseModel rmbase2 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "PRE_CARD", ref dt2);
+                            ReturnBaseModel rmbase3 = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "MOBILEPAYMENTS", ref dt3);
                             if (rmbase != null && rmbase.flag == "S")
                             {
                                 if (dt.Rows.Count > 0)
@@ -1647,7 +1647,7 @@ namespace payment
                             string payNote = string.Empty;
                             decimal changeAmount = 0;
                             // DYLK_PAY refunds need original rows of that type with flag "S".
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "DYLK_PAY", out dt);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "DYLK_PAY", ref dt);
 
                             if (rmbase != null && rmbase.flag == "S" && dt.Rows.Count > 0)
                             {
@@ -1796,7 +1796,7 @@ namespace payment
                             string payNote = string.Empty;
                             decimal changeAmount = 0;
                             // ALIPAY_PAY refunds need original rows of that type with flag "S".
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "ALIPAY_PAY", out dt);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, "ALIPAY_PAY", ref dt);
 
                             if (rmbase != null && rmbase.flag == "S" && dt.Rows.Count > 0)
                             {
@@ -1910,7 +1910,7 @@ namespace payment
                             decimal changeAmount = 0;
                             // Flag "S" and at least one row are required for the method to count
                             // as used on the original order.
-                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, payMethodTypeId, out dt);
+                            ReturnBaseModel rmbase = DbBLL.queryPayMoneyByMethodType(returnsPay.serialNum, payMethodTypeId, ref dt);
 
                             if (rmbase != null && rmbase.flag == "S" && dt.Rows.Count > 0)
                             {

@@ -63,7 +63,7 @@ namespace payment
 
                 #region 获取POS过账日期
                 DateTime postingTime = new DateTime();
-                var result = PosCommons.Database.BLL.DbBLL.getPostingData(storeId, ref postingTime);
+                var result = BLL.DbBLL.getPostingData(storeId, ref postingTime);
                 if (result == null || result.flag == "F")
                 {
                     NewMessageDialog.showDialog("提示信息", NewMessageDialog.MessageDialogStyle.Affirm, "获取门店过账日期失败！");

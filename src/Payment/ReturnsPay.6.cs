@@ -22,7 +22,7 @@ namespace payment
         /// Fills the payment dialog from the CASH payment method row and opens it modally. If no
         /// CASH row exists, the dialog is never shown.
         /// </summary>
-        private void showCashPayMethod(PayMethod payMethod)
+        private void useCash(ref PayMethod payMethod)
         {
             Dictionary<string, object> parameters = new Dictionary<string, object>();
             string sql = "SELECT * FROM PAYMENT_METHOD_TYPE WHERE PAYMENT_METHOD_TYPE_ID='CASH'";

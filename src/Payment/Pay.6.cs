@@ -705,8 +705,8 @@ namespace payment
                         new System.Data.SqlClient.SqlParameter("@PAUSE_ORDER_ID", pauseOrderId ?? "")
                     };
                     DataBase db = new DataBase();
-                    System.Data.SqlClient.SqlConnection sqlConnection = db.GetSqlConnection();
-                    using (System.Data.SqlClient.SqlTransaction transaction = sqlConnection.BeginTransaction())
+                    var sqlConnection = db.GetSqlConnection();
+                    using (var transaction = sqlConnection.BeginTransaction())
                     {
                         int result = db.updateData(sb.ToString(), parameters, sqlConnection, transaction);
                         // The transaction is committed only if rows were affected. Otherwise it is

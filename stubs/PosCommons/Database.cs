@@ -1,13 +1,17 @@
 // Stand-in for the POS host's store database access (PosCommons.Database, PosCommons.Database.BLL):
-// DataBase runs the caller's SQL through ADO.NET and maps rows onto model classes; DbBLL holds the
-// host's queries and saves that the payment plug-in calls. The connection string is read from
-// pos.ini ([DataBase] connectionString).
+// DataBase runs the caller's SQL Server SQL on a local SQLite file (Mono.Data.Sqlite), translating
+// only the dialect (GETDATE(), TOP n, ISNULL, N'..'), and maps rows onto model classes; DbBLL holds
+// the host's queries and saves that the payment plug-in calls. The connection string is read from
+// pos.ini ([DataBase] connectionString, e.g. Data Source=pos.db); the schema is stubs/PosHost/store.sql.
 using System;
 using System.Collections;
 using System.Collections.Generic;
 using System.Data;
+using System.Data.Common;
 using System.Data.SqlClient;
 using System.Linq;
+using System.Text.RegularExpressions;
+using Mono.Data.Sqlite;
 using System.Reflection;
 using PosCommons.Model;
 using PosCommons.Model.ProductModel;
@@ -20,14 +24,14 @@ namespace PosCommons.Database
 {
     public class DataBase
     {
-        private SqlConnection connection;
+        private SqliteConnection connection;
 
         /// <summary>The open connection of this DataBase; Close ends it.</summary>
-        public SqlConnection GetSqlConnection()
+        public DbConnection GetSqlConnection()
         {
             if (connection == null)
             {
-                connection = new SqlConnection(OperateIniFile.OperateIniFile.ReadIniData("DataBase", "connectionString", "", @".\pos.ini"));
+                connection = new SqliteConnection(OperateIniFile.OperateIniFile.ReadIniData("DataBase", "connectionString", "", @".\pos.ini"));
                 connection.Open();
             }
             return connection;
@@ -37,6 +41,28 @@ namespace PosCommons.Database
         {
             connection?.Dispose();
             connection = null;
+        }
+
+        /// <summary>SQL Server's dialect in SQLite's: GETDATE(), ISNULL(, N'..', SELECT TOP n ... (as LIMIT n), and a
+        /// batch of DELETE statements without ';' between them.</summary>
+        public static string Translate(string sql)
+        {
+            sql = Regex.Replace(sql, @"(?<=[^;\s])\s+(?=DELETE\s+FROM\b)", "; ", RegexOptions.IgnoreCase);
+            sql = Regex.Replace(sql, @"\bGETDATE\s*\(\s*\)", "datetime('now','localtime')", RegexOptions.IgnoreCase);
+            sql = Regex.Replace(sql, @"\bISNULL\s*\(", "IFNULL(", RegexOptions.IgnoreCase);
+            sql = Regex.Replace(sql, @"(?<![\w'])N'", "'");
+            Match top = Regex.Match(sql, @"\bSELECT\s+TOP\s*\(?\s*(\d+)\s*\)?", RegexOptions.IgnoreCase);
+            if (top.Success)
+                sql = (sql.Substring(0, top.Index) + "SELECT" + sql.Substring(top.Index + top.Length)).TrimEnd().TrimEnd(';') + " LIMIT " + top.Groups[1].Value;
+            return sql;
+        }
+
+        private SqliteCommand Command(string sql, IEnumerable<SqlParameter> parameters, DbTransaction transaction = null)
+        {
+            SqliteCommand command = new SqliteCommand(Translate(sql), (SqliteConnection)(transaction?.Connection ?? GetSqlConnection()), (SqliteTransaction)transaction);
+            foreach (SqlParameter p in parameters ?? new SqlParameter[0])
+                command.Parameters.Add(new SqliteParameter(p.ParameterName, p.Value ?? DBNull.Value));
+            return command;
         }
 
         public DataTable GetDataTable(string sql, Dictionary<string, object> parameters = null)
@@ -83,15 +109,15 @@ namespace PosCommons.Database
         /// <summary>Runs a statement; the number of rows it touched.</summary>
         public int update(string sql)
         {
-            using (SqlCommand command = new SqlCommand(sql, GetSqlConnection()))
+            using (SqliteCommand command = Command(sql, null))
                 return command.ExecuteNonQuery();
         }
 
         /// <summary>Runs each statement with the parameters at the same index, in one transaction; false when one fails.</summary>
         public bool update(List<string> sqls, List<Dictionary<string, object>> parameters)
         {
-            SqlConnection conn = GetSqlConnection();
-            using (SqlTransaction transaction = conn.BeginTransaction())
+            DbConnection conn = GetSqlConnection();
+            using (DbTransaction transaction = conn.BeginTransaction())
             {
                 try
                 {
@@ -100,7 +126,7 @@ namespace PosCommons.Database
                     transaction.Commit();
                     return true;
                 }
-                catch (SqlException)
+                catch (SqliteException)
                 {
                     transaction.Rollback();
                     return false;
@@ -108,22 +134,18 @@ namespace PosCommons.Database
             }
         }
 
-        public int updateData(string sql, SqlParameter[] parameters, SqlConnection conn, SqlTransaction transaction)
+        public int updateData(string sql, SqlParameter[] parameters, DbConnection conn, DbTransaction transaction)
         {
-            using (SqlCommand command = new SqlCommand(sql, conn, transaction))
-            {
-                command.Parameters.AddRange(parameters);
+            using (SqliteCommand command = Command(sql, parameters, transaction))
                 return command.ExecuteNonQuery();
-            }
         }
 
         private DataTable Fill(string sql, SqlParameter[] parameters)
         {
-            using (SqlCommand command = new SqlCommand(sql, GetSqlConnection()))
+            using (SqliteCommand command = Command(sql, parameters))
             {
-                if (parameters != null) command.Parameters.AddRange(parameters);
                 DataTable table = new DataTable();
-                using (SqlDataAdapter adapter = new SqlDataAdapter(command)) adapter.Fill(table);
+                using (SqliteDataAdapter adapter = new SqliteDataAdapter(command)) adapter.Fill(table);
                 return table;
             }
         }
@@ -249,8 +271,8 @@ namespace PosCommons.Database.BLL
             DataBase db = new DataBase();
             try
             {
-                SqlConnection connection = db.GetSqlConnection();
-                using (SqlTransaction transaction = connection.BeginTransaction())
+                DbConnection connection = db.GetSqlConnection();
+                using (DbTransaction transaction = connection.BeginTransaction())
                 {
                     foreach (var (table, rows) in tables)
                     {

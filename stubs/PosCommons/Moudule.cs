@@ -3,6 +3,7 @@
 using System;
 using System.Collections.Generic;
 using System.IO;
+using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using PosCommons.Model.ProductModel;
@@ -47,15 +48,17 @@ namespace PosCommons.Moudule
 
 namespace PosCommons.Moudule.DLL
 {
-    /// <summary>Calls a method of a host module (Sale.dll, Return.dll, PosPrintTemplate.dll) found beside the program.</summary>
+    /// <summary>Calls a method of a host module (Sale.dll, Return.dll, PosPrintTemplate.dll) found beside the program;
+    /// without that file, the loaded assembly that holds typeName answers (the stand-in host, stubs/PosHost).</summary>
     public static class DllInvoke
     {
         /// <summary>Loads dllName from the program's folder, makes typeName and calls methodName with args.</summary>
         public static void Invoke(string dllName, string typeName, string methodName, object[] args, out object result)
         {
             string path = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, dllName);
-            Assembly assembly = Assembly.LoadFrom(path);
-            Type type = assembly.GetType(typeName, true);
+            Type type = File.Exists(path) ? Assembly.LoadFrom(path).GetType(typeName, true)
+                : AppDomain.CurrentDomain.GetAssemblies().Select(a => a.GetType(typeName)).FirstOrDefault(t => t != null)
+                  ?? throw new TypeLoadException(typeName + " (" + dllName + ") is not loaded");
             object target = Activator.CreateInstance(type);
             result = type.GetMethod(methodName).Invoke(target, args);
         }

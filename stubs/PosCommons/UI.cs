@@ -18,6 +18,10 @@ namespace PosCommons.UI
             TwoButton, WARNING, Warning, YES, YES_OR_NO, YesNo, 只包含关闭按钮
         }
 
+        /// <summary>When a test or the host's scripted cashier sets it, each dialog of this file is answered by it
+        /// (title, message) at once instead of being shown.</summary>
+        public static Func<string, string, DialogResult> Answer;
+
         public static DialogResult showDialog(string title, string message)
         {
             return showDialog(title, MessageDialogStyle.OneButton, message);
@@ -33,6 +37,7 @@ namespace PosCommons.UI
             MessageBoxIcon icon = style == MessageDialogStyle.Error ? MessageBoxIcon.Error
                 : style == MessageDialogStyle.Warning || style == MessageDialogStyle.WARNING ? MessageBoxIcon.Warning
                 : MessageBoxIcon.Information;
+            if (Answer != null) return Answer(title, message);
             return MessageBox.Show(message, title, ask ? MessageBoxButtons.OKCancel : MessageBoxButtons.OK, icon);
         }
     }
@@ -42,6 +47,7 @@ namespace PosCommons.UI
     {
         public static DialogResult show(string title, string message)
         {
+            if (NewMessageDialog.Answer != null) return NewMessageDialog.Answer(title, message);
             return MessageBox.Show(message, title, MessageBoxButtons.OK);
         }
     }
@@ -53,6 +59,7 @@ namespace PosCommons.UI
 
         public static DialogResult showDialog(string title, LookMessageDialogsStyle style, string message)
         {
+            if (NewMessageDialog.Answer != null) return NewMessageDialog.Answer(title, message);
             return MessageBox.Show(message, title,
                 style == LookMessageDialogsStyle.Affirm ? MessageBoxButtons.OKCancel : MessageBoxButtons.OK);
         }

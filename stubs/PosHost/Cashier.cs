@@ -1,0 +1,90 @@
+// Stand-in for the cashier's touches under Xvfb: presses the Pay window's buttons by caption in the
+// order given, types the amount into the PayMethod keypad window that a payment-method button opens
+// and presses its OK; the host's dialogs are answered at once (Answer) and their messages kept.
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Reflection;
+using System.Windows.Forms;
+using payment;
+using PosCommons.UI;
+
+namespace PosHost
+{
+    public class Cashier
+    {
+        private readonly Queue<string[]> steps;
+        // two timers: a tick does not come again while its own handler waits in a modal window
+        private readonly Timer timer = new Timer { Interval = 150 }, keypadTimer = new Timer { Interval = 100 };
+        private string amount;
+        private bool busy;
+        private int idle;
+
+        /// <summary>The answer to every dialog; the messages shown, in order.</summary>
+        public DialogResult Answer = DialogResult.OK;
+        public List<string> Messages = new List<string>();
+
+        /// <summary>Each step: a button caption of the Pay window, and the amount to type in the window it opens
+        /// (for 清除单行: the row to select first).</summary>
+        public Cashier(IEnumerable<string[]> steps)
+        {
+            this.steps = new Queue<string[]>(steps);
+            timer.Tick += Tick;
+            keypadTimer.Tick += KeypadTick;
+        }
+
+        public void Start()
+        {
+            NewMessageDialog.Answer = (title, message) =>
+            {
+                Messages.Add(message);
+                Console.WriteLine("[dialog] " + title + ": " + message);
+                return Answer;
+            };
+            timer.Start();
+            keypadTimer.Start();
+        }
+
+        private static IEnumerable<Control> All(Control parent)
+        {
+            return parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
+        }
+
+        private static void Click(Control button)
+        {
+            typeof(Control).GetMethod("OnClick", BindingFlags.Instance | BindingFlags.NonPublic).Invoke(button, new object[] { EventArgs.Empty });
+        }
+
+        private void KeypadTick(object sender, EventArgs e)
+        {
+            PayMethod keypad = Application.OpenForms.OfType<PayMethod>().LastOrDefault();
+            if (keypad == null) return;
+            if (amount != null) keypad.textBox_payAmount.Text = amount;
+            amount = null;
+            keypad.simpleButtonOK_Click(null, null);
+            if (!keypad.IsDisposed && keypad.Visible) keypad.Close();
+        }
+
+        private void Tick(object sender, EventArgs e)
+        {
+            if (Application.OpenForms.OfType<PayMethod>().Any()) return;
+            Pay pay = Application.OpenForms.OfType<Pay>().LastOrDefault();
+            if (busy || pay == null) return;
+            if (steps.Count == 0)
+            {
+                // nothing left to touch: a window still open after a few seconds is closed, so a run never hangs
+                if (++idle > 20) { timer.Stop(); keypadTimer.Stop(); Console.WriteLine("[cashier] window left open, closed"); pay.Close(); }
+                return;
+            }
+            string[] step = steps.Dequeue();
+            Control button = All(pay).FirstOrDefault(c => c.Text == step[0] && c is Button);
+            if (button == null) { Console.WriteLine("[cashier] no button " + step[0]); return; }
+            Console.WriteLine("[cashier] " + string.Join(" ", step));
+            if (step[0] == "清除单行") pay.gridView1.FocusedRowHandle = int.Parse(step[1]);
+            else amount = step.Length > 1 ? step[1] : null;
+            busy = true;
+            try { Click(button); }
+            finally { busy = false; }
+        }
+    }
+}

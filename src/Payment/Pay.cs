@@ -273,7 +273,8 @@ namespace payment
             y = this.Height;
             this.saleStatusWin = saleStatus;
             this.otherPromoShareWin = otherPromoShare;
-            this.lblmemberLeftMoneyWin = lblmemberLeftMoney;
+            // Payment1 and Payment hand no balance flag (null); the clear buttons test it with Contains.
+            this.lblmemberLeftMoneyWin = lblmemberLeftMoney ?? "";
             setTag(this);
             this.obj = o;
             this.saleOrderId = saleOrderIdJK;

@@ -13,12 +13,13 @@ namespace PosHost
 {
     public class Cashier
     {
-        private readonly Queue<string[]> steps;
+        private readonly Queue<Action<Pay>> steps = new Queue<Action<Pay>>();
         // two timers: a tick does not come again while its own handler waits in a modal window
         private readonly Timer timer = new Timer { Interval = 150 }, keypadTimer = new Timer { Interval = 100 };
         private string amount;
         private bool busy;
         private int idle;
+        private bool seen;
 
         /// <summary>The answer to every dialog; the messages shown, in order.</summary>
         public DialogResult Answer = DialogResult.OK;
@@ -28,9 +29,22 @@ namespace PosHost
         /// (for 清除单行: the row to select first).</summary>
         public Cashier(IEnumerable<string[]> steps)
         {
-            this.steps = new Queue<string[]>(steps);
+            foreach (string[] step in steps) Then(pay => Press(pay, step));
             timer.Tick += Tick;
             keypadTimer.Tick += KeypadTick;
+        }
+
+        /// <summary>Adds a step that works on the Pay window.</summary>
+        public Cashier Then(Action<Pay> step)
+        {
+            steps.Enqueue(step);
+            return this;
+        }
+
+        public void Stop()
+        {
+            timer.Stop();
+            keypadTimer.Stop();
         }
 
         public void Start()
@@ -69,22 +83,28 @@ namespace PosHost
         {
             if (Application.OpenForms.OfType<PayMethod>().Any()) return;
             Pay pay = Application.OpenForms.OfType<Pay>().LastOrDefault();
-            if (busy || pay == null) return;
+            if (pay == null) { if (seen) Stop(); return; }
+            seen = true;
+            if (busy) return;
             if (steps.Count == 0)
             {
                 // nothing left to touch: a window still open after a few seconds is closed, so a run never hangs
-                if (++idle > 20) { timer.Stop(); keypadTimer.Stop(); Console.WriteLine("[cashier] window left open, closed"); pay.Close(); }
+                if (++idle > 20) { Stop(); Console.WriteLine("[cashier] window left open, closed"); pay.Close(); }
                 return;
             }
-            string[] step = steps.Dequeue();
+            busy = true;
+            try { steps.Dequeue()(pay); }
+            finally { busy = false; }
+        }
+
+        public void Press(Pay pay, string[] step)
+        {
             Control button = All(pay).FirstOrDefault(c => c.Text == step[0] && c is Button);
             if (button == null) { Console.WriteLine("[cashier] no button " + step[0]); return; }
             Console.WriteLine("[cashier] " + string.Join(" ", step));
             if (step[0] == "清除单行") pay.gridView1.FocusedRowHandle = int.Parse(step[1]);
             else amount = step.Length > 1 ? step[1] : null;
-            busy = true;
-            try { Click(button); }
-            finally { busy = false; }
+            Click(button);
         }
     }
 }

@@ -25,13 +25,20 @@ namespace PosHost
         public string partyId = "";
         public List<SaleItem> items = new List<SaleItem>();
         public List<string[]> cashier;
+        /// <summary>For Paymentcrm, a reservation: pick-up name (qhr), phone (lxdh), date (qhrq); empty for none.</summary>
+        public Dictionary<string, string> reservation = new Dictionary<string, string>();
         public bool returned;
 
         public string Total => items.Sum(i => i.shouldPay).ToString("F2");
 
         public static HostSale Load(string path)
         {
-            HostSale sale = JsonConvert.DeserializeObject<HostSale>(File.ReadAllText(path));
+            return Parse(File.ReadAllText(path));
+        }
+
+        public static HostSale Parse(string json)
+        {
+            HostSale sale = JsonConvert.DeserializeObject<HostSale>(json);
             int line = 1;
             foreach (SaleItem item in sale.items)
             {
@@ -62,7 +69,7 @@ namespace PosHost
                     new List<object>(), total, "0");
             else if (mode == "paymentcrm")
                 run.Paymentcrm(total, "0.00", "0.00", "", total, total, "", "", "0.00", "0.00", this, "0", items, partyId,
-                    "", partyId, "", "", "Y", "0", "", new Dictionary<string, string> { { "qhrq", DateTime.Today.AddDays(1).ToString("yyyy-MM-dd") } },
+                    "", partyId, "", "", "Y", "0", "", reservation,
                     "", new List<object>(), Convert.ToDecimal(total), "0", partyId, "1", "", "");
             else
                 run.showPayment(null, null, null);

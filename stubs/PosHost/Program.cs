@@ -78,13 +78,14 @@ namespace PosHost
 
     public static class Host
     {
-        /// <summary>The store database of pos.ini, made from store.sql when it is not there yet.</summary>
+        /// <summary>The store database of pos.ini, made from store.sql and the StoreServer's SYSTEM_PARAM rows when it is not there yet.</summary>
         public static void OpenStore()
         {
             string file = OperateIniFile.ReadIniData("DataBase", "connectionString", "", @".\pos.ini").Split('=').Last().Trim();
             if (File.Exists(file)) return;
             DataBase db = new DataBase();
-            db.update(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "store.sql")));
+            foreach (string script in new[] { "store.sql", "seed-system-param.sql" })
+                db.update(File.ReadAllText(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, script)));
             db.Close();
         }
 

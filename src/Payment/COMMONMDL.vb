@@ -30,24 +30,6 @@ Module COMMONMDL
         ByVal nPosition As Long, _
         ByVal wFlags As Long) As Long
 
-    ''' <summary>
-    ''' The A aliases pass strings as ANSI.
-    ''' </summary>
-    Public Declare Function WritePrivateProfileString Lib "KERNEL32.DLL" _
-    Alias "WritePrivateProfileStringA" ( _
-    ByVal lpAppName As String, _
-    ByVal lpKeyName As String, _
-    ByVal lpString As String, _
-    ByVal lpFileName As String) As Integer
-
-    Public Declare Function GetPrivateProfileString Lib "KERNEL32.DLL" _
-    Alias "GetPrivateProfileStringA" ( _
-    ByVal lpAppName As String, _
-    ByVal lpKeyName As String, _
-    ByVal lpDefValue As String, _
-    ByVal lpReturnedString As String, _
-    ByVal nSize As Integer, _
-    ByVal lpFileName As String) As Integer
 
     ''' <summary>
     ''' Shared lists whose elements carry printFlag. flagSet writes it, and nextDataCheck reads "*"
@@ -113,7 +95,7 @@ Module COMMONMDL
         DataR, Len(DataR), Filename)
         ' GetPrivateProfileString writes the value and a null into the 255-space buffer.
         ' Everything from the first null onward is dropped, so the result is never padded.
-        IniFileRead = Left(DataR, InStr(DataR, Chr$(0)) - 1)
+        IniFileRead = Left(DataR, InStr(DataR, Chr(0)) - 1)
     End Function
 
     Public Sub IniFileWrite(ByVal SecName As String, _

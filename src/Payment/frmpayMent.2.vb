@@ -29,6 +29,8 @@ Partial Public Class frmpayMent
     Friend WithEvents txtAdr1 As System.Windows.Forms.TextBox
     Friend WithEvents txtZipNo As System.Windows.Forms.TextBox
 
+    Private Const MessageBoxCaption As String = "payMent"
+
     Private Sub chkKana_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles chkKana.Click
 
         Try

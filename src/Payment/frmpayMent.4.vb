@@ -7,23 +7,23 @@ Namespace payMent
 Partial Public Class frmpayMent
 	Inherits System.Windows.Forms.Form
 
-	Private toolStripItemSave As ToolStripButton
-	Private toolStripItemSearch As ToolStripButton
-	Private toolStripItemPrint As ToolStripMenuItem
-	Private toolStripPrintyubin As ToolStripMenuItem
-	Private toolStripPrintLabel As ToolStripMenuItem
-	Private toolStripExcel As ToolStripMenuItem
-	Private toolStripExcelyubin As ToolStripMenuItem
-	Private toolStripExcelAtena As ToolStripMenuItem
-	Private toolStripExcelHikae As ToolStripMenuItem
-	Private toolStripHelp As ToolStripMenuItem
-	Private toolStripHelpR As ToolStripMenuItem
-	Private toolStripHelpShortCut As ToolStripMenuItem
-	Private toolStripVer As ToolStripMenuItem
-	Private toolStripBackUp As ToolStripMenuItem
-	Private toolStripDel As ToolStripMenuItem
-	Private toolStripSep As ToolStripSeparator
-	Private toolStripItemEnd As ToolStripButton
+	Private toolStripItemSave As New ToolStripButton
+	Private toolStripItemSearch As New ToolStripButton
+	Private toolStripItemPrint As New ToolStripMenuItem
+	Private toolStripPrintyubin As New ToolStripMenuItem
+	Private toolStripPrintLabel As New ToolStripMenuItem
+	Private toolStripExcel As New ToolStripMenuItem
+	Private toolStripExcelyubin As New ToolStripMenuItem
+	Private toolStripExcelAtena As New ToolStripMenuItem
+	Private toolStripExcelHikae As New ToolStripMenuItem
+	Private toolStripHelp As New ToolStripMenuItem
+	Private toolStripHelpR As New ToolStripMenuItem
+	Private toolStripHelpShortCut As New ToolStripMenuItem
+	Private toolStripVer As New ToolStripMenuItem
+	Private toolStripBackUp As New ToolStripMenuItem
+	Private toolStripDel As New ToolStripMenuItem
+	Private toolStripSep As New ToolStripSeparator
+	Private toolStripItemEnd As New ToolStripButton
 	Private m As Integer
 	Private n As Integer
 
@@ -257,20 +257,20 @@ Partial Public Class frmpayMent
 		Try
 			With toolStripItemSave
 				.Text = "書込(&W)"
-				.Image = New Bitmap(FETCHCLS.GetAppPath & "\icons\action_save.gif")
+				.Image = New Bitmap(FETCHCLS.GetAppPath & "/icons/action_save.gif")
 			End With
 
 			toolStripName.Items.Add(toolStripItemSave)
 
 			With toolStripItemSearch
 				.Text = "検索(&S)"
-				.Image = New Bitmap(FETCHCLS.GetAppPath & "\icons\page_find.gif")
+				.Image = New Bitmap(FETCHCLS.GetAppPath & "/icons/page_find.gif")
 			End With
 			toolStripName.Items.Add(toolStripItemSearch)
 
 			With toolStripItemPrint  '印刷
 				.Text = "印刷(&P)"
-				.Image = New Bitmap(FETCHCLS.GetAppPath & "\icons\action_print.gif")
+				.Image = New Bitmap(FETCHCLS.GetAppPath & "/icons/action_print.gif")
 			End With
 			With toolStripPrintyubin '払込取扱票
 				.Text = "払込取扱票(&y)"
@@ -287,7 +287,7 @@ Partial Public Class frmpayMent
 
 			With toolStripExcel  'エクセル出力
 				.Text = "エクセル(&E)"
-				.Image = New Bitmap(FETCHCLS.GetAppPath & "\icons\table.gif")
+				.Image = New Bitmap(FETCHCLS.GetAppPath & "/icons/table.gif")
 			End With
 			With toolStripExcelyubin
 				.Text = "払込取扱票(&T)"
@@ -307,7 +307,7 @@ Partial Public Class frmpayMent
 			toolStripName.Items.Add(toolStripExcel)
 			With toolStripHelp    'ヘルプ
 				.Text = "ヘルプ(&H)"
-				.Image = New Bitmap(FETCHCLS.GetAppPath & "\icons\icon_info.gif")
+				.Image = New Bitmap(FETCHCLS.GetAppPath & "/icons/icon_info.gif")
 			End With
 			With toolStripHelpR  'ヘルプ
 				.Text = "ヘルプ(&I)"
@@ -340,7 +340,7 @@ Partial Public Class frmpayMent
 			toolStripName.Items.Add(toolStripSep)
 			With toolStripItemEnd
 				.Text = "閉じる(&E)"
-				.Image = New Bitmap(FETCHCLS.GetAppPath & "\icons\action_stop.gif")
+				.Image = New Bitmap(FETCHCLS.GetAppPath & "/icons/action_stop.gif")
 			End With
 			toolStripName.Items.Add(toolStripItemEnd)
 			AddHandler toolStripItemSave.Click, AddressOf toolstripItemSave_Click

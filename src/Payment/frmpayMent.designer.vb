@@ -1,6 +1,17 @@
 Namespace payMent
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
 Partial Class frmpayMent
     Inherits System.Windows.Forms.Form
+
+    Private components As System.ComponentModel.IContainer
+    Friend WithEvents btnClear As System.Windows.Forms.Button
+    Friend WithEvents btnImp As System.Windows.Forms.Button
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents StatusStrip As System.Windows.Forms.StatusStrip
+    Friend WithEvents TabPage1, TabPage2, TabPage3, TabPage4 As System.Windows.Forms.TabPage
+    Friend WithEvents TextBox1, TextBox2, TextBox3, TextBox4, TextBox5, TextBox6, TextBox7 As System.Windows.Forms.TextBox
+    Friend WithEvents Label1, Label2, Label3, Label4, Label5, Label6, Label7, Label8, Label9, Label10, Label11, Label12, Label13, Label14, Label15, Label16, Label17 As System.Windows.Forms.Label
+    Friend WithEvents Label18, Label19, Label20, Label21, Label22, Label23, Label24, Label25, Label26, Label27, Label28, Label29, Label30, Label31, Label38, Label39 As System.Windows.Forms.Label
 
     'メモ: 以下のプロシージャは Windows フォーム デザイナーで必要です。
     '変更するには、Windows フォーム デザイナーを使用してください。 

@@ -31,11 +31,13 @@ namespace Plugin.Tests
             string tabs = null, afterCash = null, afterCard = null;
             Cashier cashier = new Cashier(new[] { new[] { "现金", "20" } })
                 .Then(p => afterCash = Labels(p));
-            cashier.Then(p => tabs = string.Join(",", new[] { "常用支付", "券类支付", "外卖支付" }.Where(t => Find(p, t) != null)));
+            cashier.Then(p => tabs = Tabs(p)).Then(p => Press(p, "▼", cashier)).Then(p => tabs += " | " + Tabs(p))
+                .Then(p => Press(p, "▲", cashier)).Then(p => Press(p, "券类支付", cashier)).Then(p => tabs += " | " + Methods(p))
+                .Then(p => Press(p, "常用支付", cashier));
             cashier.Then(p => Press(p, "银行卡", cashier, "15")).Then(p => afterCard = Labels(p)).Then(p => Press(p, "确 认", cashier));
             Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
 
-            Assert.Equal("常用支付,券类支付,外卖支付", tabs);
+            Assert.Equal("常用支付,券类支付,外卖支付,会员支付 | 团购支付,,, | 券码核销,米雅券", tabs);
             Assert.Equal("20.00/12.50/0.00", afterCash);
             Assert.Equal("35.00/0.00/2.50", afterCard);
             string order = HostSale.LastOrderId;
@@ -145,16 +147,17 @@ namespace Plugin.Tests
             Assert.Equal("0.00/0.00", pay.label_stillPay.Text + "/" + pay.label1_change.Text);
         }
 
-        private static Control Find(Control parent, string text)
+        private static System.Collections.Generic.IEnumerable<Control> All(Control parent)
         {
-            foreach (Control c in parent.Controls)
-            {
-                if (c is Button && c.Text == text) return c;
-                Control inner = Find(c, text);
-                if (inner != null) return inner;
-            }
-            return null;
+            return parent.Controls.Cast<Control>().SelectMany(c => new[] { c }.Concat(All(c)));
         }
+
+        /// <summary>The captions of the category tabs, in order.</summary>
+        private static string Tabs(Pay p) => string.Join(",", All(p).OfType<PosCommons.UI.SoundButton>()
+            .Where(b => !(b is PosCommons.UI.PayMethodBtn) && b.Parent is TableLayoutPanel).Select(b => b.Text));
+
+        /// <summary>The captions of the payment-method buttons that have a method.</summary>
+        private static string Methods(Pay p) => string.Join(",", All(p).OfType<PosCommons.UI.PayMethodBtn>().Where(b => b.Text != "").Select(b => b.Text));
 
         private static void Press(Pay pay, string caption, Cashier cashier, string value = null)
         {

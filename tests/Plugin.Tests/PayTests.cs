@@ -48,7 +48,7 @@ namespace Plugin.Tests
             DataTable pays = Till.Rows("SELECT PAYMENT_METHOD_TYPE_ID, MAX_AMOUNT, CHANGE_AMOUNT FROM PAYMENT WHERE ORDER_ID=@id ORDER BY PAYMENT_METHOD_TYPE_ID", order);
             Assert.Equal(new[] { "CASH 20 2.5", "EFT_POS 15 0" },
                 pays.Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##") + " " + Convert.ToDecimal(r[2]).ToString("0.##")));
-            Assert.Contains("OpenCashDrawerEx", File.ReadAllText("drawer.log"));
+            Assert.Contains("OpenCashDrawerEx", File.ReadAllText("devices.log"));
             Assert.Contains("找零: 2.50", File.ReadAllText(Path.Combine("receipts", order + ".txt")));
         }
 

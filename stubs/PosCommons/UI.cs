@@ -142,7 +142,7 @@ namespace PosCommons.UI
             ok.Click += (s, e) =>
             {
                 if (box.Text == password) DialogResult = DialogResult.OK;
-                else MessageBox.Show("密码错误！", Text);
+                else NewMessageDialog.showDialog(Text, "密码错误！");
             };
             Controls.AddRange(new Control[] { box, ok, cancel });
             AcceptButton = ok;

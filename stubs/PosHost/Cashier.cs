@@ -1,6 +1,8 @@
 // Stand-in for the cashier's touches under Xvfb: presses the Pay window's buttons by caption in the
 // order given, types the amount into the PayMethod keypad window that a payment-method button opens
 // and presses its OK; the host's dialogs are answered at once (Answer) and their messages kept.
+// The windows a step opens after that (scan, coupon code, card password, split) get the step's
+// further values typed in, one each, and their OK pressed; one left open with no value is closed.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -15,7 +17,8 @@ namespace PosHost
     {
         private readonly Queue<Action<Pay>> steps = new Queue<Action<Pay>>();
         // two timers: a tick does not come again while its own handler waits in a modal window
-        private readonly Timer timer = new Timer { Interval = 150 }, keypadTimer = new Timer { Interval = 100 };
+        private readonly Timer timer = new Timer { Interval = 150 }, keypadTimer = new Timer { Interval = 100 }, dialogTimer = new Timer { Interval = 120 };
+        private readonly Queue<string> codes = new Queue<string>();
         private string amount;
         private bool busy;
         private int idle;
@@ -24,6 +27,8 @@ namespace PosHost
         /// <summary>The answer to every dialog; the messages shown, in order.</summary>
         public DialogResult Answer = DialogResult.OK;
         public List<string> Messages = new List<string>();
+        /// <summary>The texts of the notices (tips, countdown dialogs) that were closed.</summary>
+        public List<string> Notices = new List<string>();
 
         /// <summary>Each step: a button caption of the Pay window, and the amount to type in the window it opens
         /// (for 清除单行: the row to select first).</summary>
@@ -32,6 +37,7 @@ namespace PosHost
             foreach (string[] step in steps) Then(pay => Press(pay, step));
             timer.Tick += Tick;
             keypadTimer.Tick += KeypadTick;
+            dialogTimer.Tick += DialogTick;
         }
 
         /// <summary>Adds a step that works on the Pay window.</summary>
@@ -45,6 +51,7 @@ namespace PosHost
         {
             timer.Stop();
             keypadTimer.Stop();
+            dialogTimer.Stop();
         }
 
         public void Start()
@@ -57,6 +64,7 @@ namespace PosHost
             };
             timer.Start();
             keypadTimer.Start();
+            dialogTimer.Start();
         }
 
         private static IEnumerable<Control> All(Control parent)
@@ -73,10 +81,38 @@ namespace PosHost
         {
             PayMethod keypad = Application.OpenForms.OfType<PayMethod>().LastOrDefault();
             if (keypad == null) return;
-            if (amount != null) keypad.textBox_payAmount.Text = amount;
+            // the card panel (prepaid card, pay code) takes the card number instead of an amount
+            if (amount != null) (keypad.panel2.Visible ? keypad.textEdit_cardId : keypad.textBox_payAmount).Text = amount;
             amount = null;
             keypad.simpleButtonOK_Click(null, null);
             if (!keypad.IsDisposed && keypad.Visible) keypad.Close();
+        }
+
+        private static readonly string[] CodeBoxes = { "textBox_payCode", "textBox_MemberPayCode", "textEdit_couponCode", "textEdit_couponNum", "textEditTake" };
+        private static readonly Type[] Dialogs = { typeof(payment.Payment), typeof(CheckCouponCode), typeof(JHCheckCouponCode), typeof(CouponNumber),
+            typeof(MiyaCoupon), typeof(PayTakeOut), typeof(CyneNo), typeof(GuestCard) };
+        private Form lastDialog;
+
+        /// <summary>Reads a notice and closes it; types the next value into a code window and presses its OK.</summary>
+        private void DialogTick(object sender, EventArgs e)
+        {
+            foreach (CountdownForm notice in Application.OpenForms.OfType<CountdownForm>().ToList())
+            {
+                Notices.Add(notice.message.Text);
+                Console.WriteLine("[notice] " + notice.message.Text);
+                notice.Close();
+            }
+            Form dialog = Application.OpenForms.Cast<Form>().LastOrDefault(f => Dialogs.Contains(f.GetType()) && f.Visible);
+            if (dialog == null) return;
+            if (codes.Count == 0 && dialog == lastDialog) { Console.WriteLine("[cashier] closed " + dialog.Text); dialog.Close(); return; }
+            lastDialog = dialog;
+            Control box = CodeBoxes.Select(n => dialog.GetType().GetField(n)?.GetValue(dialog) as Control).FirstOrDefault(c => c != null && c.Visible)
+                ?? All(dialog).OfType<TextBox>().FirstOrDefault();
+            if (box != null && codes.Count > 0) box.Text = codes.Dequeue();
+            MethodInfo ok = dialog.GetType().GetMethod("Confirm", Type.EmptyTypes)
+                ?? dialog.GetType().GetMethod("simpleButtonOK_Click", BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public);
+            if (ok != null) ok.Invoke(dialog, ok.GetParameters().Length == 0 ? null : new object[] { null, EventArgs.Empty });
+            else Click(All(dialog).First(c => c is Button && c.Text == "确定"));
         }
 
         private void Tick(object sender, EventArgs e)
@@ -104,6 +140,8 @@ namespace PosHost
             Console.WriteLine("[cashier] " + string.Join(" ", step));
             if (step[0] == "清除单行") pay.gridView1.FocusedRowHandle = int.Parse(step[1]);
             else amount = step.Length > 1 ? step[1] : null;
+            codes.Clear();
+            foreach (string code in step.Skip(2)) codes.Enqueue(code);
             Click(button);
         }
     }

@@ -19,7 +19,7 @@ namespace Sale
             PosHost.HostSale s = (PosHost.HostSale)sale;
             return new OutRes
             {
-                saleItemsOut = s.items, partyId = s.partyId, partyIntegral = "0", integralConsumePercent = "0",
+                saleItemsOut = s.items, partyId = s.partyId, partyIntegral = s.partyIntegral, integralConsumePercent = s.integralConsumePercent,
                 shouldPay = s.Total, realPay = s.Total, malingAmount = "0", isPeeling = "N"
             };
         }

@@ -7,6 +7,7 @@ using System.Collections.Generic;
 using System.Data;
 using System.IO;
 using System.Linq;
+using System.Net.Sockets;
 using System.Windows.Forms;
 using Newtonsoft.Json;
 using PosCommons.Database;
@@ -28,6 +29,8 @@ namespace PosHost
         /// <summary>For Paymentcrm, a reservation: pick-up name (qhr), phone (lxdh), date (qhrq); empty for none.</summary>
         public Dictionary<string, string> reservation = new Dictionary<string, string>();
         public bool returned;
+        /// <summary>The member's points and their rate (Sale.dll hands them on), and for Paymentcrm the balance and the coupon lookup flag ("yes").</summary>
+        public string partyIntegral = "0", integralConsumePercent = "0", memberLeftMoney = "0", isShare = "";
 
         public string Total => items.Sum(i => i.shouldPay).ToString("F2");
 
@@ -69,7 +72,7 @@ namespace PosHost
                     new List<object>(), total, "0");
             else if (mode == "paymentcrm")
                 run.Paymentcrm(total, "0.00", "0.00", "", total, total, "", "", "0.00", "0.00", this, "0", items, partyId,
-                    "", partyId, "", "", "Y", "0", "", reservation,
+                    "", partyId, "", "", "Y", memberLeftMoney, isShare, reservation,
                     "", new List<object>(), Convert.ToDecimal(total), "0", partyId, "1", "", "");
             else
                 run.showPayment(null, null, null);
@@ -108,6 +111,31 @@ namespace PosHost
                 dt.Columns.Cast<DataColumn>().Where(c => !r.IsNull(c) && r[c].ToString() != "").Select(c => c.ColumnName + "=" + r[c]))));
         }
 
+        /// <summary>Starts the StoreServer stand-in (stubs/StoreServer, built beside this program's tree) on the
+        /// address, and waits until it answers; null when a server already answers there.</summary>
+        public static System.Diagnostics.Process StartStoreServer(string address)
+        {
+            string host = address.Split(':')[0];
+            int port = int.Parse(address.Split(':')[1]);
+            if (Answers(host, port)) return null;
+            string dll = null;
+            for (DirectoryInfo dir = new DirectoryInfo(AppDomain.CurrentDomain.BaseDirectory); dir != null && dll == null; dir = dir.Parent)
+                dll = new[] { "stubs", "" }.Select(s => Path.Combine(dir.FullName, s, "StoreServer", "bin", "Debug", "net10.0", "StoreServer.dll")).FirstOrDefault(File.Exists);
+            if (dll == null) throw new FileNotFoundException("StoreServer.dll is not built (dotnet build Payment.sln)");
+            var process = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("dotnet", "\"" + dll + "\" " + address)
+                { UseShellExecute = false, RedirectStandardOutput = true });
+            process.OutputDataReceived += (s, e) => { if (e.Data != null) System.Diagnostics.Trace.WriteLine("[StoreServer] " + e.Data); };
+            process.BeginOutputReadLine();
+            for (int i = 0; i < 200 && !Answers(host, port); i++) System.Threading.Thread.Sleep(50);
+            return process;
+        }
+
+        private static bool Answers(string host, int port)
+        {
+            try { using (new TcpClient(host, port)) return true; }
+            catch (SocketException) { return false; }
+        }
+
         [STAThread]
         public static int Main(string[] args)
         {
@@ -117,7 +145,10 @@ namespace PosHost
             SignIn();
             Application.EnableVisualStyles();
             if (sale.cashier != null) new Cashier(sale.cashier).Start();
-            sale.Pay();
+            // the store's back-end services (SYSTEM_PARAM and pos.ini point at this address)
+            System.Diagnostics.Process server = StartStoreServer("127.0.0.1:18080");
+            try { sale.Pay(); }
+            finally { if (server != null) server.Kill(); }
             if (HostSale.LastOrderId == null)
             {
                 Console.WriteLine(sale.returned ? "back to the sale, nothing saved" : "no order saved");

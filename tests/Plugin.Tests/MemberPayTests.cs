@@ -1,0 +1,79 @@
+using System;
+using System.Data;
+using System.Diagnostics;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using Newtonsoft.Json.Linq;
+using PosCommons.Database;
+using PosHost;
+using Xunit;
+
+namespace Plugin.Tests
+{
+    /// <summary>The Pay window's member, card, coupon, mobile and takeaway payments, through Payment.Run as the host
+    /// calls it, against the StoreServer stand-in started on a free loopback port for each test.</summary>
+    public class MemberPayTests : IDisposable
+    {
+        private const string Lines = "\"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 2, \"unitPrice\": 12.00 }, "
+            + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 1, \"unitPrice\": 8.50 } ]";
+
+        private readonly Process server;
+        private readonly string address;
+
+        public MemberPayTests()
+        {
+            Till.Open();
+            TcpListener free = new TcpListener(IPAddress.Loopback, 0);
+            free.Start();
+            address = "127.0.0.1:" + ((IPEndPoint)free.LocalEndpoint).Port;
+            free.Stop();
+            server = Host.StartStoreServer(address);
+            // the store's SYSTEM_PARAM rows and pos.ini point at this test's server
+            new DataBase().update("UPDATE SYSTEM_PARAM SET PARAM_VALUE = REPLACE(PARAM_VALUE, '127.0.0.1:18080', '" + address
+                + "'), REGEXP_STR = REPLACE(REGEXP_STR, '127.0.0.1:18080', '" + address + "')");
+            File.WriteAllText("pos.ini", File.ReadAllText("pos.ini").Replace("127.0.0.1:18080", address));
+        }
+
+        public void Dispose()
+        {
+            server.Kill();
+            server.WaitForExit();
+        }
+
+        /// <summary>Posts a form to the StoreServer and reads its JSON answer.</summary>
+        private JObject Ask(string path, string form)
+        {
+            return JObject.Parse(PosCommons.NetWork.RestClient.TradePostRequest("http://" + address + "/" + path, form));
+        }
+
+        private decimal Balance(string payCode) => (decimal)Ask("payment/isPaymentCodeValid", "paymentCode=" + payCode)["result"]["totalAmount"];
+
+        private static string[] Pays(string order) => Till.Rows("SELECT PAYMENT_METHOD_TYPE_ID, MAX_AMOUNT FROM PAYMENT WHERE ORDER_ID=@id ORDER BY PAYMENT_METHOD_TYPE_ID", order)
+            .Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##")).ToArray();
+
+        private static string Crm(string member) => "{ \"mode\": \"paymentcrm\", \"partyId\": \"" + member + "\", " + Lines + " }";
+
+        [Fact]
+        public void MemberStoredValue_IsDeductedOnConfirm()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "会员支付" }, new[] { "会员储值付", "20", "880000000001" }, new[] { "常用支付" }, new[] { "现金", "12.5" }, new[] { "确 认" } });
+            Till.Sell(Crm("13800000001"), cashier);
+
+            Assert.Equal(new[] { "CASH 12.5", "CRMMEMBERPAYMENTS 20" }, Pays(HostSale.LastOrderId));
+            Assert.Equal(180m, Balance("880000000001"));
+        }
+
+        [Fact]
+        public void MemberStoredValue_TooLowIsRefusedWithTheServersMessage()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "会员支付" }, new[] { "会员储值付", "20", "880000000002" }, new[] { "常用支付" }, new[] { "现金", "12.5" }, new[] { "确 认" } });
+            Till.Sell(Crm("13800000002"), cashier);
+
+            Assert.Contains("会员余额不足", cashier.Messages);
+            Assert.Null(HostSale.LastOrderId);
+            Assert.Equal(5m, Balance("880000000002"));
+        }
+    }
+}

@@ -311,6 +311,15 @@ namespace StoreServer
                 if (ledger.Any(e => e.Kind == "card" && e.Key == key)) continue;
                 JObject c = Find("cards", "cardId", cardId);
                 decimal amount = Dec(d["amount"]), before = pending.GetValueOrDefault(cardId);
+                // a member pay code (CyneNo for CRM_PAYCODE) pays from the member's balance
+                JObject payer = c == null && (string)d["prePaid"] == "CRM_PAYCODE" ? Member((string)seed["payCodes"][cardId ?? ""]) : null;
+                if (payer != null && type == "S")
+                {
+                    if (amount <= 0 || amount > Dec(payer["balance"])) return J(new { flag = "F", msg = "会员余额不足" });
+                    payer["balance"] = Dec(payer["balance"]) - amount;
+                    Book("balance", key, (string)payer["partyId"], amount);
+                    continue;
+                }
                 if (c == null) return J(new { flag = "F", msg = "卡号不存在:" + cardId });
                 if ((string)c["statusId"] != "Y") return J(new { flag = "F", msg = "卡未激活:" + cardId });
                 if (amount <= 0 || (type != "S" && type != "R")) return J(new { flag = "F", msg = "参数有误" });

@@ -75,5 +75,41 @@ namespace Plugin.Tests
             Assert.Null(HostSale.LastOrderId);
             Assert.Equal(5m, Balance("880000000002"));
         }
+    
+        [Fact]
+        public void MobilePay_TakesAValidCodeOncePerOrder()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "移动支付", "10", "999" }, new[] { "移动支付", "10", "134567890123456789" }, new[] { "移动支付", "5" },
+                new[] { "现金", "22.5" }, new[] { "确 认" } });
+            Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
+
+            Assert.Equal(new[] { "移动支付失败，付款码无效", "同一笔订单只能使用一次移动支付!" }, cashier.Messages);
+            Assert.Equal(new[] { "CASH 22.5", "MOBILEPAYMENTS 10" }, Pays(HostSale.LastOrderId));
+            Assert.Equal("1", Till.Rows("SELECT PLATFORM_TYPE FROM PAYMENT WHERE ORDER_ID=@id AND PAYMENT_METHOD_TYPE_ID='MOBILEPAYMENTS'", HostSale.LastOrderId).Rows[0][0]);
+        }
+
+        [Fact]
+        public void PrepaidCard_AsksThePasswordAndIsDebited_UnknownAndInactiveCardsAreRefused()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "星河预存卡", "9000000009" }, new[] { "星河预存卡", "9000000002" }, new[] { "星河预存卡", "9000000001", "000000" },
+                new[] { "星河预存卡", "9000000001", "123456" }, new[] { "确 认" } });
+            Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
+
+            Assert.Equal(new[] { "该卡不存在!", "该卡未激活不能使用!", "密码错误！" }, cashier.Messages);
+            Assert.Equal(new[] { "PRE_CARD 32.5" }, Pays(HostSale.LastOrderId));
+            JObject card = JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/card/queryCardStatus", "{\"cardId\":\"9000000001\"}"));
+            Assert.Equal(87.5m, (decimal)card["data"][0]["cashAmount"] + (decimal)card["data"][0]["rebateAmount"]);
+        }
+
+        [Fact]
+        public void MemberPayCode_IsWrittenOffOnConfirm_UnknownCodeIsRefused()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "会员支付" }, new[] { "会员付款码", "880000000009" }, new[] { "会员付款码", "880000000001" }, new[] { "确 认" } });
+            Till.Sell(Crm("13800000001"), cashier);
+
+            Assert.Equal(new[] { "支付码无效或已过期" }, cashier.Messages);
+            Assert.Equal(new[] { "CRM_PAYCODE 32.5" }, Pays(HostSale.LastOrderId));
+            Assert.Equal(167.5m, Balance("880000000001"));
+        }
     }
 }

@@ -117,7 +117,8 @@ namespace PosHost
 
         private void Tick(object sender, EventArgs e)
         {
-            if (Application.OpenForms.OfType<PayMethod>().Any()) return;
+            // a window the step opened (some modeless, as CyneNo for the pay code) is finished first
+            if (Application.OpenForms.Cast<Form>().Any(f => f is PayMethod || Dialogs.Contains(f.GetType()))) return;
             Pay pay = Application.OpenForms.OfType<Pay>().LastOrDefault();
             if (pay == null) { if (seen) Stop(); return; }
             seen = true;

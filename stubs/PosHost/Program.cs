@@ -124,9 +124,16 @@ namespace PosHost
             if (dll == null) throw new FileNotFoundException("StoreServer.dll is not built (dotnet build Payment.sln)");
             var process = System.Diagnostics.Process.Start(new System.Diagnostics.ProcessStartInfo("dotnet", "\"" + dll + "\" " + address)
                 { UseShellExecute = false, RedirectStandardOutput = true });
-            process.OutputDataReceived += (s, e) => { if (e.Data != null) System.Diagnostics.Trace.WriteLine("[StoreServer] " + e.Data); };
+            // ready when it says so (a connection while HttpListener starts can bring it down)
+            var listening = new System.Threading.ManualResetEvent(false);
+            process.OutputDataReceived += (s, e) =>
+            {
+                if (e.Data == null) return;
+                if (e.Data.StartsWith("StoreServer listening")) listening.Set();
+                System.Diagnostics.Trace.WriteLine("[StoreServer] " + e.Data);
+            };
             process.BeginOutputReadLine();
-            for (int i = 0; i < 200 && !Answers(host, port); i++) System.Threading.Thread.Sleep(50);
+            listening.WaitOne(10000);
             return process;
         }
 

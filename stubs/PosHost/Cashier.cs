@@ -17,7 +17,8 @@ namespace PosHost
     {
         private readonly Queue<Action<Pay>> steps = new Queue<Action<Pay>>();
         // two timers: a tick does not come again while its own handler waits in a modal window
-        private readonly Timer timer = new Timer { Interval = 150 }, keypadTimer = new Timer { Interval = 100 }, dialogTimer = new Timer { Interval = 120 };
+        private readonly Timer timer = new Timer { Interval = 150 }, keypadTimer = new Timer { Interval = 100 }, dialogTimer = new Timer { Interval = 120 },
+            noticeTimer = new Timer { Interval = 100 };
         private readonly Queue<string> codes = new Queue<string>();
         private string amount;
         private bool busy;
@@ -38,6 +39,7 @@ namespace PosHost
             timer.Tick += Tick;
             keypadTimer.Tick += KeypadTick;
             dialogTimer.Tick += DialogTick;
+            noticeTimer.Tick += NoticeTick;
         }
 
         /// <summary>Adds a step that works on the Pay window.</summary>
@@ -52,6 +54,7 @@ namespace PosHost
             timer.Stop();
             keypadTimer.Stop();
             dialogTimer.Stop();
+            noticeTimer.Stop();
         }
 
         public void Start()
@@ -65,6 +68,7 @@ namespace PosHost
             timer.Start();
             keypadTimer.Start();
             dialogTimer.Start();
+            noticeTimer.Start();
         }
 
         private static IEnumerable<Control> All(Control parent)
@@ -82,7 +86,7 @@ namespace PosHost
             PayMethod keypad = Application.OpenForms.OfType<PayMethod>().LastOrDefault();
             if (keypad == null) return;
             // the card panel (prepaid card, pay code) takes the card number instead of an amount
-            if (amount != null) (keypad.panel2.Visible ? keypad.textEdit_cardId : keypad.textBox_payAmount).Text = amount;
+            if (!string.IsNullOrEmpty(amount)) (keypad.panel2.Visible ? keypad.textEdit_cardId : keypad.textBox_payAmount).Text = amount;
             amount = null;
             keypad.simpleButtonOK_Click(null, null);
             if (!keypad.IsDisposed && keypad.Visible) keypad.Close();
@@ -93,15 +97,20 @@ namespace PosHost
             typeof(MiyaCoupon), typeof(PayTakeOut), typeof(CyneNo), typeof(GuestCard) };
         private Form lastDialog;
 
-        /// <summary>Reads a notice and closes it; types the next value into a code window and presses its OK.</summary>
-        private void DialogTick(object sender, EventArgs e)
+        /// <summary>Reads the notices and closes them.</summary>
+        private void NoticeTick(object sender, EventArgs e)
         {
-            foreach (CountdownForm notice in Application.OpenForms.OfType<CountdownForm>().ToList())
+            foreach (CountdownForm notice in Application.OpenForms.OfType<CountdownForm>().Where(f => !f.InvokeRequired).ToList())
             {
                 Notices.Add(notice.message.Text);
                 Console.WriteLine("[notice] " + notice.message.Text);
                 notice.Close();
             }
+        }
+
+        /// <summary>Types the next value into a code window and presses its OK.</summary>
+        private void DialogTick(object sender, EventArgs e)
+        {
             Form dialog = Application.OpenForms.Cast<Form>().LastOrDefault(f => Dialogs.Contains(f.GetType()) && f.Visible);
             if (dialog == null) return;
             if (codes.Count == 0 && dialog == lastDialog) { Console.WriteLine("[cashier] closed " + dialog.Text); dialog.Close(); return; }

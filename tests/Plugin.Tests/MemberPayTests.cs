@@ -111,5 +111,32 @@ namespace Plugin.Tests
             Assert.Equal(new[] { "CRM_PAYCODE 32.5" }, Pays(HostSale.LastOrderId));
             Assert.Equal(167.5m, Balance("880000000001"));
         }
+    
+        [Fact]
+        public void CouponPlatforms_VerifyAndLockTheCode_UsedCodesAreRefused()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "▼" }, new[] { "团购支付" }, new[] { "抖音券", "", "DY00000000000002" }, new[] { "抖音券", "", "DY00000000000001" },
+                new[] { "美团券", "", "100000000002" }, new[] { "美团券", "", "100000000001" }, new[] { "10元代金券", "", "2" }, new[] { "▲" }, new[] { "常用支付" },
+                new[] { "现金", "50" }, new[] { "确 认" } });
+            Till.Sell("{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 5, \"unitPrice\": 12.00 }, "
+                + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 4, \"unitPrice\": 8.50 } ] }", cashier);
+
+            Assert.Equal(2, cashier.Notices.Count(n => n == "券码已使用"));
+            // the coupons' values, the voucher 10 x 2
+            Assert.Equal(new[] { "CASH 50", "DJQ_PAY 20", "DYLK_PAY 30", "MEITUAN_PAY 25" }, Pays(HostSale.LastOrderId));
+            Assert.Equal("券码已使用", (string)JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/mark/api/coupon/douyin/consume",
+                "{\"shortUrl\":\"DY00000000000001\"}"))["msg"]);
+        }
+
+        [Fact]
+        public void CrossIndustryCoupon_IsVerifiedAndUsed_OnlyOneCouponAnOrder()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "券类支付" }, new[] { "券码核销", "", "YY0000000000000000002" }, new[] { "券码核销", "", "YY0000000000000000001" },
+                new[] { "券码核销", "", "100000000001" }, new[] { "常用支付" }, new[] { "现金", "50" }, new[] { "确 认" } });
+            Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
+
+            Assert.Equal(new[] { "该券已在S002于2024-01-01 10:00:00，已核销", "单笔订单仅能使用一张优惠券！" }, cashier.Messages);
+            Assert.Equal(new[] { "CASH 50", "CRMQUAN_PAY_YY 15" }, Pays(HostSale.LastOrderId));
+        }
     }
 }

@@ -51,14 +51,11 @@ namespace payment
             decimal still = Convert.ToDecimal(owner.label_stillPay.Text);
             PayItem item = new PayItem
             {
-                payItemIndex = owner.payList.Count + 1,
                 paymentId = SetUpUUID.getPaymentUUID(),
                 payMethod = payMethod,
                 payMethodTypeId = payMethodTypeId,
-                shouldAmount = Convert.ToDecimal(owner.label4.Text),
                 maxAmount = Convert.ToDecimal(amountStr),
-                statusId = "PMNT_NOT_PAID",
-                createdStamp = Convert.ToDateTime(DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"))
+                statusId = "PMNT_NOT_PAID"
             };
             if (payMethodTypeId == "MOBILEPAYMENTS")
             {
@@ -95,13 +92,23 @@ namespace payment
                 NewMessageDialog.showDialog("提示信息", "暂不支持该支付方式!");
                 return;
             }
+            AddLine(owner, item);
+            DialogResult = DialogResult.OK;
+        }
+
+        /// <summary>把一行支付加入 Pay 的支付列表：已付增加其金额，重算仍需支付与找零。</summary>
+        internal static void AddLine(Pay owner, PayItem item)
+        {
+            item.payItemIndex = owner.payList.Count + 1;
+            item.shouldAmount = Convert.ToDecimal(owner.label4.Text);
+            item.createdStamp = Convert.ToDateTime(DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"));
+            item.paymentId = item.paymentId ?? SetUpUUID.getPaymentUUID();
             owner.label_paid.Text = (Convert.ToDecimal(owner.label_paid.Text) + item.maxAmount).ToString("F2");
             owner.pay(Convert.ToDouble(owner.label_paid.Text), Convert.ToDouble(owner.label4.Text));
             owner.payList.Add(item);
             owner.payItemListMethod.Add(item.payMethodTypeId);
             owner.gridControl1.DataSource = owner.payList;
             owner.gridControl1.RefreshDataSource();
-            DialogResult = DialogResult.OK;
         }
 
         private void InitializeComponent()

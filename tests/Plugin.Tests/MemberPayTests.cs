@@ -138,5 +138,16 @@ namespace Plugin.Tests
             Assert.Equal(new[] { "该券已在S002于2024-01-01 10:00:00，已核销", "单笔订单仅能使用一张优惠券！" }, cashier.Messages);
             Assert.Equal(new[] { "CASH 50", "CRMQUAN_PAY_YY 15" }, Pays(HostSale.LastOrderId));
         }
+    
+        [Fact]
+        public void Takeaway_PaysTheWholeOrderOnceWithItsOrderNumber()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "外卖支付" }, new[] { "美团外卖", "", "" }, new[] { "美团外卖", "", "MT20261215001" }, new[] { "美团外卖" }, new[] { "确 认" } });
+            Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
+
+            Assert.Equal(new[] { "请输入外卖单号!", "外卖支付只能使用一次!" }, cashier.Messages);
+            Assert.Equal(new[] { "MEITUAN_PLATFORM 32.5" }, Pays(HostSale.LastOrderId));
+            Assert.Equal("MT20261215001", Till.Rows("SELECT EXTERNAL_ID FROM ORDER_HEADER WHERE ORDER_ID=@id", HostSale.LastOrderId).Rows[0][0]);
+        }
     }
 }

@@ -36,6 +36,8 @@ namespace PosHost
         public Cashier(IEnumerable<string[]> steps)
         {
             foreach (string[] step in steps) Then(pay => Press(pay, step));
+            // ["*", value...]: the values for the windows that open with the Pay window (member coupons, points)
+            foreach (string[] step in steps.Where(s => s[0] == "*")) foreach (string code in step.Skip(1)) codes.Enqueue(code);
             timer.Tick += Tick;
             keypadTimer.Tick += KeypadTick;
             dialogTimer.Tick += DialogTick;
@@ -92,9 +94,9 @@ namespace PosHost
             if (!keypad.IsDisposed && keypad.Visible) keypad.Close();
         }
 
-        private static readonly string[] CodeBoxes = { "textBox_payCode", "textBox_MemberPayCode", "textEdit_couponCode", "textEdit_couponNum", "textEditTake" };
+        private static readonly string[] CodeBoxes = { "textBox_payCode", "textBox_MemberPayCode", "textEdit_couponCode", "textEdit_couponNum", "textEditTake", "textEdit1_payAmount" };
         private static readonly Type[] Dialogs = { typeof(payment.Payment), typeof(CheckCouponCode), typeof(JHCheckCouponCode), typeof(CouponNumber),
-            typeof(MiyaCoupon), typeof(PayTakeOut), typeof(CyneNo), typeof(GuestCard) };
+            typeof(MiyaCoupon), typeof(PayTakeOut), typeof(CyneNo), typeof(GuestCard), typeof(CRMCouponWin), typeof(PartyIntegral) };
         private Form lastDialog;
 
         /// <summary>Reads the notices and closes them.</summary>
@@ -115,6 +117,9 @@ namespace PosHost
             if (dialog == null) return;
             if (codes.Count == 0 && dialog == lastDialog) { Console.WriteLine("[cashier] closed " + dialog.Text); dialog.Close(); return; }
             lastDialog = dialog;
+            // a value that is a button's caption (not a keypad's digits) presses it (after this tick, so a window it opens gets its values too)
+            Control named = codes.Count > 0 && !codes.Peek().All(char.IsDigit) ? All(dialog).FirstOrDefault(c => c is Button && c.Text == codes.Peek()) : null;
+            if (named != null) { codes.Dequeue(); dialog.BeginInvoke((Action)(() => Click(named))); return; }
             Control box = CodeBoxes.Select(n => dialog.GetType().GetField(n)?.GetValue(dialog) as Control).FirstOrDefault(c => c != null && c.Visible)
                 ?? All(dialog).OfType<TextBox>().FirstOrDefault();
             if (box != null && codes.Count > 0) box.Text = codes.Dequeue();
@@ -145,6 +150,7 @@ namespace PosHost
 
         public void Press(Pay pay, string[] step)
         {
+            if (step[0] == "*") return;
             Control button = All(pay).FirstOrDefault(c => c.Text == step[0] && c is Button);
             if (button == null) { Console.WriteLine("[cashier] no button " + step[0]); return; }
             Console.WriteLine("[cashier] " + string.Join(" ", step));

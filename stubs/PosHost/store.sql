@@ -381,9 +381,9 @@ CREATE TABLE SWEEPSTAKES_CITY (SWEEPSTAKES_ID TEXT, CITY TEXT);
 
 -- one store
 INSERT INTO PRODUCT_STORE VALUES ('S001', '示例门店', 'N', '', 'CNY');
--- the store takes Qimai points (Pay.getNetwork), 100 points pay 10.00
+-- the store takes Qimai points (Pay.getNetwork), 1000 points pay 10.00 (100 points a yuan, as reducePoints is sent)
 INSERT INTO SYSTEM_PARAM VALUES ('S001', 'CRMJIFEN_PAY', 'Y', 'Y');
-INSERT INTO ZY_POS_INTEGRAL VALUES ('10', '100积分抵10元', '100', '01');
+INSERT INTO ZY_POS_INTEGRAL VALUES ('10', '1000积分抵10元', '1000', '01');
 INSERT INTO POSTING_DATE VALUES ('S001', date('now','localtime'), date('now'), date('now'), date('now'), date('now'), '0');
 INSERT INTO FACILITY VALUES ('S001_WH', 'S001', 'WAREHOUSE');
 INSERT INTO FACILITY VALUES ('S001_DF', 'S001', 'DEFECTIVE');

@@ -149,5 +149,53 @@ namespace Plugin.Tests
             Assert.Equal(new[] { "MEITUAN_PLATFORM 32.5" }, Pays(HostSale.LastOrderId));
             Assert.Equal("MT20261215001", Till.Rows("SELECT EXTERNAL_ID FROM ORDER_HEADER WHERE ORDER_ID=@id", HostSale.LastOrderId).Rows[0][0]);
         }
+    
+        private static string Crm(string member, string more) => "{ \"mode\": \"paymentcrm\", \"partyId\": \"" + member + "\", " + more + ", " + Lines + " }";
+
+        private string[] FreeCoupons() => JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/coupontoziyan/usableCouponList", "{\"phone\":\"13800000001\"}"))["result"]
+                .Select(c => (string)c["couponCode"]).ToArray();
+
+        [Fact]
+        public void MemberCoupons_AreOfferedOnLoad_TheChosenOneIsConsumedOnConfirm()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "*", "确定" }, new[] { "现金", "30" }, new[] { "确 认" } });
+            Till.Sell(Crm("13800000001", "\"isShare\": \"yes\""), cashier);
+
+            Assert.Equal(new[] { "CASH 30", "CRMQUAN_PAY 10" }, Pays(HostSale.LastOrderId));
+            Assert.Equal(new[] { "QC1002" }, FreeCoupons());
+        }
+
+        [Fact]
+        public void MemberCouponCode_GoesThroughTheScanDialog_AUsedCodeIsRefused()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "*", "取消" }, new[] { "会员电子券", "", "QC1003" }, new[] { "会员电子券", "", "QC1002" }, new[] { "现金", "30" }, new[] { "确 认" } });
+            Till.Sell(Crm("13800000001", "\"isShare\": \"yes\""), cashier);
+
+            Assert.Equal(new[] { "券码无效或已使用!" }, cashier.Messages);
+            Assert.Equal(new[] { "CASH 30", "CRMQUAN_PAY 5" }, Pays(HostSale.LastOrderId));
+            Assert.Equal(new[] { "QC1001" }, FreeCoupons());
+        }
+
+        [Fact]
+        public void Points_PayTheirAmountAndAreSubtractedOnConfirm()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "*", "积分", "10" }, new[] { "现金", "30" }, new[] { "确 认" } });
+            Till.Sell(Crm("13800000001", "\"partyIntegral\": \"5000\""), cashier);
+
+            Assert.Equal(new[] { "CASH 30", "CRMJIFEN_PAY 10" }, Pays(HostSale.LastOrderId));
+            // 10.00 took 1000 of the 5000 points
+            Assert.Equal("会员积分不足", (string)Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=4001")["message"]);
+            Assert.Equal("0", (string)Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=4000")["status"]);
+        }
+
+        [Fact]
+        public void Points_TooFewAreRefusedOnConfirm()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "*", "积分", "10" }, new[] { "现金", "30" }, new[] { "确 认" } });
+            Till.Sell(Crm("13800000002", "\"partyIntegral\": \"5000\""), cashier);
+
+            Assert.Contains("会员积分不足", cashier.Messages);
+            Assert.Null(HostSale.LastOrderId);
+        }
     }
 }

@@ -3,7 +3,12 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.Linq;
 using System.Windows.Forms;
+using Newtonsoft.Json;
+using Newtonsoft.Json.Linq;
+using PosCommons.CommonMethod;
 using PosCommons.Model.ProductModel;
+using PosCommons.Model.UserModel;
+using PosCommons.NetWork;
 using PosCommons.UI;
 using PosCommons.UUID;
 
@@ -13,7 +18,8 @@ namespace payment
     /// 扫码支付窗口：收银员扫描顾客的付款码（textBox_payCode）或会员码（textBox_MemberPayCode）。
     /// Pay 与 PayMethod 打开它，设置支付方式、金额与商品后以模态显示。
     /// 确认后：移动支付经 PaymentDll 收款并记为已付；会员储值付记下会员码，确认订单时扣余额；
-    /// 会员电子券（CRMQUAN_PAY）须是会员可用券（Pay.couponList），按券面额（不超过仍需支付）记入，确认订单时核销。
+    /// 会员电子券（CRMQUAN_PAY）须是会员可用券（Pay.couponList），按券面额（不超过仍需支付）记入，确认订单时核销；
+    /// 异业券（CRMQUAN_PAY_YY）验券后随即核销。
     /// </summary>
     public class Payment : PosCommons.Moudule.BaseForm
     {
@@ -86,6 +92,29 @@ namespace payment
                 item.extPaymentId = coupon.couponCode;
                 item.remarks = "COUPON_CODE";
                 item.maxAmount = Math.Min(coupon.couponInterests, still);
+            }
+            else if (payMethodTypeId == "CRMQUAN_PAY_YY")
+            {
+                // 异业券：验券得面额，随即核销
+                string url = SystemCommon.getStringSystemParam("ZTCRMPAY_URL");
+                JObject check = JObject.Parse(RestClient.postForCrm(url + "coupontoziyan/verifyCoupon", "{\"couponCode\":" + JsonConvert.ToString(PayCode) + "}"));
+                JToken found = check["result"];
+                if ((string)check["code"] != "200" || found == null || found.Type == JTokenType.Null || found["couponInterests"] == null)
+                {
+                    NewMessageDialog.showDialog("提示信息", "异业券不可用，" + (found != null && found["status"] != null ? (string)found["status"] : (string)check["msg"]));
+                    return;
+                }
+                item.maxAmount = Math.Min(Convert.ToDecimal((string)found["couponInterests"]), still);
+                JObject used = JObject.Parse(RestClient.postForCrm(url + "coupontoziyan/useCoupon", "{\"cardCode\":" + JsonConvert.ToString(PayCode)
+                    + ",\"fee\":\"" + item.maxAmount + "\",\"orderNum\":\"" + owner.orderId + "\",\"type\":\"2\",\"storeId\":\"" + UserLoginModel.PRODUCT_STORE_ID + "\"}"));
+                if ((string)used["status"] != "0")
+                {
+                    NewMessageDialog.showDialog("提示信息", "异业券核销失败，" + (string)used["msg"]);
+                    return;
+                }
+                item.extPaymentId = PayCode;
+                item.statusId = "PMNT_RECEIVED";
+                item.isSuccess = true;
             }
             else
             {

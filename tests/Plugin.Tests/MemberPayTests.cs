@@ -197,5 +197,41 @@ namespace Plugin.Tests
             Assert.Contains("会员积分不足", cashier.Messages);
             Assert.Null(HostSale.LastOrderId);
         }
+    
+        [Fact]
+        public void MemberCrossIndustryCoupon_IsVerifiedAndUsedThroughTheScanDialog()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "会员支付" }, new[] { "异业券", "", "YY0000000000000000002" }, new[] { "异业券", "", "YY0000000000000000001" },
+                new[] { "常用支付" }, new[] { "现金", "20" }, new[] { "确 认" } });
+            Till.Sell(Crm("13800000001"), cashier);
+
+            Assert.Equal(new[] { "异业券不可用，已核销" }, cashier.Messages);
+            Assert.Equal(new[] { "CASH 20", "CRMQUAN_PAY_YY 15" }, Pays(HostSale.LastOrderId));
+            Assert.Equal("券码已使用", (string)JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/coupontoziyan/useCoupon",
+                "{\"cardCode\":\"YY0000000000000000001\",\"fee\":\"1\"}"))["msg"]);
+        }
+
+        [Fact]
+        public void AlipayVoucher_IsPreparedAndUsed_AnUnknownCodeIsRefused()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "▼" }, new[] { "团购支付" }, new[] { "支付宝券", "", "AL000000000000000000000000000000009" },
+                new[] { "支付宝券", "", "AL000000000000000000000000000000001" }, new[] { "▲" }, new[] { "常用支付" }, new[] { "现金", "30" }, new[] { "确 认" } });
+            Till.Sell("{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 5, \"unitPrice\": 12.00 } ] }", cashier);
+
+            Assert.Contains("券码不存在或已使用", cashier.Notices);
+            Assert.Equal(new[] { "ALIPAY_PAY 40", "CASH 30" }, Pays(HostSale.LastOrderId));
+        }
+
+        [Fact]
+        public void QimaiCalls_SignedWithAnotherKey_AreRefused()
+        {
+            new DataBase().update("UPDATE SYSTEM_PARAM SET PARAM_VALUE = 'other-key', REGEXP_STR = 'other-key' WHERE PARAM_NAME = 'QM_OPEN_KEY'");
+            Cashier cashier = new Cashier(new[] { new[] { "会员支付" }, new[] { "会员储值付", "20", "880000000001" }, new[] { "常用支付" }, new[] { "现金", "12.5" }, new[] { "确 认" } });
+            Till.Sell(Crm("13800000001"), cashier);
+
+            Assert.Contains("签名校验失败", cashier.Messages);
+            Assert.Null(HostSale.LastOrderId);
+            Assert.Equal(200m, Balance("880000000001"));
+        }
     }
 }

@@ -8,7 +8,7 @@ namespace payment
     partial class ReturnsPay
     {
         /// <summary>
-        /// 退款窗口布局：左侧为金额与已退明细（gridControl1），右侧为原单支付方式（gridControl2，按钮列退款）与操作按钮。
+        /// 退款窗口布局：左侧为金额与退款明细（gridControl1，按钮列撤销、修改），右侧为原单可退支付方式（gridControl2，按钮列退款）与操作按钮。
         /// </summary>
         private void InitializeComponent()
         {
@@ -65,9 +65,9 @@ namespace payment
             this.tableLayoutPanel1.RowCount = 5;
             AddRow(this.tableLayoutPanel1, 0, this.label2, "应退金额", this.label4, amount);
             AddRow(this.tableLayoutPanel1, 1, this.label7, "已退金额", this.label_paid, amount);
-            AddRow(this.tableLayoutPanel1, 2, this.label8, "还需退款", this.label_stillPay, amount);
+            AddRow(this.tableLayoutPanel1, 2, this.label5, "还需退款", this.label_stillPay, amount);
             AddRow(this.tableLayoutPanel1, 3, this.label10, "找    零", this.label1_change, amount);
-            AddRow(this.tableLayoutPanel1, 4, this.label11, "退回积分", this.label6, amount);
+            AddRow(this.tableLayoutPanel1, 4, this.label11, "原单应付", this.label6, amount);
             this.label4.Paint += new PaintEventHandler(this.label4_Paint);
             this.label_paid.Paint += new PaintEventHandler(this.label_paid_Paint);
             this.label_stillPay.Paint += new PaintEventHandler(this.label_stillPay_Paint);
@@ -78,31 +78,32 @@ namespace payment
             SetColumn(this.gridColumn2, "退款方式", "payMethod", 1);
             SetColumn(this.gridColumn3, "金额", "maxAmount", 2);
             this.gridColumn3.SummaryItem.SummaryType = DevExpress.Data.SummaryItemType.Sum;
-            SetColumn(this.gridColumn4, "备注", "payNote", 3);
-            this.gridColumn4.ColumnEdit = this.repositoryItemMemoEdit1;
+            SetColumn(this.gridColumn4, "操作", "", 3);
+            this.repositoryItemButtonEdit1.Buttons.AddRange(new DevExpress.XtraEditors.Controls.EditorButton[] { new DevExpress.XtraEditors.Controls.EditorButton("撤销"), new DevExpress.XtraEditors.Controls.EditorButton("修改") });
+            this.repositoryItemButtonEdit1.ButtonClick += new DevExpress.XtraEditors.Controls.ButtonPressedEventHandler(this.repositoryItemButtonEdit1_ButtonClick);
+            this.gridColumn4.ColumnEdit = this.repositoryItemButtonEdit1;
             this.gridView1.Columns.AddRange(new GridColumn[] { this.gridColumn1, this.gridColumn2, this.gridColumn3, this.gridColumn4 });
             this.gridControl1.MainView = this.gridView1;
             this.gridControl1.Dock = DockStyle.Fill;
             this.panel1.Controls.AddRange(new Control[] { this.gridControl1, this.tableLayoutPanel1, this.label1 });
 
-            // 右侧：原单支付方式，按钮列“退款”“修改”
+            // 右侧：原单可退支付方式（gridView2，按钮列“退款”）
             this.channelTabPanel.Dock = DockStyle.Fill;
-            SetColumn(this.gridColumn5, "支付方式", "description", 0);
-            SetColumn(this.gridColumn6, "可退金额", "maxAmount", 1);
-            SetColumn(this.gridColumn7, "退款", "paymentMethodTypeId", 2);
-            SetColumn(this.gridColumn8, "修改", "returnAmount", 3);
-            this.repositoryItemButtonEdit1.Buttons.AddRange(new DevExpress.XtraEditors.Controls.EditorButton[] { new DevExpress.XtraEditors.Controls.EditorButton("退款") });
-            this.repositoryItemButtonEdit2.Buttons.AddRange(new DevExpress.XtraEditors.Controls.EditorButton[] { new DevExpress.XtraEditors.Controls.EditorButton("修改") });
-            this.repositoryItemButtonEdit1.ButtonClick += new DevExpress.XtraEditors.Controls.ButtonPressedEventHandler(this.repositoryItemButtonEdit1_ButtonClick);
+            SetColumn(this.gridColumn5, "序号", "payTypeIndex", 0);
+            SetColumn(this.gridColumn6, "支付方式", "descriptionExt", 1);
+            this.gridColumn6.ColumnEdit = this.repositoryItemMemoEdit1;
+            SetColumn(this.gridColumn7, "可退金额", "returnAmount", 2);
+            SetColumn(this.gridColumn8, "退款", "", 3);
+            this.repositoryItemButtonEdit2.Buttons.AddRange(new DevExpress.XtraEditors.Controls.EditorButton[] { new DevExpress.XtraEditors.Controls.EditorButton("退款") });
             this.repositoryItemButtonEdit2.ButtonClick += new DevExpress.XtraEditors.Controls.ButtonPressedEventHandler(this.repositoryItemButtonEdit2_ButtonClick);
-            this.gridColumn7.ColumnEdit = this.repositoryItemButtonEdit1;
             this.gridColumn8.ColumnEdit = this.repositoryItemButtonEdit2;
             this.gridView2.Columns.AddRange(new GridColumn[] { this.gridColumn5, this.gridColumn6, this.gridColumn7, this.gridColumn8 });
             this.gridControl2.MainView = this.gridView2;
             this.gridControl2.Dock = DockStyle.Fill;
             this.label9.Dock = DockStyle.Top;
             this.label3.Dock = DockStyle.Top;
-            this.label5.Dock = DockStyle.Top;
+            this.label8.Dock = DockStyle.Top;
+            this.label8.Height = 30;
             Panel actions = new Panel();
             actions.Dock = DockStyle.Bottom;
             actions.Height = 64;
@@ -112,7 +113,7 @@ namespace payment
             SetButton(this.simpleButton_return, "返 回", this.simpleButton_return_Click);
             SetButton(this.simpleButton_confirm, "确 认", this.simpleButton_confirm_Click);
             actions.Controls.AddRange(new Control[] { this.simpleButton_confirm, this.simpleButton_return, this.takeUpBtn, this.simpleButton_DOWN, this.simpleButton_UP });
-            this.channelTabPanel.Controls.AddRange(new Control[] { this.gridControl2, this.label5, this.label3, this.label9, actions });
+            this.channelTabPanel.Controls.AddRange(new Control[] { this.gridControl2, this.label8, this.label3, this.label9, actions });
 
             this.ClientSize = new Size(1024, 640);
             this.Controls.Add(this.channelTabPanel);
@@ -140,6 +141,7 @@ namespace payment
         {
             column.Caption = caption;
             column.FieldName = fieldName;
+            column.Visible = true;
             column.VisibleIndex = index;
         }
 

@@ -231,7 +231,12 @@ namespace PosCommons.Database.BLL
             List<RefundOrderModel> refunds, ReceiveHeaderModel receiveHeader, List<ReceiveItemModel> receiveItems, List<InventoryTransferModel> inventory,
             List<MiyaPaymentModel> miyaPayments, List<ReturnItem> returnItems, List<PayItem> payList, string serialNum)
         {
-            return Save(("RETURN_HEADER", header), ("RETURN_ITEM", items), ("RETURN_DISCOUNT", discounts), ("REFUND_ORDER", refunds),
+            // the original order keeps count of what went back: its lines' quantities and its payments' amounts
+            var updates = (returnItems ?? new List<ReturnItem>()).Select(i => ("UPDATE ORDER_ITEM SET RETURN_QUANTITY=IFNULL(RETURN_QUANTITY,0)+@n WHERE ORDER_ID=@id AND ORDER_ITEM_SEQ_ID=@key",
+                    new[] { new SqlParameter("@n", Convert.ToDecimal(i.saleNum)), new SqlParameter("@id", serialNum), new SqlParameter("@key", i.orderLineNo) }))
+                .Concat((payList ?? new List<PayItem>()).Select(p => ("UPDATE PAYMENT SET RETURN_AMOUNT=IFNULL(RETURN_AMOUNT,0)+@n WHERE ORDER_ID=@id AND PAYMENT_METHOD_TYPE_ID=@key",
+                    new[] { new SqlParameter("@n", p.maxAmount), new SqlParameter("@id", serialNum), new SqlParameter("@key", p.payMethodTypeId) })));
+            return Save(updates, ("RETURN_ORDER_HEAD", header), ("RETURN_ITEM", items), ("RETURN_DISCOUNT", discounts), ("REFUND_ORDER", refunds),
                 ("RECEIVE_HEADER", receiveHeader), ("RECEIVE_ITEM", receiveItems), ("INVENTORY_TRANSFER", inventory), ("MIYA_PAYMENT", miyaPayments));
         }
 
@@ -268,6 +273,12 @@ namespace PosCommons.Database.BLL
         /// <summary>Inserts each model (or each model of a list) as a row of its table, its properties as the columns.</summary>
         private static ReturnBaseModel Save(params (string table, object rows)[] tables)
         {
+            return Save(new (string, SqlParameter[])[0], tables);
+        }
+
+        /// <summary>The inserts, then the updates (SQL and its parameters), all in one transaction.</summary>
+        private static ReturnBaseModel Save(IEnumerable<(string sql, SqlParameter[] parameters)> updates, params (string table, object rows)[] tables)
+        {
             DataBase db = new DataBase();
             try
             {
@@ -286,6 +297,8 @@ namespace PosCommons.Database.BLL
                                 connection, transaction);
                         }
                     }
+                    foreach (var (sql, parameters) in updates)
+                        db.updateData(sql, parameters, connection, transaction);
                     transaction.Commit();
                 }
                 return new ReturnBaseModel { flag = "S" };

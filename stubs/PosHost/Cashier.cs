@@ -1,5 +1,5 @@
-// Stand-in for the cashier's touches under Xvfb: presses the Pay window's buttons by caption in the
-// order given, types the amount into the PayMethod keypad window that a payment-method button opens
+// Stand-in for the cashier's touches under Xvfb: presses the Pay (or ReturnsPay) window's buttons by caption in the
+// order given (a grid's row button: its caption, then the row's method or index), types the amount into the PayMethod keypad window that a payment-method button opens
 // and presses its OK; the host's dialogs are answered at once (Answer) and their messages kept.
 // The windows a step opens after that (scan, coupon code, card password, split) get the step's
 // further values typed in, one each, and their OK pressed; one left open with no value is closed.
@@ -15,7 +15,7 @@ namespace PosHost
 {
     public class Cashier
     {
-        private readonly Queue<Action<Pay>> steps = new Queue<Action<Pay>>();
+        private readonly Queue<Action<Form>> steps = new Queue<Action<Form>>();
         // two timers: a tick does not come again while its own handler waits in a modal window
         private readonly Timer timer = new Timer { Interval = 150 }, keypadTimer = new Timer { Interval = 100 }, dialogTimer = new Timer { Interval = 120 },
             noticeTimer = new Timer { Interval = 100 };
@@ -35,7 +35,7 @@ namespace PosHost
         /// (for 清除单行: the row to select first).</summary>
         public Cashier(IEnumerable<string[]> steps)
         {
-            foreach (string[] step in steps) Then(pay => Press(pay, step));
+            foreach (string[] step in steps) this.steps.Enqueue(window => Press(window, step));
             // ["*", value...]: the values for the windows that open with the Pay window (member coupons, points)
             foreach (string[] step in steps.Where(s => s[0] == "*")) foreach (string code in step.Skip(1)) codes.Enqueue(code);
             timer.Tick += Tick;
@@ -47,7 +47,14 @@ namespace PosHost
         /// <summary>Adds a step that works on the Pay window.</summary>
         public Cashier Then(Action<Pay> step)
         {
-            steps.Enqueue(step);
+            steps.Enqueue(f => step((Pay)f));
+            return this;
+        }
+
+        /// <summary>Adds a step that works on the ReturnsPay window.</summary>
+        public Cashier OnReturns(Action<ReturnsPay> step)
+        {
+            steps.Enqueue(f => step((ReturnsPay)f));
             return this;
         }
 
@@ -133,7 +140,7 @@ namespace PosHost
         {
             // a window the step opened (some modeless, as CyneNo for the pay code) is finished first
             if (Application.OpenForms.Cast<Form>().Any(f => f is PayMethod || Dialogs.Contains(f.GetType()))) return;
-            Pay pay = Application.OpenForms.OfType<Pay>().LastOrDefault();
+            Form pay = (Form)Application.OpenForms.OfType<Pay>().LastOrDefault() ?? Application.OpenForms.OfType<ReturnsPay>().LastOrDefault();
             if (pay == null) { if (seen) Stop(); return; }
             seen = true;
             if (busy) return;
@@ -148,17 +155,26 @@ namespace PosHost
             finally { busy = false; }
         }
 
-        public void Press(Pay pay, string[] step)
+        public void Press(Form pay, string[] step)
         {
             if (step[0] == "*") return;
             Control button = All(pay).FirstOrDefault(c => c.Text == step[0] && c is Button);
-            if (button == null) { Console.WriteLine("[cashier] no button " + step[0]); return; }
+            var cell = All(pay).OfType<DevExpress.XtraGrid.GridControl>().SelectMany(g => g.Columns.Cast<DataGridViewColumn>().Select(c => (g, c.Tag)))
+                .FirstOrDefault(t => t.Tag is Tuple<DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit, DevExpress.XtraEditors.Controls.EditorButton> b && b.Item2.Caption == step[0]);
+            if (button == null && cell.g == null) { Console.WriteLine("[cashier] no button " + step[0]); return; }
             Console.WriteLine("[cashier] " + string.Join(" ", step));
-            if (step[0] == "清除单行") pay.gridView1.FocusedRowHandle = int.Parse(step[1]);
-            else amount = step.Length > 1 ? step[1] : null;
+            if (step[0] == "清除单行") ((Pay)pay).gridView1.FocusedRowHandle = int.Parse(step[1]);
+            else amount = step.Length > (button == null ? 2 : 1) ? step[button == null ? 2 : 1] : null;
             codes.Clear();
-            foreach (string code in step.Skip(2)) codes.Enqueue(code);
-            Click(button);
+            foreach (string code in step.Skip(button == null ? 3 : 2)) codes.Enqueue(code);
+            if (button != null) { Click(button); return; }
+            // a row button of a grid: the row whose method (or index) is the step's second value
+            var view = cell.g.MainView;
+            int row = Enumerable.Range(0, view.RowCount).FirstOrDefault(r => new[] { "paymentMethodTypeId", "payMethodTypeId" }
+                .Any(f => Convert.ToString(view.GetRowCellValue(r, f)) == step[1]) || r.ToString() == step[1]);
+            view.FocusedRowHandle = row;
+            var pressed = (Tuple<DevExpress.XtraEditors.Repository.RepositoryItemButtonEdit, DevExpress.XtraEditors.Controls.EditorButton>)cell.Tag;
+            pressed.Item1.PerformClick(cell.g, pressed.Item2);
         }
     }
 }

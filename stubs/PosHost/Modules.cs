@@ -64,9 +64,17 @@ namespace Return
             return ret as OutResReturn ?? new OutResReturn { home = ret };
         }
 
-        public void payToReturn(object ret) { Console.WriteLine("[Return] back to the return screen"); }
+        public void payToReturn(object ret)
+        {
+            if ((ret as OutResReturn)?.home is PosHost.HostReturn r) r.back = true;
+            Console.WriteLine("[Return] back to the return screen");
+        }
 
-        public void paymentToReturn(object home) { Console.WriteLine("[Return] return saved"); }
+        public void paymentToReturn(object home)
+        {
+            if (home is PosHost.HostReturn r) r.saved = true;
+            Console.WriteLine("[Return] return saved");
+        }
     }
 }
 

@@ -2,6 +2,8 @@
 // mode, member, lines and, optionally, the cashier's touches), calls Payment.Run as the host does and
 // prints what the store database holds for the order.
 //   xvfb-run -a mono PosHost.exe sale.json
+// A return of a saved order (mode "returns" or "return" in the file, the order id after it):
+//   xvfb-run -a mono PosHost.exe returns.json <order>
 using System;
 using System.Collections.Generic;
 using System.Data;
@@ -79,6 +81,53 @@ namespace PosHost
         }
     }
 
+    /// <summary>The host's return screen for an order that a sale saved: every line of it goes back, and the refund
+    /// window opens through Payment.Run (mode "returns": ReturnsPay; "return": Pay in refund mode).</summary>
+    public class HostReturn
+    {
+        public string orderId, partyId;
+        /// <summary>Set by Return.dll: the return was saved (paymentToReturn) or the cashier went back (payToReturn).</summary>
+        public bool saved, back;
+
+        public HostReturn(string orderId)
+        {
+            this.orderId = orderId;
+            partyId = new DataBase().GetDataRow("SELECT PARTY_ID FROM ORDER_HEADER WHERE ORDER_ID=@id",
+                new Dictionary<string, object> { { "id", orderId } })?["PARTY_ID"].ToString() ?? "";
+        }
+
+        /// <summary>What Return.dll's getReturnGoodsParam hands over: the order's lines, the amount to refund.</summary>
+        public PosCommons.Moudule.OutResReturn Goods()
+        {
+            DataTable dt = new DataBase().GetDataTable("SELECT * FROM ORDER_ITEM WHERE ORDER_ID=@id ORDER BY ORDER_ITEM_SEQ_ID",
+                new Dictionary<string, object> { { "id", orderId } });
+            var items = dt.Rows.Cast<DataRow>().Select(r => new PosCommons.Model.ReturnModel.ReturnItem
+            {
+                orderLineNo = r["ORDER_ITEM_SEQ_ID"].ToString(), productId = r["PRODUCT_ID"].ToString(), productName = r["PRODUCT_NAME"].ToString(),
+                price = r["UNIT_PRICE"].ToString(), saleNum = r["QUANTITY"].ToString(), realPay = Convert.ToDecimal(r["SALE_AMOUNT"]).ToString("F2"),
+                typeId = "FINISHED_GOOD", returnReason = "正常退货", memberPoint = "0", proTare = "0", unit = ""
+            }).ToList();
+            string total = items.Sum(i => Convert.ToDecimal(i.realPay)).ToString("F2");
+            return new PosCommons.Moudule.OutResReturn
+            {
+                home = this, serialNum = orderId, shouldPay = total, realPay = total, returnReason = "正常退货", returnItemsOut = items
+            };
+        }
+
+        /// <summary>Opens the refund window as Return.dll does and keeps the screen running until it closes.</summary>
+        public void Refund(string mode)
+        {
+            Payment.Run run = new Payment.Run();
+            PosCommons.Moudule.OutResReturn goods = Goods();
+            if (mode == "returns")
+                run.returnsToPayment(goods.realPay, "0.00", "0.00", "退 货", goods, true, "0", partyId);
+            else
+                run.returnToPayment(goods.realPay, "0.00", "0.00", "退 货", goods, true, "0", partyId);
+            Form window = Application.OpenForms.Cast<Form>().LastOrDefault(f => f is payment.ReturnsPay || f is payment.Pay);
+            if (window != null) Application.Run(window);
+        }
+    }
+
     public static class Host
     {
         /// <summary>The store database of pos.ini, made from store.sql and the StoreServer's SYSTEM_PARAM rows when it is not there yet.</summary>
@@ -100,6 +149,9 @@ namespace PosHost
             UserLoginModel.PRODUCT_STORE_ID = OperateIniFile.ReadIniData("Login", "productStoreId", "", @".\pos.ini");
             UserLoginModel.STORE_NAME = OperateIniFile.ReadIniData("Login", "storeName", "", @".\pos.ini");
             UserLoginModel.GEO_ID = OperateIniFile.ReadIniData("Login", "geoId", "", @".\pos.ini");
+            // the receipt printer: 2 = the print template (PosPrintTemplate.dll writes it to receipts/)
+            PosCommons.Model.isPrintParameter.printPaperType = OperateIniFile.ReadIniData("Print", "printPaperType", "", @".\pos.ini");
+            PosCommons.Model.isPrintParameter.scPrintName = OperateIniFile.ReadIniData("Print", "scPrintName", "", @".\pos.ini");
         }
 
         /// <summary>The rows of one table that belong to the order, as text.</summary>
@@ -151,6 +203,8 @@ namespace PosHost
             OpenStore();
             SignIn();
             Application.EnableVisualStyles();
+            if (sale.mode.StartsWith("return") && args.Length > 1)
+                return Return(sale, args[1]);
             if (sale.cashier != null) new Cashier(sale.cashier).Start();
             // the store's back-end services (SYSTEM_PARAM and pos.ini point at this address)
             System.Diagnostics.Process server = StartStoreServer("127.0.0.1:18080");
@@ -164,6 +218,27 @@ namespace PosHost
             Console.WriteLine("order " + HostSale.LastOrderId);
             foreach (var t in new[] { ("ORDER_HEADER", "ORDER_ID"), ("ORDER_ITEM", "ORDER_ID"), ("ORDER_DISCOUNT", "DOC_ID"), ("PAYMENT", "ORDER_ID") })
                 Console.WriteLine(Rows(t.Item1, t.Item2, HostSale.LastOrderId));
+            return 0;
+        }
+
+        /// <summary>Refunds the order that a sale saved (the id on the command line) and prints what the return wrote.</summary>
+        public static int Return(HostSale file, string orderId)
+        {
+            HostReturn ret = new HostReturn(orderId);
+            if (file.cashier != null) new Cashier(file.cashier).Start();
+            System.Diagnostics.Process server = StartStoreServer("127.0.0.1:18080");
+            try { ret.Refund(file.mode); }
+            finally { if (server != null) server.Kill(); }
+            if (!ret.saved)
+            {
+                Console.WriteLine(ret.back ? "back to the return screen, nothing saved" : "no return saved");
+                return 1;
+            }
+            foreach (var t in new[] { ("RETURN_ORDER_HEAD", "ORDER_ID"), ("ORDER_HEADER", "ORDER_ID") })
+                Console.WriteLine(Rows(t.Item1, t.Item2, orderId));
+            Console.WriteLine(string.Join(Environment.NewLine, new DataBase().GetDataTable("SELECT r.STYLE, r.AMOUNT, r.REFUND_STATUS FROM REFUND_ORDER r "
+                + "JOIN RETURN_ORDER_HEAD h ON h.DOC_ID=r.DOC_ID WHERE h.ORDER_ID=@id", new Dictionary<string, object> { { "id", orderId } })
+                .Rows.Cast<DataRow>().Select(r => "REFUND_ORDER: " + r[0] + " " + r[1] + " " + r[2])));
             return 0;
         }
     }

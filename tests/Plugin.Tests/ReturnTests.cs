@@ -1,0 +1,115 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using payment;
+using PosCommons.Database;
+using PosHost;
+using Xunit;
+
+namespace Plugin.Tests
+{
+    /// <summary>Returns of an order that a sale saved, opened as the host's Return.dll does (Run.returnsToPayment,
+    /// Run.returnToPayment), the cashier's touches on the refund window.</summary>
+    public class ReturnTests
+    {
+        private const string Sale = "{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 2, \"unitPrice\": 12.00 }, "
+            + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 1, \"unitPrice\": 8.50 } ] }";
+
+        private readonly string order;
+
+        /// <summary>A sale of 32.50 paid with cash 20 (change 2.50) and bank card 15.</summary>
+        public ReturnTests()
+        {
+            Till.Open();
+            Till.Sell(Sale, new Cashier(new[] { new[] { "现金", "20" }, new[] { "银行卡", "15" }, new[] { "确 认" } }));
+            order = HostSale.LastOrderId;
+        }
+
+        private static HostReturn Refund(string orderId, string mode, Cashier cashier)
+        {
+            HostReturn ret = new HostReturn(orderId);
+            Exception error = null;
+            Thread ui = new Thread(() =>
+            {
+                try { cashier.Start(); ret.Refund(mode); }
+                catch (Exception e) { error = e; }
+                finally { cashier.Stop(); }
+            });
+            ui.SetApartmentState(ApartmentState.STA);
+            ui.Start();
+            ui.Join();
+            if (error != null) throw error;
+            return ret;
+        }
+
+        private static string Methods(ReturnsPay r) => string.Join(", ", r.returnPayList.Select(m => m.paymentMethodTypeId + " " + m.returnAmount.ToString("0.##")));
+
+        private static string Lines(ReturnsPay r) => string.Join(", ", r.payList.Select(p => p.payMethodTypeId + " " + p.maxAmount.ToString("0.##")))
+            + " | " + r.label_paid.Text + "/" + r.label_stillPay.Text;
+
+        [Fact]
+        public void ReturnsPay_OpensWithTheAmountAndWhatEachMethodMayStillRefund()
+        {
+            // an earlier return took 5 back to the card
+            new DataBase().update("INSERT INTO RETURN_ORDER_HEAD (DOC_ID, ORDER_ID) VALUES ('SR-EARLIER', '" + order + "');"
+                + "INSERT INTO REFUND_ORDER (DOC_ID, STYLE, AMOUNT, EXT_PAYMENT_ID) VALUES ('SR-EARLIER', 'EFT_POS', 5, '')");
+            string opened = null;
+            Cashier cashier = new Cashier(new string[0][]).OnReturns(r => opened = r.label4.Text + " " + r.label_stillPay.Text + " | " + Methods(r));
+            cashier.OnReturns(r => r.Close());
+            Refund(order, "returns", cashier);
+
+            Assert.Equal("32.50 32.50 | CASH 20, EFT_POS 10", opened);
+        }
+
+        [Fact]
+        public void RefundButton_CardChecksTheLimit_CashOpensTheKeypad_AndAnOverRefundIsRefused()
+        {
+            string afterCard = null, afterCash = null;
+            Cashier cashier = new Cashier(new[] { new[] { "退款", "EFT_POS" } }).OnReturns(r => afterCard = Lines(r) + " | " + Methods(r));
+            cashier.OnReturns(r => cashier.Press(r, new[] { "退款", "CASH", "40" })).OnReturns(r => afterCash = Lines(r));
+            cashier.OnReturns(r => r.Close());
+            Refund(order, "returns", cashier);
+
+            Assert.Equal("EFT_POS 15 | 15.00/17.50 | CASH 20", afterCard);
+            Assert.Contains("退货金额不能超过还需支付金额17.50", cashier.Messages);
+            Assert.Equal("EFT_POS 15 | 15.00/17.50", afterCash);
+        }
+
+        [Fact]
+        public void UndoAndModifyALine_AndBackSavesNothing()
+        {
+            string undone = null, modified = null;
+            Cashier cashier = new Cashier(new[] { new[] { "退款", "EFT_POS" }, new[] { "退款", "CASH", "10" }, new[] { "撤销", "EFT_POS" } })
+                .OnReturns(r => undone = Lines(r) + " | " + Methods(r));
+            cashier.OnReturns(r => cashier.Press(r, new[] { "修改", "CASH", "12" })).OnReturns(r => modified = Lines(r));
+            cashier.OnReturns(r => cashier.Press(r, new[] { "返 回" }));
+            HostReturn ret = Refund(order, "returns", cashier);
+
+            Assert.Equal("CASH 10 | 10.00/22.50 | EFT_POS 15", undone);
+            Assert.Equal("CASH 12 | 12.00/20.50", modified);
+            Assert.True(ret.back);
+            Assert.False(ret.saved);
+            Assert.Empty(Till.Rows("SELECT * FROM RETURN_ORDER_HEAD WHERE ORDER_ID=@id", order).Rows);
+        }
+
+        [Fact]
+        public void Confirm_RefundsSavesTheReturnInOneGo_OpensTheDrawerAndPrintsTheSlip()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "退款", "EFT_POS" }, new[] { "退款", "CASH", "17.50" }, new[] { "确 认" } });
+            HostReturn ret = Refund(order, "returns", cashier);
+
+            Assert.True(ret.saved);
+            DataTable refunds = Till.Rows("SELECT r.STYLE, r.AMOUNT FROM REFUND_ORDER r JOIN RETURN_ORDER_HEAD h ON h.DOC_ID=r.DOC_ID WHERE h.ORDER_ID=@id ORDER BY r.STYLE", order);
+            Assert.Equal(new[] { "CASH 17.5", "EFT_POS 15" }, refunds.Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##")));
+            Assert.Equal(2, new DataBase().GetDataTable("SELECT * FROM RECEIVE_ITEM").Rows.Count);
+            Assert.Equal("1", Till.Rows("SELECT RETURN_APPLY_STATUS FROM ORDER_HEADER WHERE ORDER_ID=@id", order).Rows[0][0].ToString());
+            Assert.Equal(new[] { "CASH 17.5", "EFT_POS 15" }, Till.Rows("SELECT PAYMENT_METHOD_TYPE_ID, RETURN_AMOUNT FROM PAYMENT WHERE ORDER_ID=@id ORDER BY 1", order)
+                .Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##")));
+            Assert.Equal(2, File.ReadAllLines("devices.log").Count(l => l.Contains("OpenCashDrawerEx")));
+            Assert.Contains("银行卡: 15", File.ReadAllText(Directory.GetFiles("receipts", "return-*.txt").Single()));
+        }
+    }
+}

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System.Data;
 using System.IO;
 using System.Linq;
-using System.Threading;
 using payment;
 using PosCommons.Database;
 using PosHost;
@@ -15,8 +14,8 @@ namespace Plugin.Tests
     /// Run.returnToPayment), the cashier's touches on the refund window.</summary>
     public class ReturnTests
     {
-        private const string Sale = "{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 2, \"unitPrice\": 12.00 }, "
-            + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 1, \"unitPrice\": 8.50 } ] }";
+        internal const string Items = "\"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 2, \"unitPrice\": 12.00 }, "
+            + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 1, \"unitPrice\": 8.50 } ]";
 
         private readonly string order;
 
@@ -24,24 +23,14 @@ namespace Plugin.Tests
         public ReturnTests()
         {
             Till.Open();
-            Till.Sell(Sale, new Cashier(new[] { new[] { "现金", "20" }, new[] { "银行卡", "15" }, new[] { "确 认" } }));
+            Till.Sell("{ \"mode\": \"payment1\", " + Items + " }", new Cashier(new[] { new[] { "现金", "20" }, new[] { "银行卡", "15" }, new[] { "确 认" } }));
             order = HostSale.LastOrderId;
         }
 
-        private static HostReturn Refund(string orderId, string mode, Cashier cashier)
+        internal static HostReturn Refund(string orderId, string mode, Cashier cashier)
         {
             HostReturn ret = new HostReturn(orderId);
-            Exception error = null;
-            Thread ui = new Thread(() =>
-            {
-                try { cashier.Start(); ret.Refund(mode); }
-                catch (Exception e) { error = e; }
-                finally { cashier.Stop(); }
-            });
-            ui.SetApartmentState(ApartmentState.STA);
-            ui.Start();
-            ui.Join();
-            if (error != null) throw error;
+            Till.OnUi(cashier, () => ret.Refund(mode));
             return ret;
         }
 
@@ -110,6 +99,49 @@ namespace Plugin.Tests
                 .Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##")));
             Assert.Equal(2, File.ReadAllLines("devices.log").Count(l => l.Contains("OpenCashDrawerEx")));
             Assert.Contains("银行卡: 15", File.ReadAllText(Directory.GetFiles("receipts", "return-*.txt").Single()));
+        }
+    }
+
+    /// <summary>Returns of a member's order: the reversals run on the StoreServer, started on loopback for each test.</summary>
+    public class MemberReturnTests : IDisposable
+    {
+        private readonly System.Diagnostics.Process server;
+        private readonly string address;
+        private readonly string order;
+
+        /// <summary>A member's sale of 32.50 paid with stored value (pay code 880000000001, balance 200).</summary>
+        public MemberReturnTests()
+        {
+            Till.Open();
+            server = Till.Serve(out address);
+            Till.Sell("{ \"mode\": \"paymentcrm\", \"partyId\": \"13800000001\", " + ReturnTests.Items + " }",
+                new Cashier(new[] { new[] { "会员支付" }, new[] { "会员储值付", "32.50", "880000000001" }, new[] { "确 认" } }));
+            order = HostSale.LastOrderId;
+        }
+
+        public void Dispose()
+        {
+            server.Kill();
+            server.WaitForExit();
+        }
+
+        private decimal Balance() => (decimal)Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.TradePostRequest(
+            "http://" + address + "/payment/isPaymentCodeValid", "paymentCode=880000000001"))["result"]["totalAmount"];
+
+        [Fact]
+        public void PayInRefundMode_RestoresTheMemberLine_AndConfirmReversesTheBalanceAndSaves()
+        {
+            string restored = null;
+            Cashier cashier = new Cashier(new string[0][]).Then(p => restored = string.Join(", ", p.payList.Select(i => i.payMethodTypeId + " " + i.maxAmount.ToString("0.##")))
+                + " | " + p.label_paid.Text + "/" + p.label_stillPay.Text);
+            cashier.Then(p => cashier.Press(p, new[] { "确 认" }));
+            HostReturn ret = ReturnTests.Refund(order, "return", cashier);
+
+            Assert.Equal("CRMMEMBERPAYMENTS 32.5 | 32.50/0.00", restored);
+            Assert.True(ret.saved);
+            Assert.Equal(200m, Balance());
+            Assert.Equal("CRMMEMBERPAYMENTS 32.5", string.Join(", ", Till.Rows("SELECT r.STYLE, r.AMOUNT FROM REFUND_ORDER r JOIN RETURN_ORDER_HEAD h ON h.DOC_ID=r.DOC_ID WHERE h.ORDER_ID=@id", order)
+                .Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##"))));
         }
     }
 }

@@ -27,10 +27,17 @@ namespace Plugin.Tests
         public static HostSale Sell(string json, Cashier cashier)
         {
             HostSale sale = HostSale.Parse(json);
+            OnUi(cashier, sale.Pay);
+            return sale;
+        }
+
+        /// <summary>Runs the host's step (a sale, a return) on one UI thread with the cashier's steps.</summary>
+        public static void OnUi(Cashier cashier, Action run)
+        {
             Exception error = null;
             Thread ui = new Thread(() =>
             {
-                try { cashier.Start(); sale.Pay(); }
+                try { cashier.Start(); run(); }
                 catch (Exception e) { error = e; }
                 finally { cashier.Stop(); }
             });
@@ -38,7 +45,20 @@ namespace Plugin.Tests
             ui.Start();
             ui.Join();
             if (error != null) throw error;
-            return sale;
+        }
+
+        /// <summary>Starts the StoreServer on a free loopback port and points the store's SYSTEM_PARAM rows and pos.ini at it.</summary>
+        public static System.Diagnostics.Process Serve(out string address)
+        {
+            System.Net.Sockets.TcpListener free = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+            free.Start();
+            address = "127.0.0.1:" + ((System.Net.IPEndPoint)free.LocalEndpoint).Port;
+            free.Stop();
+            System.Diagnostics.Process server = Host.StartStoreServer(address);
+            new DataBase().update("UPDATE SYSTEM_PARAM SET PARAM_VALUE = REPLACE(PARAM_VALUE, '127.0.0.1:18080', '" + address
+                + "'), REGEXP_STR = REPLACE(REGEXP_STR, '127.0.0.1:18080', '" + address + "')");
+            File.WriteAllText("pos.ini", File.ReadAllText("pos.ini").Replace("127.0.0.1:18080", address));
+            return server;
         }
 
         public static DataTable Rows(string sql, string orderId)

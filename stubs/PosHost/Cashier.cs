@@ -120,6 +120,13 @@ namespace PosHost
         /// <summary>Types the next value into a code window and presses its OK.</summary>
         private void DialogTick(object sender, EventArgs e)
         {
+            // the mobile-pay log window: its lines are read, then it is closed
+            foreach (LogForm log in Application.OpenForms.OfType<LogForm>().Where(f => f.Visible && f.textBox1.Text != "").ToList())
+            {
+                Notices.Add(log.textBox1.Text);
+                Console.WriteLine("[log] " + log.textBox1.Text);
+                log.Close();
+            }
             Form dialog = Application.OpenForms.Cast<Form>().LastOrDefault(f => Dialogs.Contains(f.GetType()) && f.Visible);
             if (dialog == null) return;
             if (codes.Count == 0 && dialog == lastDialog) { Console.WriteLine("[cashier] closed " + dialog.Text); dialog.Close(); return; }

@@ -102,6 +102,48 @@ namespace Plugin.Tests
         }
     }
 
+    /// <summary>Returns of an order paid by mobile pay, refunded through PaymentDll.</summary>
+    public class MobileReturnTests
+    {
+        private readonly string order;
+        // a pay code pays once in the service's life (this test run)
+        private static int code = 100;
+
+        public MobileReturnTests()
+        {
+            Till.Open();
+            Till.Sell("{ \"mode\": \"payment1\", " + ReturnTests.Items + " }",
+                new Cashier(new[] { new[] { "移动支付", "32.50", "134567890123456" + code++ }, new[] { "确 认" } }));
+            order = HostSale.LastOrderId;
+        }
+
+        [Fact]
+        public void MobileRefund_IsTakenByTheService_AndSaved()
+        {
+            HostReturn ret = ReturnTests.Refund(order, "returns", new Cashier(new[] { new[] { "退款", "MOBILEPAYMENTS" }, new[] { "确 认" } }));
+
+            Assert.True(ret.saved);
+            Assert.Contains("REFUNDSUCCESS payment=" + Till.Rows("SELECT PAYMENT_ID FROM PAYMENT WHERE ORDER_ID=@id", order).Rows[0][0] + " amount=32.5",
+                File.ReadAllText(Path.Combine("DLLS", "log.txt"), System.Text.Encoding.GetEncoding("GB2312")));
+            Assert.Single(Till.Rows("SELECT * FROM MIYA_PAYMENT WHERE REFUND_AMOUNT=32.5", order).Rows);
+        }
+
+        [Fact]
+        public void RefusedMobileRefund_ShowsTheDaysFailureLines_AndSavesNothing()
+        {
+            // the service holds nothing left on the payment: another till refunded it already
+            new PaymentDll.paymentDll().refund("32.50", Till.Rows("SELECT PAYMENT_ID FROM PAYMENT WHERE ORDER_ID=@id", order).Rows[0][0].ToString(), order, "SR-ELSEWHERE", "", "14");
+            Cashier cashier = new Cashier(new[] { new[] { "退款", "MOBILEPAYMENTS" }, new[] { "确 认" } });
+            HostReturn ret = ReturnTests.Refund(order, "returns", cashier);
+
+            Assert.Contains(cashier.Messages, m => m.StartsWith("支付失败时间：" + DateTime.Now.ToString("MM-dd")) && m.EndsWith("退款金额超过支付单可退金额 payment="
+                + Till.Rows("SELECT PAYMENT_ID FROM PAYMENT WHERE ORDER_ID=@id", order).Rows[0][0] + " amount=32.5 order=" + order + "！"));
+            Assert.Contains(cashier.Notices, n => n.Contains("|228|TAG[3C] STR_IN : 退款金额超过支付单可退金额"));
+            Assert.False(ret.saved);
+            Assert.Empty(Till.Rows("SELECT * FROM RETURN_ORDER_HEAD WHERE ORDER_ID=@id", order).Rows);
+        }
+    }
+
     /// <summary>Returns of a member's order: the reversals run on the StoreServer, started on loopback for each test.</summary>
     public class MemberReturnTests : IDisposable
     {

@@ -686,7 +686,7 @@ Partial Public Class frmpayMent
                 End If
             Else
                 '該当データが無い場合はリストビューをクリア
-                yubinView.Items.Clear()
+                kanriView.Items.Clear()
             End If
 
             Return True
@@ -851,7 +851,7 @@ Partial Public Class frmpayMent
                 Else
                     stSql = "select * from 送付履歴データ"
                     If cmbKen.Text <> "全て" Then
-                        stSql = stSql & " where left(住所１," & intLen & ") = '" & sqlStr(cmbKen.Text) & "'"
+                        stSql = stSql & " where left(住所," & intLen & ") = '" & sqlStr(cmbKen.Text) & "'"
                     End If
                     stSql = stSql & " order by 作成日"
                 End If

@@ -85,8 +85,11 @@ Namespace DAO
             conn.Open()
         End Sub
 
+        ''' <summary>
+        ''' 遅延ロックで始める (Jet と同じく、書き込むまで他の接続を待たせない)。
+        ''' </summary>
         Friend Sub Begin()
-            If trans Is Nothing Then trans = conn.BeginTransaction()
+            If trans Is Nothing Then trans = conn.BeginTransaction(IsolationLevel.ReadCommitted)
         End Sub
 
         Friend Function Finish(ByVal commit As Boolean) As Boolean
@@ -96,9 +99,21 @@ Namespace DAO
             Return True
         End Function
 
+        ''' <summary>
+        ''' SQLite では left はキーワードなので、文字列リテラルの外の left( を "left"( にする。
+        ''' </summary>
+        Friend Shared Function ToSqlite(ByVal sql As String) As String
+            Dim parts() As String = sql.Split("'"c)
+            For i As Integer = 0 To parts.Length - 1 Step 2
+                parts(i) = Text.RegularExpressions.Regex.Replace(parts(i), "\bleft\s*\(", """left""(", _
+                                                                 Text.RegularExpressions.RegexOptions.IgnoreCase)
+            Next
+            Return String.Join("'", parts)
+        End Function
+
         Private Function Command(ByVal sql As String) As SqliteCommand
             Dim cmd = conn.CreateCommand()
-            cmd.CommandText = sql
+            cmd.CommandText = ToSqlite(sql)
             cmd.Transaction = trans
             Return cmd
         End Function

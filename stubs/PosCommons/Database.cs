@@ -51,6 +51,9 @@ namespace PosCommons.Database
             sql = Regex.Replace(sql, @"\bGETDATE\s*\(\s*\)", "datetime('now','localtime')", RegexOptions.IgnoreCase);
             sql = Regex.Replace(sql, @"\bISNULL\s*\(", "IFNULL(", RegexOptions.IgnoreCase);
             sql = Regex.Replace(sql, @"(?<![\w'])N'", "'");
+            // a date written out by DateTime.ToString() ('12/15/2026 00:00:00'), which SQL Server reads as a date: as stored here
+            sql = Regex.Replace(sql, @"'(\d{1,2})/(\d{1,2})/(\d{4}) (\d{1,2}):(\d{2}):(\d{2})'", m => "'" + m.Groups[3].Value + "-" + m.Groups[1].Value.PadLeft(2, '0') + "-"
+                + m.Groups[2].Value.PadLeft(2, '0') + " " + m.Groups[4].Value.PadLeft(2, '0') + ":" + m.Groups[5].Value + ":" + m.Groups[6].Value + "'");
             Match top = Regex.Match(sql, @"\bSELECT\s+TOP\s*\(?\s*(\d+)\s*\)?", RegexOptions.IgnoreCase);
             if (top.Success)
                 sql = (sql.Substring(0, top.Index) + "SELECT" + sql.Substring(top.Index + top.Length)).TrimEnd().TrimEnd(';') + " LIMIT " + top.Groups[1].Value;

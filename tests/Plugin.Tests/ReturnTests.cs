@@ -144,21 +144,67 @@ namespace Plugin.Tests
         }
     }
 
-    /// <summary>Returns of a member's order: the reversals run on the StoreServer, started on loopback for each test.</summary>
-    public class MemberReturnTests : IDisposable
+    /// <summary>Returns whose refunds run on the StoreServer, started on loopback for each test.</summary>
+    public class ServiceReturnTests : IDisposable
     {
         private readonly System.Diagnostics.Process server;
         private readonly string address;
-        private readonly string order;
 
-        /// <summary>A member's sale of 32.50 paid with stored value (pay code 880000000001, balance 200).</summary>
-        public MemberReturnTests()
+        public ServiceReturnTests()
         {
             Till.Open();
             server = Till.Serve(out address);
+        }
+
+        /// <summary>A member's sale of 32.50 paid with stored value (pay code 880000000001, balance 200).</summary>
+        private static string MemberSale()
+        {
             Till.Sell("{ \"mode\": \"paymentcrm\", \"partyId\": \"13800000001\", " + ReturnTests.Items + " }",
                 new Cashier(new[] { new[] { "会员支付" }, new[] { "会员储值付", "32.50", "880000000001" }, new[] { "确 认" } }));
-            order = HostSale.LastOrderId;
+            return HostSale.LastOrderId;
+        }
+
+        /// <summary>A sale of 94.00 paid with a Douyin coupon 30, a Meituan coupon 25, two vouchers of 10 and cash 19.</summary>
+        private static string CouponSale()
+        {
+            Till.Sell("{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 5, \"unitPrice\": 12.00 }, "
+                + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 4, \"unitPrice\": 8.50 } ] }",
+                new Cashier(new[] { new[] { "▼" }, new[] { "团购支付" }, new[] { "抖音券", "", "DY00000000000001" }, new[] { "美团券", "", "100000000001" },
+                    new[] { "10元代金券", "", "2" }, new[] { "▲" }, new[] { "常用支付" }, new[] { "现金", "19" }, new[] { "确 认" } }));
+            return HostSale.LastOrderId;
+        }
+
+        private string Douyin(string path) => (string)Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/mark/api/coupon/douyin/" + path,
+            "{\"shortUrl\":\"DY00000000000001\",\"code\":\"DY00000000000001\"}"))["msg"];
+
+        [Fact]
+        public void RefundButton_RevokesTheCoupon_CountsVouchers_AndFallsBackToCash()
+        {
+            string order = CouponSale();
+            string lines = null;
+            Cashier cashier = new Cashier(new[] { new[] { "退款", "DYLK_PAY" }, new[] { "退款", "DJQ_PAY", "", "2" }, new[] { "退款", "MEITUAN_PAY", "25" } })
+                .OnReturns(r => lines = string.Join(", ", r.payList.Select(p => p.payMethodTypeId + " " + p.maxAmount.ToString("0.##"))) + " | " + r.label_stillPay.Text);
+            cashier.OnReturns(r => r.Close());
+            ReturnTests.Refund(order, "returns", cashier);
+
+            Assert.Equal("DYLK_PAY 30, DJQ_PAY 20, CASH 25 | 19.00", lines);
+            Assert.Contains("该支付方式不支持原路退回\r\n是否使用 现金 退款", cashier.Messages);
+            // revoked on the platform: the code can be used again
+            Assert.Equal("验券成功", Douyin("consume"));
+        }
+
+        [Fact]
+        public void ARevokedCoupon_IsRefused()
+        {
+            string order = CouponSale();
+            Douyin("cancel");
+            Cashier cashier = new Cashier(new[] { new[] { "退款", "DYLK_PAY" } });
+            string lines = null;
+            cashier.OnReturns(r => lines = string.Join(", ", r.payList.Select(p => p.payMethodTypeId))).OnReturns(r => r.Close());
+            ReturnTests.Refund(order, "returns", cashier);
+
+            Assert.Contains("券码未使用，无需撤销", cashier.Notices);
+            Assert.Equal("", lines);
         }
 
         public void Dispose()
@@ -173,6 +219,7 @@ namespace Plugin.Tests
         [Fact]
         public void PayInRefundMode_RestoresTheMemberLine_AndConfirmReversesTheBalanceAndSaves()
         {
+            string order = MemberSale();
             string restored = null;
             Cashier cashier = new Cashier(new string[0][]).Then(p => restored = string.Join(", ", p.payList.Select(i => i.payMethodTypeId + " " + i.maxAmount.ToString("0.##")))
                 + " | " + p.label_paid.Text + "/" + p.label_stillPay.Text);

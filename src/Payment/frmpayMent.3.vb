@@ -13,12 +13,12 @@ Partial Public Class frmpayMent
     Friend WithEvents ToolStripStatusLabelOp As System.Windows.Forms.ToolStripStatusLabel
 
 
-    Dim prtDoc As Printing.PrintDocument
+    Friend prtDoc As Printing.PrintDocument
 
     Dim prtFont As Font
 
     Dim prtObj As Graphics
-    Dim prtView As PrintPreviewDialog
+    Friend prtView As PrintPreviewDialog
 
     Private Function intFunc() As Boolean
         Dim zCount As Integer = 0
@@ -183,7 +183,7 @@ Partial Public Class frmpayMent
     '　印刷時の明細部処理
 
 
-    Private Function intPrint() As Boolean
+    Friend Function intPrint() As Boolean
 
         Try
             ' A new document per call means the PrintPage handler added below is attached only

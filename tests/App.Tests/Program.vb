@@ -64,7 +64,7 @@ Public Class Program
     ''' </summary>
     Private Sub AnswerDialogs(ByVal sender As Object, ByVal e As EventArgs)
         For Each f As Form In Application.OpenForms
-            If f IsNot Form AndAlso f.Visible AndAlso f.DialogResult = DialogResult.None Then
+            If f.GetType().Name = "MessageBoxForm" AndAlso f.Visible AndAlso f.DialogResult = DialogResult.None Then
                 texts.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)?.GetValue(f)))
                 f.DialogResult = reply
                 Exit For

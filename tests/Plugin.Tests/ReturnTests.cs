@@ -193,6 +193,26 @@ namespace Plugin.Tests
             Assert.Equal("验券成功", Douyin("consume"));
         }
 
+        private decimal Card()
+        {
+            var card = Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/card/queryCardStatus", "{\"cardId\":\"9000000001\"}"))["data"][0];
+            return (decimal)card["cashAmount"] + (decimal)card["rebateAmount"];
+        }
+
+        [Fact]
+        public void Confirm_CreditsThePrepaidCard_AndReversesTheMembersBalance()
+        {
+            Till.Sell("{ \"mode\": \"payment1\", " + ReturnTests.Items + " }", new Cashier(new[] { new[] { "星河预存卡", "9000000001", "123456" }, new[] { "确 认" } }));
+            decimal spent = Card();
+            HostReturn card = ReturnTests.Refund(HostSale.LastOrderId, "returns", new Cashier(new[] { new[] { "退款", "PRE_CARD" }, new[] { "确 认" } }));
+            HostReturn member = ReturnTests.Refund(MemberSale(), "returns", new Cashier(new[] { new[] { "确 认" } }));
+
+            Assert.True(card.saved);
+            Assert.Equal(spent + 32.5m, Card());
+            Assert.True(member.saved);
+            Assert.Equal(200m, Balance());
+        }
+
         [Fact]
         public void ARevokedCoupon_IsRefused()
         {

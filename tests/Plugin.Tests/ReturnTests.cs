@@ -68,15 +68,20 @@ namespace Plugin.Tests
         }
 
         [Fact]
-        public void UndoAndModifyALine_AndBackSavesNothing()
+        public void PageTheMethods_UndoAndModifyALine_AndBackSavesNothing()
         {
-            string undone = null, modified = null;
-            Cashier cashier = new Cashier(new[] { new[] { "退款", "EFT_POS" }, new[] { "退款", "CASH", "10" }, new[] { "撤销", "EFT_POS" } })
-                .OnReturns(r => undone = Lines(r) + " | " + Methods(r));
+            string paged = null, undone = null, modified = null;
+            Cashier cashier = new Cashier(new string[0][]);
+            cashier.OnReturns(r => { r.Activate(); r.ActiveControl = r.gridControl2; r.gridControl2.Focus(); })
+                .OnReturns(r => { cashier.Press(r, new[] { "下一页" }); paged = r.gridView2.FocusedRowHandle + " "; cashier.Press(r, new[] { "上一页" }); paged += r.gridView2.FocusedRowHandle; });
+            foreach (string[] step in new[] { new[] { "退款", "EFT_POS" }, new[] { "退款", "CASH", "10" }, new[] { "撤销", "EFT_POS" } })
+                cashier.OnReturns(r => cashier.Press(r, step));
+            cashier.OnReturns(r => undone = Lines(r) + " | " + Methods(r));
             cashier.OnReturns(r => cashier.Press(r, new[] { "修改", "CASH", "12" })).OnReturns(r => modified = Lines(r));
             cashier.OnReturns(r => cashier.Press(r, new[] { "返 回" }));
             HostReturn ret = Refund(order, "returns", cashier);
 
+            Assert.Equal("1 0", paged);
             Assert.Equal("CASH 10 | 10.00/22.50 | EFT_POS 15", undone);
             Assert.Equal("CASH 12 | 12.00/20.50", modified);
             Assert.True(ret.back);

@@ -718,7 +718,7 @@ errLog_Write_Err:
         Catch ex As Exception
             Throw
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objFSO)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objFSO) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objFSO)
             objFSO = Nothing
 
         End Try
@@ -766,7 +766,7 @@ errLog_Write_Err:
         Catch ex As Exception
             Throw
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objFSO)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objFSO) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objFSO)
             objFSO = Nothing
 
         End Try
@@ -840,7 +840,7 @@ errLog_Write_Err:
         Catch ex As Exception
             Throw
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objFSO)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objFSO) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objFSO)
             objFSO = Nothing
 
         End Try
@@ -873,7 +873,7 @@ errLog_Write_Err:
         Catch ex As Exception
             Throw
         Finally
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(objFSO)
+            If System.Runtime.InteropServices.Marshal.IsComObject(objFSO) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(objFSO)
             objFSO = Nothing
         End Try
 

@@ -461,13 +461,13 @@ Public Class frmImportData
                 .Text = "インポート"
                 ' The icon is loaded from the icons folder under the application path. A missing
                 ' file throws here, and then the items and handlers that follow are not added.
-                .Image = New Bitmap(FETCHCLS.GetAppPath() & "\icons\action_refresh_blue.gif")
+                .Image = New Bitmap(FETCHCLS.GetAppPath() & "/icons/action_refresh_blue.gif")
             End With
             toolStripName.Items.Add(toolStripItemUpd)
             toolStripName.Items.Add(toolStripSep)
             With toolStripItemEnd
                 .Text = "閉じる"
-                .Image = New Bitmap(FETCHCLS.GetAppPath() & "\icons\action_stop.gif")
+                .Image = New Bitmap(FETCHCLS.GetAppPath() & "/icons/action_stop.gif")
             End With
 
             toolStripName.Items.Add(toolStripItemEnd)

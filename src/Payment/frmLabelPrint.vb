@@ -472,7 +472,7 @@ Public Class frmLabelPrint
                 .Text = "印刷(&P)"
                 ' A missing icon file throws here and is reported through errProc, leaving the
                 ' toolbar incomplete.
-                .Image = New Bitmap(FETCHCLS.GetAppPath() & "\icons\action_print.gif")
+                .Image = New Bitmap(FETCHCLS.GetAppPath() & "/icons/action_print.gif")
             End With
 
             toolStripName.Items.Add(toolStripItemPrint)
@@ -481,7 +481,7 @@ Public Class frmLabelPrint
 
             With toolStripItemEnd
                 .Text = "閉じる(&E)"
-                .Image = New Bitmap(FETCHCLS.GetAppPath() & "\icons\action_stop.gif")
+                .Image = New Bitmap(FETCHCLS.GetAppPath() & "/icons/action_stop.gif")
             End With
 
             toolStripName.Items.Add(toolStripItemEnd)

@@ -147,7 +147,7 @@ namespace PosHost
         {
             // a window the step opened (some modeless, as CyneNo for the pay code) is finished first
             if (Application.OpenForms.Cast<Form>().Any(f => f is PayMethod || Dialogs.Contains(f.GetType()))) return;
-            Form pay = (Form)Application.OpenForms.OfType<Pay>().LastOrDefault() ?? Application.OpenForms.OfType<ReturnsPay>().LastOrDefault();
+            Form pay = (Form)Application.OpenForms.OfType<Pay>().LastOrDefault() ?? Application.OpenForms.OfType<ReturnsPay>().LastOrDefault(f => f.Visible);
             if (pay == null) { if (seen) Stop(); return; }
             seen = true;
             if (busy) return;

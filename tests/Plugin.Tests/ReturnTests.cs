@@ -218,6 +218,31 @@ namespace Plugin.Tests
             Assert.Equal(200m, Balance());
         }
 
+        /// <summary>Returns the member's order, paid with cash 22.50 and what the Pay window's first touch (step "*") took, through ReturnsPay:
+        /// the member's line that it restored, and whether the return was saved.</summary>
+        private static string MemberLineReturned(string more, string[] first)
+        {
+            Till.Sell("{ \"mode\": \"paymentcrm\", \"partyId\": \"13800000001\", " + more + ", " + ReturnTests.Items + " }",
+                new Cashier(new[] { first, new[] { "现金", "22.5" }, new[] { "确 认" } }));
+            string restored = null;
+            Cashier cashier = new Cashier(new string[0][]).OnReturns(r => restored = string.Join(", ", r.payList.Select(p => p.payMethodTypeId + " " + p.maxAmount.ToString("0.##"))));
+            cashier.OnReturns(r => cashier.Press(r, new[] { "退款", "CASH", "22.50" })).OnReturns(r => cashier.Press(r, new[] { "确 认" }));
+            bool saved = ReturnTests.Refund(HostSale.LastOrderId, "returns", cashier).saved;
+            return restored + " " + saved;
+        }
+
+        [Fact]
+        public void Confirm_GivesTheMembersCouponAndPointsBack()
+        {
+            Assert.Equal("CRMQUAN_PAY 10 True", MemberLineReturned("\"isShare\": \"yes\"", new[] { "*", "确定" }));
+            // the sale took QC1001, the member's first coupon
+            Assert.Equal(new[] { "QC1001", "QC1002" }, Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/coupontoziyan/usableCouponList",
+                "{\"phone\":\"13800000001\"}"))["result"].Select(c => (string)c["couponCode"]));
+            Assert.Equal("CRMJIFEN_PAY 10 True", MemberLineReturned("\"partyIntegral\": \"5000\"", new[] { "*", "积分", "10" }));
+            Assert.Equal("0", (string)Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.TradePostRequest("http://" + address + "/consumer/integralsubtract",
+                "partyId=13800000001&integralNumber=5000"))["status"]);
+        }
+
         [Fact]
         public void ARevokedCoupon_IsRefused()
         {

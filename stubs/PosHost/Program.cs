@@ -33,6 +33,8 @@ namespace PosHost
         public bool returned;
         /// <summary>The member's points and their rate (Sale.dll hands them on), and for Paymentcrm the balance and the coupon lookup flag ("yes").</summary>
         public string partyIntegral = "0", integralConsumePercent = "0", memberLeftMoney = "0", isShare = "";
+        /// <summary>For Paymentcrm, the sale's status: "2" for a takeaway order (the Pay window offers the takeaway platforms).</summary>
+        public string saleStatus = "1";
 
         public string Total => items.Sum(i => i.shouldPay).ToString("F2");
 
@@ -75,7 +77,7 @@ namespace PosHost
             else if (mode == "paymentcrm")
                 run.Paymentcrm(total, "0.00", "0.00", "", total, total, "", "", "0.00", "0.00", this, "0", items, partyId,
                     "", partyId, "", "", "Y", memberLeftMoney, isShare, reservation,
-                    "", new List<object>(), Convert.ToDecimal(total), "0", partyId, "1", "", "");
+                    "", new List<object>(), Convert.ToDecimal(total), "0", partyId, saleStatus, "", "");
             else
                 run.showPayment(null, null, null);
         }

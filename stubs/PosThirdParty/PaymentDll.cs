@@ -1,6 +1,6 @@
 // Stand-in for PaymentDll.dll (the mobile-pay service's client, not served): a plain stand-in for
 // the payment service that takes a payment by a customer's pay code (WeChat: 18 digits from 10-15,
-// Alipay: 16-24 digits from 25-30; each code pays once) and a refund of no more than the payment has left, fills the
+// Alipay: 16-24 digits from 25-30; a Miya coupon of its own list pays up to its value; each code pays once) and a refund of no more than the payment has left, fills the
 // reply as the service would and writes its log DLLS/log.txt (GB2312) as the client does: "MM-dd|HH:mm:ss|call|233|TAG[12]"
 // lines for what was sent and taken, "|228|TAG[3C]" lines with "STR_IN : reason" for what the service refused.
 using System;
@@ -50,6 +50,8 @@ namespace PaymentDll
                 .Sum(l => decimal.Parse(l.Substring(l.IndexOf(key) + key.Length).Split(' ')[0], CultureInfo.InvariantCulture));
         }
         private static readonly HashSet<string> usedCodes = new HashSet<string>();
+        /// <summary>The Miya coupons the service holds: code and value (yuan); platform type 3.</summary>
+        private static readonly Dictionary<string, decimal> coupons = new Dictionary<string, decimal> { { "MYQ0000000000001", 15m }, { "MYQ0000000000002", 40m } };
 
         /// <summary>Takes amount (yuan) from the customer's pay code for the order; the answer holds
         /// 000000PAYSUCCESS when it is paid, else the reason is in myPayRep.reqDescribe.</summary>
@@ -57,7 +59,7 @@ namespace PaymentDll
         {
             myPayRep = new PayRep();
             int prefix = payCode.Length >= 16 && payCode.All(char.IsDigit) ? int.Parse(payCode.Substring(0, 2)) : 0;
-            string platform = payCode.Length == 18 && prefix >= 10 && prefix <= 15 ? "1" : payCode.Length <= 24 && prefix >= 25 && prefix <= 30 ? "2" : null;
+            string platform = coupons.ContainsKey(payCode) ? "3" : payCode.Length == 18 && prefix >= 10 && prefix <= 15 ? "1" : payCode.Length <= 24 && prefix >= 25 && prefix <= 30 ? "2" : null;
             myPayRep.orderStatus = "PAYFAIL";
             if (!decimal.TryParse(amount, NumberStyles.Number, CultureInfo.InvariantCulture, out decimal yuan) || yuan <= 0)
                 myPayRep.reqDescribe = "支付金额无效";
@@ -67,6 +69,7 @@ namespace PaymentDll
                 myPayRep.reqDescribe = "付款码已使用";
             else
             {
+                if (platform == "3") yuan = Math.Min(yuan, coupons[payCode]);
                 myPayRep.orderStatus = "PAYSUCCESS";
                 myPayRep.reqDescribe = "支付成功";
                 myPayRep.payPlatformType = platform;

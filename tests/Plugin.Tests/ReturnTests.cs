@@ -43,8 +43,9 @@ namespace Plugin.Tests
         public void ReturnsPay_OpensWithTheAmountAndWhatEachMethodMayStillRefund()
         {
             // an earlier return took 5 back to the card
-            new DataBase().update("INSERT INTO RETURN_ORDER_HEAD (DOC_ID, ORDER_ID) VALUES ('SR-EARLIER', '" + order + "');"
-                + "INSERT INTO REFUND_ORDER (DOC_ID, STYLE, AMOUNT, EXT_PAYMENT_ID) VALUES ('SR-EARLIER', 'EFT_POS', 5, '')");
+            new DataBase().update(new List<string> { "INSERT INTO RETURN_ORDER_HEAD (DOC_ID, ORDER_ID) VALUES ('SR-EARLIER', @id)",
+                "INSERT INTO REFUND_ORDER (DOC_ID, STYLE, AMOUNT, EXT_PAYMENT_ID) VALUES ('SR-EARLIER', 'EFT_POS', 5, '')" },
+                new List<Dictionary<string, object>> { new Dictionary<string, object> { { "id", order } }, new Dictionary<string, object>() });
             string opened = null;
             Cashier cashier = new Cashier(new string[0][]).OnReturns(r => opened = r.label4.Text + " " + r.label_stillPay.Text + " | " + Methods(r));
             cashier.OnReturns(r => r.Close());

@@ -245,6 +245,24 @@ namespace Plugin.Tests
         }
 
         [Fact]
+        public void RefundButton_RevokesAnAlipayCouponByItsUseOrder()
+        {
+            Till.Sell("{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 5, \"unitPrice\": 12.00 }, "
+                + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 4, \"unitPrice\": 8.50 } ] }",
+                new Cashier(new[] { new[] { "▼" }, new[] { "团购支付" }, new[] { "支付宝券", "", "AL000000000000000000000000000000001" }, new[] { "▲" }, new[] { "常用支付" },
+                    new[] { "现金", "54" }, new[] { "确 认" } }));
+            string lines = null;
+            Cashier cashier = new Cashier(new[] { new[] { "退款", "ALIPAY_PAY" } }).OnReturns(r => lines = string.Join(", ", r.payList.Select(p => p.payMethodTypeId + " " + p.maxAmount.ToString("0.##"))));
+            cashier.OnReturns(r => r.Close());
+            ReturnTests.Refund(HostSale.LastOrderId, "returns", cashier);
+
+            Assert.Equal("ALIPAY_PAY 40", lines);
+            // revoked: the coupon may be used again
+            Assert.Equal("200", (string)Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/mark/alipayTG/certificationPrepareuse",
+                "{\"encryptedData\":\"AL000000000000000000000000000000001\"}"))["code"]);
+        }
+
+        [Fact]
         public void ARevokedCoupon_IsRefused()
         {
             string order = CouponSale();

@@ -151,7 +151,7 @@ namespace payment
             this.Resize += new System.EventHandler(this.Pay_Resize);
         }
 
-        private static void AddRow(TableLayoutPanel table, int row, Label caption, string text, Label value, Font font)
+        internal static void AddRow(TableLayoutPanel table, int row, Label caption, string text, Label value, Font font)
         {
             caption.Text = text;
             caption.Font = font;
@@ -163,7 +163,7 @@ namespace payment
             table.Controls.Add(value, 1, row);
         }
 
-        private static void SetButton(SimpleButton button, string text, System.EventHandler click)
+        internal static void SetButton(SimpleButton button, string text, System.EventHandler click)
         {
             button.Text = text;
             button.Dock = DockStyle.Right;

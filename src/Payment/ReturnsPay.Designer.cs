@@ -63,11 +63,11 @@ namespace payment
             this.tableLayoutPanel1.Height = 200;
             this.tableLayoutPanel1.ColumnCount = 2;
             this.tableLayoutPanel1.RowCount = 5;
-            AddRow(this.tableLayoutPanel1, 0, this.label2, "应退金额", this.label4, amount);
-            AddRow(this.tableLayoutPanel1, 1, this.label7, "已退金额", this.label_paid, amount);
-            AddRow(this.tableLayoutPanel1, 2, this.label5, "还需退款", this.label_stillPay, amount);
-            AddRow(this.tableLayoutPanel1, 3, this.label10, "找    零", this.label1_change, amount);
-            AddRow(this.tableLayoutPanel1, 4, this.label11, "原单应付", this.label6, amount);
+            Pay.AddRow(this.tableLayoutPanel1, 0, this.label2, "应退金额", this.label4, amount);
+            Pay.AddRow(this.tableLayoutPanel1, 1, this.label7, "已退金额", this.label_paid, amount);
+            Pay.AddRow(this.tableLayoutPanel1, 2, this.label5, "还需退款", this.label_stillPay, amount);
+            Pay.AddRow(this.tableLayoutPanel1, 3, this.label10, "找    零", this.label1_change, amount);
+            Pay.AddRow(this.tableLayoutPanel1, 4, this.label11, "原单应付", this.label6, amount);
             this.label4.Paint += new PaintEventHandler(this.label4_Paint);
             this.label_paid.Paint += new PaintEventHandler(this.label_paid_Paint);
             this.label_stillPay.Paint += new PaintEventHandler(this.label_stillPay_Paint);
@@ -107,11 +107,11 @@ namespace payment
             Panel actions = new Panel();
             actions.Dock = DockStyle.Bottom;
             actions.Height = 64;
-            SetButton(this.simpleButton_UP, "上一页", this.simpleButton_UP_Click);
-            SetButton(this.simpleButton_DOWN, "下一页", this.simpleButton_DOWN_Click);
-            SetButton(this.takeUpBtn, "外卖", null);
-            SetButton(this.simpleButton_return, "返 回", this.simpleButton_return_Click);
-            SetButton(this.simpleButton_confirm, "确 认", this.simpleButton_confirm_Click);
+            Pay.SetButton(this.simpleButton_UP, "上一页", this.simpleButton_UP_Click);
+            Pay.SetButton(this.simpleButton_DOWN, "下一页", this.simpleButton_DOWN_Click);
+            Pay.SetButton(this.takeUpBtn, "外卖", null);
+            Pay.SetButton(this.simpleButton_return, "返 回", this.simpleButton_return_Click);
+            Pay.SetButton(this.simpleButton_confirm, "确 认", this.simpleButton_confirm_Click);
             actions.Controls.AddRange(new Control[] { this.simpleButton_confirm, this.simpleButton_return, this.takeUpBtn, this.simpleButton_DOWN, this.simpleButton_UP });
             this.channelTabPanel.Controls.AddRange(new Control[] { this.gridControl2, this.label8, this.label3, this.label9, actions });
 
@@ -125,32 +125,12 @@ namespace payment
             this.Resize += new System.EventHandler(this.Pay_Resize);
         }
 
-        private static void AddRow(TableLayoutPanel table, int row, Label caption, string text, Label value, Font font)
-        {
-            caption.Text = text;
-            caption.Font = font;
-            caption.Dock = value.Dock = DockStyle.Fill;
-            value.Font = font;
-            value.Text = "0.00";
-            value.TextAlign = ContentAlignment.MiddleRight;
-            table.Controls.Add(caption, 0, row);
-            table.Controls.Add(value, 1, row);
-        }
-
         private static void SetColumn(GridColumn column, string caption, string fieldName, int index)
         {
             column.Caption = caption;
             column.FieldName = fieldName;
             column.Visible = true;
             column.VisibleIndex = index;
-        }
-
-        private static void SetButton(SimpleButton button, string text, System.EventHandler click)
-        {
-            button.Text = text;
-            button.Dock = DockStyle.Right;
-            button.Width = 110;
-            if (click != null) button.Click += click;
         }
     }
 }

@@ -119,7 +119,6 @@ public class IPAddressAndPort
 
     public string Address { get; }
     public int Port { get; }
-    public override string ToString() => $"{Address}:{Port}";
 }
 
 /// <summary>Serves HTTP on the address; each request is handed to the callback on the thread pool.</summary>

@@ -1,5 +1,4 @@
 // Stand-in for the maker's ACL.Sys: program folder, plug-in loading and language names.
-using System.Globalization;
 using System.Reflection;
 
 namespace ACL.Sys;
@@ -26,29 +25,12 @@ public enum Languages
 {
     Unknown,
     English,
-    German,
-    French,
-    Spanish,
-    Italian
+    German
 }
 
 public static class Local
 {
-    /// <summary>An English language name ("German") or an ISO code ("de", "de-AT"); anything else is Unknown.</summary>
+    /// <summary>An English language name such as "German", in any case; anything else is Unknown.</summary>
     public static Languages ParseLanguage(string text)
-    {
-        if (string.IsNullOrWhiteSpace(text))
-            return Languages.Unknown;
-        if (Enum.TryParse<Languages>(text, true, out var language) && Enum.IsDefined(language))
-            return language;
-        try
-        {
-            var name = CultureInfo.GetCultureInfo(text).TwoLetterISOLanguageName;
-            return Enum.TryParse(CultureInfo.GetCultureInfo(name).EnglishName, out language) ? language : Languages.Unknown;
-        }
-        catch (CultureNotFoundException)
-        {
-            return Languages.Unknown;
-        }
-    }
+        => Enum.TryParse<Languages>(text, true, out var language) && Enum.IsDefined(language) ? language : Languages.Unknown;
 }

@@ -1,6 +1,6 @@
 ' スタブ: Microsoft DAO (Access データベースエンジン) の代わり。
 ' pay.mdb と名付けられた SQLite ファイルを Mono.Data.Sqlite で開き、プログラムの Access SQL をそのまま実行する。
-' Access の left() は SQLite の関数として登録する。パスワード引数は使わない。
+' Access の left() は SQLite の関数として登録する。QueryDef のパラメータは SQLite のパラメータとして渡す。パスワード引数は使わない。
 Imports System.Collections.Generic
 Imports Mono.Data.Sqlite
 
@@ -43,19 +43,19 @@ Namespace DAO
         End Sub
 
         Public Sub CommitTrans()
-            Dim done As Boolean = False
-            For Each db In openDbs
-                done = db.Finish(True) Or done
-            Next
-            If Not done Then Throw New InvalidOperationException("BeginTrans なしで CommitTrans が呼ばれました")
+            EndTrans(True, "CommitTrans")
         End Sub
 
         Public Sub Rollback()
+            EndTrans(False, "Rollback")
+        End Sub
+
+        Private Sub EndTrans(ByVal commit As Boolean, ByVal name As String)
             Dim done As Boolean = False
             For Each db In openDbs
-                done = db.Finish(False) Or done
+                done = db.Finish(commit) Or done
             Next
-            If Not done Then Throw New InvalidOperationException("BeginTrans なしで Rollback が呼ばれました")
+            If Not done Then Throw New InvalidOperationException("BeginTrans なしで " & name & " が呼ばれました")
         End Sub
 
         ''' <summary>
@@ -100,21 +100,30 @@ Namespace DAO
         End Function
 
         ''' <summary>
-        ''' SQLite では left はキーワードなので、文字列リテラルの外の left( を "left"( にする。
+        ''' SQL の文字列リテラルの外の部分だけを edit で書き換える。
         ''' </summary>
-        Friend Shared Function ToSqlite(ByVal sql As String) As String
+        Friend Shared Function OutsideLiterals(ByVal sql As String, ByVal edit As Func(Of String, String)) As String
             Dim parts() As String = sql.Split("'"c)
             For i As Integer = 0 To parts.Length - 1 Step 2
-                parts(i) = Text.RegularExpressions.Regex.Replace(parts(i), "\bleft\s*\(", """left""(", _
-                                                                 Text.RegularExpressions.RegexOptions.IgnoreCase)
+                parts(i) = edit(parts(i))
             Next
             Return String.Join("'", parts)
         End Function
 
-        Private Function Command(ByVal sql As String) As SqliteCommand
+        ''' <summary>
+        ''' SQLite では left はキーワードなので、文字列リテラルの外の left( を "left"( にする。
+        ''' params があれば @名前 のパラメータとして渡す。
+        ''' </summary>
+        Private Function Command(ByVal sql As String, Optional ByVal params As Dictionary(Of String, Parameter) = Nothing) As SqliteCommand
             Dim cmd = conn.CreateCommand()
-            cmd.CommandText = ToSqlite(sql)
+            cmd.CommandText = OutsideLiterals(sql, Function(part) Text.RegularExpressions.Regex.Replace(part, "\bleft\s*\(", """left""(", _
+                                                                                                      Text.RegularExpressions.RegexOptions.IgnoreCase))
             cmd.Transaction = trans
+            If params IsNot Nothing Then
+                For Each p As KeyValuePair(Of String, Parameter) In params
+                    cmd.Parameters.AddWithValue("@" & p.Key, p.Value.Value)
+                Next
+            End If
             Return cmd
         End Function
 
@@ -128,10 +137,18 @@ Namespace DAO
         End Function
 
         Public Sub Execute(ByVal Query As String, Optional ByVal Options As Object = Nothing)
-            Using cmd = Command(Query)
+            Run(Query, Nothing)
+        End Sub
+
+        Friend Sub Run(ByVal sql As String, ByVal params As Dictionary(Of String, Parameter))
+            Using cmd = Command(sql, params)
                 cmd.ExecuteNonQuery()
             End Using
         End Sub
+
+        Public Function CreateQueryDef(Optional ByVal Name As String = "", Optional ByVal SQLText As String = "") As QueryDef
+            Return New QueryDef(Me, SQLText)
+        End Function
 
         ''' <summary>
         ''' 表の一覧。SQLite の内部表は Attributes がゼロでない (DAO のシステムオブジェクトと同じ扱い)。
@@ -216,6 +233,40 @@ Namespace DAO
         Friend Sub New(ByVal value As Object)
             Me.Value = value
         End Sub
+    End Class
+
+    ''' <summary>
+    ''' パラメータ付きのクエリ。SQL の中のパラメータ名 (文字列リテラルの外) を値に結び付けて実行する。
+    ''' </summary>
+    Public Class QueryDef
+        Private ReadOnly db As Database
+        Private ReadOnly sqlText As String
+        Private ReadOnly params As New Dictionary(Of String, Parameter)
+
+        Friend Sub New(ByVal db As Database, ByVal sql As String)
+            Me.db = db
+            sqlText = sql
+        End Sub
+
+        Public ReadOnly Property Parameters(ByVal Name As String) As Parameter
+            Get
+                If Not params.ContainsKey(Name) Then params(Name) = New Parameter
+                Return params(Name)
+            End Get
+        End Property
+
+        Public Sub Execute(Optional ByVal Options As Object = Nothing)
+            db.Run(Database.OutsideLiterals(sqlText, Function(part)
+                                                         For Each name As String In params.Keys
+                                                             part = Text.RegularExpressions.Regex.Replace(part, "(?<![\w@])" & Text.RegularExpressions.Regex.Escape(name) & "(?!\w)", "@" & name)
+                                                         Next
+                                                         Return part
+                                                     End Function), params)
+        End Sub
+    End Class
+
+    Public Class Parameter
+        Public Value As Object
     End Class
 
     ''' <summary>

@@ -1,11 +1,6 @@
 using System;
-using System.Data;
 using System.Diagnostics;
-using System.IO;
 using System.Linq;
-using System.Net;
-using System.Net.Sockets;
-using Newtonsoft.Json.Linq;
 using PosCommons.Database;
 using PosHost;
 using Xunit;
@@ -16,24 +11,12 @@ namespace Plugin.Tests
     /// calls it, against the StoreServer stand-in started on a free loopback port for each test.</summary>
     public class MemberPayTests : IDisposable
     {
-        private const string Lines = "\"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 2, \"unitPrice\": 12.00 }, "
-            + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 1, \"unitPrice\": 8.50 } ]";
-
         private readonly Process server;
-        private readonly string address;
 
         public MemberPayTests()
         {
             Till.Open();
-            TcpListener free = new TcpListener(IPAddress.Loopback, 0);
-            free.Start();
-            address = "127.0.0.1:" + ((IPEndPoint)free.LocalEndpoint).Port;
-            free.Stop();
-            server = Host.StartStoreServer(address);
-            // the store's SYSTEM_PARAM rows and pos.ini point at this test's server
-            new DataBase().update("UPDATE SYSTEM_PARAM SET PARAM_VALUE = REPLACE(PARAM_VALUE, '127.0.0.1:18080', '" + address
-                + "'), REGEXP_STR = REPLACE(REGEXP_STR, '127.0.0.1:18080', '" + address + "')");
-            File.WriteAllText("pos.ini", File.ReadAllText("pos.ini").Replace("127.0.0.1:18080", address));
+            server = Till.Serve();
         }
 
         public void Dispose()
@@ -42,18 +25,9 @@ namespace Plugin.Tests
             server.WaitForExit();
         }
 
-        /// <summary>Posts a form to the StoreServer and reads its JSON answer.</summary>
-        private JObject Ask(string path, string form)
-        {
-            return JObject.Parse(PosCommons.NetWork.RestClient.TradePostRequest("http://" + address + "/" + path, form));
-        }
-
-        private decimal Balance(string payCode) => (decimal)Ask("payment/isPaymentCodeValid", "paymentCode=" + payCode)["result"]["totalAmount"];
-
-        private static string[] Pays(string order) => Till.Rows("SELECT PAYMENT_METHOD_TYPE_ID, MAX_AMOUNT FROM PAYMENT WHERE ORDER_ID=@id ORDER BY PAYMENT_METHOD_TYPE_ID", order)
-            .Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##")).ToArray();
-
-        private static string Crm(string member) => "{ \"mode\": \"paymentcrm\", \"partyId\": \"" + member + "\", " + Lines + " }";
+        /// <summary>A member's sale through Paymentcrm, with more of the sale panel's values.</summary>
+        private static string Crm(string member, string more = null) => "{ \"mode\": \"paymentcrm\", \"partyId\": \"" + member + "\", "
+            + (more == null ? "" : more + ", ") + Till.Lines + " }";
 
         [Fact]
         public void MemberStoredValue_IsDeductedOnConfirm()
@@ -61,8 +35,8 @@ namespace Plugin.Tests
             Cashier cashier = new Cashier(new[] { new[] { "会员支付" }, new[] { "会员储值付", "20", "880000000001" }, new[] { "常用支付" }, new[] { "现金", "12.5" }, new[] { "确 认" } });
             Till.Sell(Crm("13800000001"), cashier);
 
-            Assert.Equal(new[] { "CASH 12.5", "CRMMEMBERPAYMENTS 20" }, Pays(HostSale.LastOrderId));
-            Assert.Equal(180m, Balance("880000000001"));
+            Assert.Equal(new[] { "CASH 12.5", "CRMMEMBERPAYMENTS 20" }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal(180m, Till.Balance("880000000001"));
         }
 
         [Fact]
@@ -73,7 +47,7 @@ namespace Plugin.Tests
 
             Assert.Contains("会员余额不足", cashier.Messages);
             Assert.Null(HostSale.LastOrderId);
-            Assert.Equal(5m, Balance("880000000002"));
+            Assert.Equal(5m, Till.Balance("880000000002"));
         }
     
         [Fact]
@@ -81,10 +55,10 @@ namespace Plugin.Tests
         {
             Cashier cashier = new Cashier(new[] { new[] { "移动支付", "10", "999" }, new[] { "移动支付", "10", "134567890123456789" }, new[] { "移动支付", "5" },
                 new[] { "现金", "22.5" }, new[] { "确 认" } });
-            Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
+            Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", cashier);
 
             Assert.Equal(new[] { "移动支付失败，付款码无效", "同一笔订单只能使用一次移动支付!" }, cashier.Messages);
-            Assert.Equal(new[] { "CASH 22.5", "MOBILEPAYMENTS 10" }, Pays(HostSale.LastOrderId));
+            Assert.Equal(new[] { "CASH 22.5", "MOBILEPAYMENTS 10" }, Till.Pays(HostSale.LastOrderId));
             Assert.Equal("1", Till.Rows("SELECT PLATFORM_TYPE FROM PAYMENT WHERE ORDER_ID=@id AND PAYMENT_METHOD_TYPE_ID='MOBILEPAYMENTS'", HostSale.LastOrderId).Rows[0][0]);
         }
 
@@ -93,12 +67,11 @@ namespace Plugin.Tests
         {
             Cashier cashier = new Cashier(new[] { new[] { "星河预存卡", "9000000009" }, new[] { "星河预存卡", "9000000002" }, new[] { "星河预存卡", "9000000001", "000000" },
                 new[] { "星河预存卡", "9000000001", "123456" }, new[] { "确 认" } });
-            Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
+            Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", cashier);
 
             Assert.Equal(new[] { "该卡不存在!", "该卡未激活不能使用!", "密码错误！" }, cashier.Messages);
-            Assert.Equal(new[] { "PRE_CARD 32.5" }, Pays(HostSale.LastOrderId));
-            JObject card = JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/card/queryCardStatus", "{\"cardId\":\"9000000001\"}"));
-            Assert.Equal(87.5m, (decimal)card["data"][0]["cashAmount"] + (decimal)card["data"][0]["rebateAmount"]);
+            Assert.Equal(new[] { "PRE_CARD 32.5" }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal(87.5m, Till.Card());
         }
 
         [Fact]
@@ -108,8 +81,8 @@ namespace Plugin.Tests
             Till.Sell(Crm("13800000001"), cashier);
 
             Assert.Equal(new[] { "支付码无效或已过期" }, cashier.Messages);
-            Assert.Equal(new[] { "CRM_PAYCODE 32.5" }, Pays(HostSale.LastOrderId));
-            Assert.Equal(167.5m, Balance("880000000001"));
+            Assert.Equal(new[] { "CRM_PAYCODE 32.5" }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal(167.5m, Till.Balance("880000000001"));
         }
     
         [Fact]
@@ -118,14 +91,12 @@ namespace Plugin.Tests
             Cashier cashier = new Cashier(new[] { new[] { "▼" }, new[] { "团购支付" }, new[] { "抖音券", "", "DY00000000000002" }, new[] { "抖音券", "", "DY00000000000001" },
                 new[] { "美团券", "", "100000000002" }, new[] { "美团券", "", "100000000001" }, new[] { "10元代金券", "", "2" }, new[] { "▲" }, new[] { "常用支付" },
                 new[] { "现金", "50" }, new[] { "确 认" } });
-            Till.Sell("{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 5, \"unitPrice\": 12.00 }, "
-                + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 4, \"unitPrice\": 8.50 } ] }", cashier);
+            Till.Sell(Till.BigSale, cashier);
 
             Assert.Equal(2, cashier.Notices.Count(n => n == "券码已使用"));
             // the coupons' values, the voucher 10 x 2
-            Assert.Equal(new[] { "CASH 50", "DJQ_PAY 20", "DYLK_PAY 30", "MEITUAN_PAY 25" }, Pays(HostSale.LastOrderId));
-            Assert.Equal("券码已使用", (string)JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/mark/api/coupon/douyin/consume",
-                "{\"shortUrl\":\"DY00000000000001\"}"))["msg"]);
+            Assert.Equal(new[] { "CASH 50", "DJQ_PAY 20", "DYLK_PAY 30", "MEITUAN_PAY 25" }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal("券码已使用", (string)Till.Post("mark/api/coupon/douyin/consume", "{\"shortUrl\":\"DY00000000000001\"}")["msg"]);
         }
 
         [Fact]
@@ -133,36 +104,31 @@ namespace Plugin.Tests
         {
             Cashier cashier = new Cashier(new[] { new[] { "券类支付" }, new[] { "券码核销", "", "YY0000000000000000002" }, new[] { "券码核销", "", "YY0000000000000000001" },
                 new[] { "券码核销", "", "100000000001" }, new[] { "常用支付" }, new[] { "现金", "50" }, new[] { "确 认" } });
-            Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
+            Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", cashier);
 
             Assert.Equal(new[] { "该券已在S002于2024-01-01 10:00:00，已核销", "单笔订单仅能使用一张优惠券！" }, cashier.Messages);
-            Assert.Equal(new[] { "CASH 50", "CRMQUAN_PAY_YY 15" }, Pays(HostSale.LastOrderId));
+            Assert.Equal(new[] { "CASH 50", "CRMQUAN_PAY_YY 15" }, Till.Pays(HostSale.LastOrderId));
         }
     
         [Fact]
         public void Takeaway_PaysTheWholeOrderOnceWithItsOrderNumber()
         {
             Cashier cashier = new Cashier(new[] { new[] { "外卖支付" }, new[] { "美团外卖", "", "" }, new[] { "美团外卖", "", "MT20261215001" }, new[] { "美团外卖" }, new[] { "确 认" } });
-            Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
+            Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", cashier);
 
             Assert.Equal(new[] { "请输入外卖单号!", "外卖支付只能使用一次!" }, cashier.Messages);
-            Assert.Equal(new[] { "MEITUAN_PLATFORM 32.5" }, Pays(HostSale.LastOrderId));
+            Assert.Equal(new[] { "MEITUAN_PLATFORM 32.5" }, Till.Pays(HostSale.LastOrderId));
             Assert.Equal("MT20261215001", Till.Rows("SELECT EXTERNAL_ID FROM ORDER_HEADER WHERE ORDER_ID=@id", HostSale.LastOrderId).Rows[0][0]);
         }
     
-        private static string Crm(string member, string more) => "{ \"mode\": \"paymentcrm\", \"partyId\": \"" + member + "\", " + more + ", " + Lines + " }";
-
-        private string[] FreeCoupons() => JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/coupontoziyan/usableCouponList", "{\"phone\":\"13800000001\"}"))["result"]
-                .Select(c => (string)c["couponCode"]).ToArray();
-
         [Fact]
         public void MemberCoupons_AreOfferedOnLoad_TheChosenOneIsConsumedOnConfirm()
         {
             Cashier cashier = new Cashier(new[] { new[] { "*", "确定" }, new[] { "现金", "30" }, new[] { "确 认" } });
             Till.Sell(Crm("13800000001", "\"isShare\": \"yes\""), cashier);
 
-            Assert.Equal(new[] { "CASH 30", "CRMQUAN_PAY 10" }, Pays(HostSale.LastOrderId));
-            Assert.Equal(new[] { "QC1002" }, FreeCoupons());
+            Assert.Equal(new[] { "CASH 30", "CRMQUAN_PAY 10" }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal(new[] { "QC1002" }, Till.FreeCoupons());
         }
 
         [Fact]
@@ -172,8 +138,8 @@ namespace Plugin.Tests
             Till.Sell(Crm("13800000001", "\"isShare\": \"yes\""), cashier);
 
             Assert.Equal(new[] { "券码无效或已使用!" }, cashier.Messages);
-            Assert.Equal(new[] { "CASH 30", "CRMQUAN_PAY 5" }, Pays(HostSale.LastOrderId));
-            Assert.Equal(new[] { "QC1001" }, FreeCoupons());
+            Assert.Equal(new[] { "CASH 30", "CRMQUAN_PAY 5" }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal(new[] { "QC1001" }, Till.FreeCoupons());
         }
 
         [Fact]
@@ -182,10 +148,10 @@ namespace Plugin.Tests
             Cashier cashier = new Cashier(new[] { new[] { "*", "积分", "10" }, new[] { "现金", "30" }, new[] { "确 认" } });
             Till.Sell(Crm("13800000001", "\"partyIntegral\": \"5000\""), cashier);
 
-            Assert.Equal(new[] { "CASH 30", "CRMJIFEN_PAY 10" }, Pays(HostSale.LastOrderId));
+            Assert.Equal(new[] { "CASH 30", "CRMJIFEN_PAY 10" }, Till.Pays(HostSale.LastOrderId));
             // 10.00 took 1000 of the 5000 points
-            Assert.Equal("会员积分不足", (string)Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=4001")["message"]);
-            Assert.Equal("0", (string)Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=4000")["status"]);
+            Assert.Equal("会员积分不足", (string)Till.Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=4001")["message"]);
+            Assert.Equal("0", (string)Till.Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=4000")["status"]);
         }
 
         [Fact]
@@ -206,9 +172,8 @@ namespace Plugin.Tests
             Till.Sell(Crm("13800000001"), cashier);
 
             Assert.Equal(new[] { "异业券不可用，已核销" }, cashier.Messages);
-            Assert.Equal(new[] { "CASH 20", "CRMQUAN_PAY_YY 15" }, Pays(HostSale.LastOrderId));
-            Assert.Equal("券码已使用", (string)JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/coupontoziyan/useCoupon",
-                "{\"cardCode\":\"YY0000000000000000001\",\"fee\":\"1\"}"))["msg"]);
+            Assert.Equal(new[] { "CASH 20", "CRMQUAN_PAY_YY 15" }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal("券码已使用", (string)Till.Post("coupontoziyan/useCoupon", "{\"cardCode\":\"YY0000000000000000001\",\"fee\":\"1\"}")["msg"]);
         }
 
         [Fact]
@@ -219,7 +184,7 @@ namespace Plugin.Tests
             Till.Sell("{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 5, \"unitPrice\": 12.00 } ] }", cashier);
 
             Assert.Contains("券码不存在或已使用", cashier.Notices);
-            Assert.Equal(new[] { "ALIPAY_PAY 40", "CASH 30" }, Pays(HostSale.LastOrderId));
+            Assert.Equal(new[] { "ALIPAY_PAY 40", "CASH 30" }, Till.Pays(HostSale.LastOrderId));
         }
 
         [Fact]
@@ -231,7 +196,7 @@ namespace Plugin.Tests
 
             Assert.Contains("签名校验失败", cashier.Messages);
             Assert.Null(HostSale.LastOrderId);
-            Assert.Equal(200m, Balance("880000000001"));
+            Assert.Equal(200m, Till.Balance("880000000001"));
         }
     }
 }

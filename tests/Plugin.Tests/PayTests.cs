@@ -15,9 +15,6 @@ namespace Plugin.Tests
     /// <summary>The jobs of a sale's payment, through Payment.Run as the host calls it, the cashier's touches on the Pay window.</summary>
     public class PayTests
     {
-        private const string Lines = "\"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 2, \"unitPrice\": 12.00 }, "
-            + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 1, \"unitPrice\": 8.50 } ]";
-
         private static string Labels(Pay p) => p.label_paid.Text + "/" + p.label_stillPay.Text + "/" + p.label1_change.Text;
 
         public PayTests()
@@ -35,7 +32,7 @@ namespace Plugin.Tests
                 .Then(p => Press(p, "▲", cashier)).Then(p => Press(p, "券类支付", cashier)).Then(p => tabs += " | " + Methods(p))
                 .Then(p => Press(p, "常用支付", cashier));
             cashier.Then(p => Press(p, "银行卡", cashier, "15")).Then(p => afterCard = Labels(p)).Then(p => Press(p, "确 认", cashier));
-            Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
+            Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", cashier);
 
             Assert.Equal("常用支付,券类支付,外卖支付,会员支付 | 团购支付,,, | 券码核销,米雅券", tabs);
             Assert.Equal("20.00/12.50/0.00", afterCash);
@@ -58,7 +55,7 @@ namespace Plugin.Tests
             string change = null;
             Cashier cashier = new Cashier(new[] { new[] { "现金", "10" }, new[] { "确 认" }, new[] { "现金", "1000" } });
             cashier.Then(p => change = Labels(p)).Then(p => Press(p, "确 认", cashier));
-            Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
+            Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", cashier);
 
             Assert.Equal("金额未满足!", cashier.Messages[0]);
             Assert.Contains("请确认是否现金收款“1000”元！", cashier.Messages);
@@ -77,7 +74,7 @@ namespace Plugin.Tests
                 .Then(p => Press(p, "全部清除", cashier)).Then(p => Press(p, "清除单行", cashier, "1"))
                 .Then(p => p.payList.Remove(settled)).Then(p => Press(p, "全部清除", cashier)).Then(p => afterAll = Labels(p) + " " + p.payList.Count)
                 .Then(p => Press(p, "返 回", cashier));
-            HostSale sale = Till.Sell("{ \"mode\": \"payment1\", " + Lines + " }", cashier);
+            HostSale sale = Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", cashier);
 
             Assert.Equal("10.00/22.50/0.00", afterOne);
             Assert.Contains("存在已核销成功条目，无法全部清除，请用单项清除未核销条目", cashier.Messages);
@@ -94,10 +91,8 @@ namespace Plugin.Tests
             Cashier cashier = new Cashier(new[] { new[] { "优惠" }, new[] { "小票减券" }, new[] { "现金", "4.30" }, new[] { "确 认" } });
             Till.Sell("{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P003\", \"productName\": \"柠檬茶\", \"saleNum\": 1, \"unitPrice\": 9.37 } ] }", cashier);
 
-            DataTable pays = Till.Rows("SELECT PAYMENT_METHOD_TYPE_ID, MAX_AMOUNT FROM PAYMENT WHERE ORDER_ID=@id ORDER BY PAYMENT_METHOD_TYPE_ID", HostSale.LastOrderId);
             // 9.37: the rounding discount takes the last cent digit (0.07), the ticket coupon its range of 5.00
-            Assert.Equal(new[] { "CASH 4.3", "PREFERENT_PAY 0.07", "XPJQ_PAY 5" },
-                pays.Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##")));
+            Assert.Equal(new[] { "CASH 4.3", "PREFERENT_PAY 0.07", "XPJQ_PAY 5" }, Till.Pays(HostSale.LastOrderId));
         }
 
         [Fact]
@@ -106,7 +101,7 @@ namespace Plugin.Tests
             string member = null;
             Cashier cashier = new Cashier(new string[0][]).Then(p => member = p.partyId);
             cashier.Then(p => Press(p, "现金", cashier, "40")).Then(p => Press(p, "确 认", cashier));
-            Till.Sell("{ \"mode\": \"payment\", \"partyId\": \"M0001\", " + Lines + " }", cashier);
+            Till.Sell("{ \"mode\": \"payment\", \"partyId\": \"M0001\", " + Till.Lines + " }", cashier);
 
             Assert.Equal("M0001", member);
             Assert.Single(Till.Rows("SELECT * FROM ORDER_HEADER WHERE ORDER_ID=@id", HostSale.LastOrderId).Rows);
@@ -116,7 +111,7 @@ namespace Plugin.Tests
         public void Paymentcrm_WithReservation_SavesTheReservation()
         {
             Cashier cashier = new Cashier(new[] { new[] { "现金", "40" }, new[] { "确 认" } });
-            Till.Sell("{ \"mode\": \"paymentcrm\", \"partyId\": \"M0001\", " + Lines
+            Till.Sell("{ \"mode\": \"paymentcrm\", \"partyId\": \"M0001\", " + Till.Lines
                 + ", \"reservation\": { \"qhr\": \"王小姐\", \"lxdh\": \"13800000000\", \"qhrq\": \"2026-12-16\" } }", cashier);
 
             string order = HostSale.LastOrderId;

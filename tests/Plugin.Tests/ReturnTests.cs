@@ -14,16 +14,13 @@ namespace Plugin.Tests
     /// Run.returnToPayment), the cashier's touches on the refund window.</summary>
     public class ReturnTests
     {
-        internal const string Items = "\"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 2, \"unitPrice\": 12.00 }, "
-            + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 1, \"unitPrice\": 8.50 } ]";
-
         private readonly string order;
 
         /// <summary>A sale of 32.50 paid with cash 20 (change 2.50) and bank card 15.</summary>
         public ReturnTests()
         {
             Till.Open();
-            Till.Sell("{ \"mode\": \"payment1\", " + Items + " }", new Cashier(new[] { new[] { "现金", "20" }, new[] { "银行卡", "15" }, new[] { "确 认" } }));
+            Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", new Cashier(new[] { new[] { "现金", "20" }, new[] { "银行卡", "15" }, new[] { "确 认" } }));
             order = HostSale.LastOrderId;
         }
 
@@ -36,8 +33,14 @@ namespace Plugin.Tests
 
         private static string Methods(ReturnsPay r) => string.Join(", ", r.returnPayList.Select(m => m.paymentMethodTypeId + " " + m.returnAmount.ToString("0.##")));
 
-        private static string Lines(ReturnsPay r) => string.Join(", ", r.payList.Select(p => p.payMethodTypeId + " " + p.maxAmount.ToString("0.##")))
-            + " | " + r.label_paid.Text + "/" + r.label_stillPay.Text;
+        /// <summary>The refund lines, as "method amount".</summary>
+        internal static string PayList(ReturnsPay r) => string.Join(", ", r.payList.Select(p => p.payMethodTypeId + " " + p.maxAmount.ToString("0.##")));
+
+        /// <summary>What the order's returns refunded, as "method amount".</summary>
+        internal static string[] Refunds(string orderId) => Till.Rows("SELECT r.STYLE, r.AMOUNT FROM REFUND_ORDER r JOIN RETURN_ORDER_HEAD h ON h.DOC_ID=r.DOC_ID "
+            + "WHERE h.ORDER_ID=@id ORDER BY r.STYLE", orderId).Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##")).ToArray();
+
+        private static string Lines(ReturnsPay r) => PayList(r) + " | " + r.label_paid.Text + "/" + r.label_stillPay.Text;
 
         [Fact]
         public void ReturnsPay_OpensWithTheAmountAndWhatEachMethodMayStillRefund()
@@ -97,8 +100,7 @@ namespace Plugin.Tests
             HostReturn ret = Refund(order, "returns", cashier);
 
             Assert.True(ret.saved);
-            DataTable refunds = Till.Rows("SELECT r.STYLE, r.AMOUNT FROM REFUND_ORDER r JOIN RETURN_ORDER_HEAD h ON h.DOC_ID=r.DOC_ID WHERE h.ORDER_ID=@id ORDER BY r.STYLE", order);
-            Assert.Equal(new[] { "CASH 17.5", "EFT_POS 15" }, refunds.Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##")));
+            Assert.Equal(new[] { "CASH 17.5", "EFT_POS 15" }, Refunds(order));
             Assert.Equal(2, new DataBase().GetDataTable("SELECT * FROM RECEIVE_ITEM").Rows.Count);
             Assert.Equal("1", Till.Rows("SELECT RETURN_APPLY_STATUS FROM ORDER_HEADER WHERE ORDER_ID=@id", order).Rows[0][0].ToString());
             Assert.Equal(new[] { "CASH 17.5", "EFT_POS 15" }, Till.Rows("SELECT PAYMENT_METHOD_TYPE_ID, RETURN_AMOUNT FROM PAYMENT WHERE ORDER_ID=@id ORDER BY 1", order)
@@ -118,7 +120,7 @@ namespace Plugin.Tests
         public MobileReturnTests()
         {
             Till.Open();
-            Till.Sell("{ \"mode\": \"payment1\", " + ReturnTests.Items + " }",
+            Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }",
                 new Cashier(new[] { new[] { "移动支付", "32.50", "134567890123456" + code++ }, new[] { "确 认" } }));
             order = HostSale.LastOrderId;
         }
@@ -154,18 +156,17 @@ namespace Plugin.Tests
     public class ServiceReturnTests : IDisposable
     {
         private readonly System.Diagnostics.Process server;
-        private readonly string address;
 
         public ServiceReturnTests()
         {
             Till.Open();
-            server = Till.Serve(out address);
+            server = Till.Serve();
         }
 
         /// <summary>A member's sale of 32.50 paid with stored value (pay code 880000000001, balance 200).</summary>
         private static string MemberSale()
         {
-            Till.Sell("{ \"mode\": \"paymentcrm\", \"partyId\": \"13800000001\", " + ReturnTests.Items + " }",
+            Till.Sell("{ \"mode\": \"paymentcrm\", \"partyId\": \"13800000001\", " + Till.Lines + " }",
                 new Cashier(new[] { new[] { "会员支付" }, new[] { "会员储值付", "32.50", "880000000001" }, new[] { "确 认" } }));
             return HostSale.LastOrderId;
         }
@@ -173,15 +174,13 @@ namespace Plugin.Tests
         /// <summary>A sale of 94.00 paid with a Douyin coupon 30, a Meituan coupon 25, two vouchers of 10 and cash 19.</summary>
         private static string CouponSale()
         {
-            Till.Sell("{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 5, \"unitPrice\": 12.00 }, "
-                + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 4, \"unitPrice\": 8.50 } ] }",
+            Till.Sell(Till.BigSale,
                 new Cashier(new[] { new[] { "▼" }, new[] { "团购支付" }, new[] { "抖音券", "", "DY00000000000001" }, new[] { "美团券", "", "100000000001" },
                     new[] { "10元代金券", "", "2" }, new[] { "▲" }, new[] { "常用支付" }, new[] { "现金", "19" }, new[] { "确 认" } }));
             return HostSale.LastOrderId;
         }
 
-        private string Douyin(string path) => (string)Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/mark/api/coupon/douyin/" + path,
-            "{\"shortUrl\":\"DY00000000000001\",\"code\":\"DY00000000000001\"}"))["msg"];
+        private static string Douyin(string path) => (string)Till.Post("mark/api/coupon/douyin/" + path, "{\"shortUrl\":\"DY00000000000001\",\"code\":\"DY00000000000001\"}")["msg"];
 
         [Fact]
         public void RefundButton_RevokesTheCoupon_CountsVouchers_AndFallsBackToCash()
@@ -189,7 +188,7 @@ namespace Plugin.Tests
             string order = CouponSale();
             string lines = null;
             Cashier cashier = new Cashier(new[] { new[] { "退款", "DYLK_PAY" }, new[] { "退款", "DJQ_PAY", "", "2" }, new[] { "退款", "MEITUAN_PAY", "25" } })
-                .OnReturns(r => lines = string.Join(", ", r.payList.Select(p => p.payMethodTypeId + " " + p.maxAmount.ToString("0.##"))) + " | " + r.label_stillPay.Text);
+                .OnReturns(r => lines = ReturnTests.PayList(r) + " | " + r.label_stillPay.Text);
             cashier.OnReturns(r => r.Close());
             ReturnTests.Refund(order, "returns", cashier);
 
@@ -199,34 +198,28 @@ namespace Plugin.Tests
             Assert.Equal("验券成功", Douyin("consume"));
         }
 
-        private decimal Card()
-        {
-            var card = Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/card/queryCardStatus", "{\"cardId\":\"9000000001\"}"))["data"][0];
-            return (decimal)card["cashAmount"] + (decimal)card["rebateAmount"];
-        }
-
         [Fact]
         public void Confirm_CreditsThePrepaidCard_AndReversesTheMembersBalance()
         {
-            Till.Sell("{ \"mode\": \"payment1\", " + ReturnTests.Items + " }", new Cashier(new[] { new[] { "星河预存卡", "9000000001", "123456" }, new[] { "确 认" } }));
-            decimal spent = Card();
+            Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", new Cashier(new[] { new[] { "星河预存卡", "9000000001", "123456" }, new[] { "确 认" } }));
+            decimal spent = Till.Card();
             HostReturn card = ReturnTests.Refund(HostSale.LastOrderId, "returns", new Cashier(new[] { new[] { "退款", "PRE_CARD" }, new[] { "确 认" } }));
             HostReturn member = ReturnTests.Refund(MemberSale(), "returns", new Cashier(new[] { new[] { "确 认" } }));
 
             Assert.True(card.saved);
-            Assert.Equal(spent + 32.5m, Card());
+            Assert.Equal(spent + 32.5m, Till.Card());
             Assert.True(member.saved);
-            Assert.Equal(200m, Balance());
+            Assert.Equal(200m, Till.Balance("880000000001"));
         }
 
         /// <summary>Returns the member's order, paid with cash 22.50 and what the Pay window's first touch (step "*") took, through ReturnsPay:
         /// the member's line that it restored, and whether the return was saved.</summary>
         private static string MemberLineReturned(string more, string[] first)
         {
-            Till.Sell("{ \"mode\": \"paymentcrm\", \"partyId\": \"13800000001\", " + more + ", " + ReturnTests.Items + " }",
+            Till.Sell("{ \"mode\": \"paymentcrm\", \"partyId\": \"13800000001\", " + more + ", " + Till.Lines + " }",
                 new Cashier(new[] { first, new[] { "现金", "22.5" }, new[] { "确 认" } }));
             string restored = null;
-            Cashier cashier = new Cashier(new string[0][]).OnReturns(r => restored = string.Join(", ", r.payList.Select(p => p.payMethodTypeId + " " + p.maxAmount.ToString("0.##"))));
+            Cashier cashier = new Cashier(new string[0][]).OnReturns(r => restored = ReturnTests.PayList(r));
             cashier.OnReturns(r => cashier.Press(r, new[] { "退款", "CASH", "22.50" })).OnReturns(r => cashier.Press(r, new[] { "确 认" }));
             bool saved = ReturnTests.Refund(HostSale.LastOrderId, "returns", cashier).saved;
             return restored + " " + saved;
@@ -237,29 +230,25 @@ namespace Plugin.Tests
         {
             Assert.Equal("CRMQUAN_PAY 10 True", MemberLineReturned("\"isShare\": \"yes\"", new[] { "*", "确定" }));
             // the sale took QC1001, the member's first coupon
-            Assert.Equal(new[] { "QC1001", "QC1002" }, Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/coupontoziyan/usableCouponList",
-                "{\"phone\":\"13800000001\"}"))["result"].Select(c => (string)c["couponCode"]));
+            Assert.Equal(new[] { "QC1001", "QC1002" }, Till.FreeCoupons());
             Assert.Equal("CRMJIFEN_PAY 10 True", MemberLineReturned("\"partyIntegral\": \"5000\"", new[] { "*", "积分", "10" }));
-            Assert.Equal("0", (string)Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.TradePostRequest("http://" + address + "/consumer/integralsubtract",
-                "partyId=13800000001&integralNumber=5000"))["status"]);
+            Assert.Equal("0", (string)Till.Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=5000")["status"]);
         }
 
         [Fact]
         public void RefundButton_RevokesAnAlipayCouponByItsUseOrder()
         {
-            Till.Sell("{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 5, \"unitPrice\": 12.00 }, "
-                + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 4, \"unitPrice\": 8.50 } ] }",
+            Till.Sell(Till.BigSale,
                 new Cashier(new[] { new[] { "▼" }, new[] { "团购支付" }, new[] { "支付宝券", "", "AL000000000000000000000000000000001" }, new[] { "▲" }, new[] { "常用支付" },
                     new[] { "现金", "54" }, new[] { "确 认" } }));
             string lines = null;
-            Cashier cashier = new Cashier(new[] { new[] { "退款", "ALIPAY_PAY" } }).OnReturns(r => lines = string.Join(", ", r.payList.Select(p => p.payMethodTypeId + " " + p.maxAmount.ToString("0.##"))));
+            Cashier cashier = new Cashier(new[] { new[] { "退款", "ALIPAY_PAY" } }).OnReturns(r => lines = ReturnTests.PayList(r));
             cashier.OnReturns(r => r.Close());
             ReturnTests.Refund(HostSale.LastOrderId, "returns", cashier);
 
             Assert.Equal("ALIPAY_PAY 40", lines);
             // revoked: the coupon may be used again
-            Assert.Equal("200", (string)Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + address + "/mark/alipayTG/certificationPrepareuse",
-                "{\"encryptedData\":\"AL000000000000000000000000000000001\"}"))["code"]);
+            Assert.Equal("200", (string)Till.Post("mark/alipayTG/certificationPrepareuse", "{\"encryptedData\":\"AL000000000000000000000000000000001\"}")["code"]);
         }
 
         [Fact]
@@ -282,9 +271,6 @@ namespace Plugin.Tests
             server.WaitForExit();
         }
 
-        private decimal Balance() => (decimal)Newtonsoft.Json.Linq.JObject.Parse(PosCommons.NetWork.RestClient.TradePostRequest(
-            "http://" + address + "/payment/isPaymentCodeValid", "paymentCode=880000000001"))["result"]["totalAmount"];
-
         [Fact]
         public void PayInRefundMode_RestoresTheMemberLine_AndConfirmReversesTheBalanceAndSaves()
         {
@@ -297,9 +283,8 @@ namespace Plugin.Tests
 
             Assert.Equal("CRMMEMBERPAYMENTS 32.5 | 32.50/0.00", restored);
             Assert.True(ret.saved);
-            Assert.Equal(200m, Balance());
-            Assert.Equal("CRMMEMBERPAYMENTS 32.5", string.Join(", ", Till.Rows("SELECT r.STYLE, r.AMOUNT FROM REFUND_ORDER r JOIN RETURN_ORDER_HEAD h ON h.DOC_ID=r.DOC_ID WHERE h.ORDER_ID=@id", order)
-                .Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##"))));
+            Assert.Equal(200m, Till.Balance("880000000001"));
+            Assert.Equal(new[] { "CRMMEMBERPAYMENTS 32.5" }, ReturnTests.Refunds(order));
         }
     }
 }

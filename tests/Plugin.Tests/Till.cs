@@ -2,7 +2,9 @@ using System;
 using System.Collections.Generic;
 using System.Data;
 using System.IO;
+using System.Linq;
 using System.Threading;
+using Newtonsoft.Json.Linq;
 using PosCommons.Database;
 using PosHost;
 
@@ -12,6 +14,14 @@ namespace Plugin.Tests
     /// host's sale run on one UI thread.</summary>
     internal static class Till
     {
+        /// <summary>The sale's lines: two milk teas and an egg waffle, 32.50.</summary>
+        public const string Lines = "\"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 2, \"unitPrice\": 12.00 }, "
+            + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 1, \"unitPrice\": 8.50 } ]";
+
+        /// <summary>A bigger sale for the coupons: five milk teas and four egg waffles, 94.00.</summary>
+        public const string BigSale = "{ \"mode\": \"payment1\", \"items\": [ { \"productId\": \"P001\", \"productName\": \"招牌奶茶\", \"saleNum\": 5, \"unitPrice\": 12.00 }, "
+            + "{ \"productId\": \"P002\", \"productName\": \"鸡蛋仔\", \"saleNum\": 4, \"unitPrice\": 8.50 } ] }";
+
         public static void Open()
         {
             string dir = Path.Combine(Path.GetTempPath(), "pos-" + Guid.NewGuid().ToString("N"));
@@ -47,19 +57,45 @@ namespace Plugin.Tests
             if (error != null) throw error;
         }
 
+        /// <summary>The address of the StoreServer that Serve started.</summary>
+        public static string Address;
+
         /// <summary>Starts the StoreServer on a free loopback port and points the store's SYSTEM_PARAM rows and pos.ini at it.</summary>
-        public static System.Diagnostics.Process Serve(out string address)
+        public static System.Diagnostics.Process Serve()
         {
             System.Net.Sockets.TcpListener free = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
             free.Start();
-            address = "127.0.0.1:" + ((System.Net.IPEndPoint)free.LocalEndpoint).Port;
+            Address = "127.0.0.1:" + ((System.Net.IPEndPoint)free.LocalEndpoint).Port;
             free.Stop();
-            System.Diagnostics.Process server = Host.StartStoreServer(address);
-            new DataBase().update("UPDATE SYSTEM_PARAM SET PARAM_VALUE = REPLACE(PARAM_VALUE, '127.0.0.1:18080', '" + address
-                + "'), REGEXP_STR = REPLACE(REGEXP_STR, '127.0.0.1:18080', '" + address + "')");
-            File.WriteAllText("pos.ini", File.ReadAllText("pos.ini").Replace("127.0.0.1:18080", address));
+            System.Diagnostics.Process server = Host.StartStoreServer(Address);
+            new DataBase().update("UPDATE SYSTEM_PARAM SET PARAM_VALUE = REPLACE(PARAM_VALUE, '127.0.0.1:18080', '" + Address
+                + "'), REGEXP_STR = REPLACE(REGEXP_STR, '127.0.0.1:18080', '" + Address + "')");
+            File.WriteAllText("pos.ini", File.ReadAllText("pos.ini").Replace("127.0.0.1:18080", Address));
             return server;
         }
+
+        /// <summary>Posts JSON to the StoreServer and reads its JSON answer.</summary>
+        public static JObject Post(string path, string json) => JObject.Parse(PosCommons.NetWork.RestClient.post("http://" + Address + "/" + path, json));
+
+        /// <summary>Posts a form to the StoreServer and reads its JSON answer.</summary>
+        public static JObject Ask(string path, string form) => JObject.Parse(PosCommons.NetWork.RestClient.TradePostRequest("http://" + Address + "/" + path, form));
+
+        /// <summary>What the member pay code (and its stored value) still holds on the StoreServer.</summary>
+        public static decimal Balance(string payCode) => (decimal)Ask("payment/isPaymentCodeValid", "paymentCode=" + payCode)["result"]["totalAmount"];
+
+        /// <summary>What the prepaid card 9000000001 holds on the StoreServer.</summary>
+        public static decimal Card()
+        {
+            JToken card = Post("card/queryCardStatus", "{\"cardId\":\"9000000001\"}")["data"][0];
+            return (decimal)card["cashAmount"] + (decimal)card["rebateAmount"];
+        }
+
+        /// <summary>The member 13800000001's coupons not used yet.</summary>
+        public static string[] FreeCoupons() => Post("coupontoziyan/usableCouponList", "{\"phone\":\"13800000001\"}")["result"].Select(c => (string)c["couponCode"]).ToArray();
+
+        /// <summary>The order's payment lines, as "method amount".</summary>
+        public static string[] Pays(string orderId) => Rows("SELECT PAYMENT_METHOD_TYPE_ID, MAX_AMOUNT FROM PAYMENT WHERE ORDER_ID=@id ORDER BY PAYMENT_METHOD_TYPE_ID", orderId)
+            .Rows.Cast<DataRow>().Select(r => r[0] + " " + Convert.ToDecimal(r[1]).ToString("0.##")).ToArray();
 
         public static DataTable Rows(string sql, string orderId)
         {

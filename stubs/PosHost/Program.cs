@@ -205,13 +205,17 @@ namespace PosHost
             OpenStore();
             SignIn();
             Application.EnableVisualStyles();
-            if (sale.mode.StartsWith("return") && args.Length > 1)
-                return Return(sale, args[1]);
             if (sale.cashier != null) new Cashier(sale.cashier).Start();
             // the store's back-end services (SYSTEM_PARAM and pos.ini point at this address)
             System.Diagnostics.Process server = StartStoreServer("127.0.0.1:18080");
-            try { sale.Pay(); }
+            try { return sale.mode.StartsWith("return") && args.Length > 1 ? Return(sale.mode, args[1]) : Sell(sale); }
             finally { if (server != null) server.Kill(); }
+        }
+
+        /// <summary>Pays the sale and prints what it saved.</summary>
+        public static int Sell(HostSale sale)
+        {
+            sale.Pay();
             if (HostSale.LastOrderId == null)
             {
                 Console.WriteLine(sale.returned ? "back to the sale, nothing saved" : "no order saved");
@@ -224,13 +228,10 @@ namespace PosHost
         }
 
         /// <summary>Refunds the order that a sale saved (the id on the command line) and prints what the return wrote.</summary>
-        public static int Return(HostSale file, string orderId)
+        public static int Return(string mode, string orderId)
         {
             HostReturn ret = new HostReturn(orderId);
-            if (file.cashier != null) new Cashier(file.cashier).Start();
-            System.Diagnostics.Process server = StartStoreServer("127.0.0.1:18080");
-            try { ret.Refund(file.mode); }
-            finally { if (server != null) server.Kill(); }
+            ret.Refund(mode);
             if (!ret.saved)
             {
                 Console.WriteLine(ret.back ? "back to the return screen, nothing saved" : "no return saved");

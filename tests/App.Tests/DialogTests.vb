@@ -91,16 +91,6 @@ Public Class Dialogs
         DirectCast(GetType(FileDialog).GetField("openSaveButton", Bf).GetValue(dlg), Button).PerformClick()
     End Sub
 
-    ''' <summary>画面の Private なイベント処理を呼ぶ。</summary>
-    Public Shared Sub Handler(ByVal form As Form, ByVal name As String)
-        form.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(form, {form, EventArgs.Empty})
-    End Sub
-
-    ''' <summary>メイン画面のメニューの処理を、利用者がメニューを選んだときと同じ引数で呼ぶ。</summary>
-    Public Function Menu(ByVal handler As String) As Action
-        Return Sub() P.Invoke(handler, P.Form, EventArgs.Empty)
-    End Function
-
     Public Sub Dispose() Implements IDisposable.Dispose
         P.Dispose()
         P.UiThread.Join(30000)
@@ -145,6 +135,13 @@ Public Class DialogTests
         P.SelectTab(2)
     End Sub
 
+    ''' <summary>山田太郎と鈴木一郎を書き込み、依頼人一覧で山田太郎にだけ印を付ける。</summary>
+    Private Sub YamadaCheckedBesideSuzuki()
+        Requesters({"山田太郎", "ヤマダタロウ", "100-0005", "東京都千代田区", "丸の内", "12000"},
+                   {"鈴木一郎", "スズキイチロウ", "530-0001", "大阪府大阪市北区", "梅田", "5000"})
+        P.Run(Sub() F.yubinView.Items(Array.IndexOf(P.Names(F.yubinView), "山田太郎")).Checked = True)
+    End Sub
+
     Private Function History() As List(Of FETCHCLS.送付履歴)
         Dim list As New ArrayList
         P.Run(Sub() FETCHCLS.fetch送付履歴データ("select * from 送付履歴データ order by 作成日", list, False, True))
@@ -153,12 +150,10 @@ Public Class DialogTests
 
     <Fact>
     Public Sub Slip_PrintsTheCheckedRowsToPdfAndWritesTheirHistory()
-        Requesters({"山田太郎", "ヤマダタロウ", "100-0005", "東京都千代田区", "丸の内", "12000"},
-                   {"鈴木一郎", "スズキイチロウ", "530-0001", "大阪府大阪市北区", "梅田", "5000"})
-        P.Run(Sub() F.yubinView.Items(Array.IndexOf(P.Names(F.yubinView), "山田太郎")).Checked = True)
+        YamadaCheckedBesideSuzuki()
         Dim since = Now
         Dim listed As String() = Nothing
-        D.Open(Of frmyubinPrint)(D.Menu("toolstripPrintyubin_Click"),
+        D.Open(Of frmyubinPrint)(P.Press("toolstripPrintyubin_Click"),
                                  Sub(w)
                                      listed = w.printView.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray()
                                      w.btnPrint.PerformClick()
@@ -186,12 +181,12 @@ Public Class DialogTests
         P.SelectTab(3)
         Dim since = Now
         Dim shown As String() = Nothing
-        Dim msgs = D.Open(Of frmLabelPrint)(D.Menu("toolstripPrintLabel_Click"),
+        Dim msgs = D.Open(Of frmLabelPrint)(P.Press("toolstripPrintLabel_Click"),
                                             Sub(w)
                                                 shown = {w.txt印刷対象.Text, CStr(w.chk差出人.Enabled)}
                                                 w.cmbStart.SelectedIndex = 11
                                                 w.chk差出人.Checked = True
-                                                Dialogs.Handler(w, "toolStriItemPrint_Click")
+                                                Program.Handler(w, "toolStriItemPrint_Click")
                                                 w.Dispose()
                                             End Sub)
         Assert.Equal({"14", "True"}, shown)
@@ -215,10 +210,8 @@ Public Class DialogTests
 
     <Fact>
     Public Sub Excel_WritesSlipAddressAndHistorySheetsOfTheFlaggedRows()
-        Requesters({"山田太郎", "ヤマダタロウ", "100-0005", "東京都千代田区", "丸の内", "12000"},
-                   {"鈴木一郎", "スズキイチロウ", "530-0001", "大阪府大阪市北区", "梅田", "5000"})
-        P.Run(Sub() F.yubinView.Items(Array.IndexOf(P.Names(F.yubinView), "山田太郎")).Checked = True)
-        Assert.Equal({"払込取扱票データをエクセルに出力します"}, P.Answer(D.Menu("toolstripExcelyubin_Click"), DialogResult.Yes))
+        YamadaCheckedBesideSuzuki()
+        Assert.Equal({"払込取扱票データをエクセルに出力します"}, P.Answer(P.Press("toolstripExcelyubin_Click"), DialogResult.Yes))
         Dim xml = Sheet()
         Assert.Contains(">払込取扱票<", xml)
         Assert.Contains(">依頼人名<", xml)
@@ -227,7 +220,7 @@ Public Class DialogTests
         Assert.Contains("x:Orientation=""Landscape""", xml)
 
         P.SelectTab(3)
-        P.Answer(D.Menu("toolstripExcelAtena_Click"), DialogResult.Yes)
+        P.Answer(P.Press("toolstripExcelAtena_Click"), DialogResult.Yes)
         xml = Sheet()
         Assert.Contains(">宛先データ一覧表<", xml)
         Assert.Contains(">山田太郎<", xml)
@@ -235,7 +228,7 @@ Public Class DialogTests
 
         P.Run(Sub() FETCHCLS.exeSQL("insert into 送付履歴データ values ('2026/01/10','鈴木一郎','スズキイチロウ','530-0001','大阪府大阪市北区梅田','06-0000-0000',5000,'0')"))
         P.SelectTab(4)
-        P.Answer(D.Menu("toolstripExcelHikae_Click"), DialogResult.Yes)
+        P.Answer(P.Press("toolstripExcelHikae_Click"), DialogResult.Yes)
         xml = Sheet()
         Assert.Contains(">払込票送付履歴<", xml)
         Assert.Contains(">2026/01/10<", xml)
@@ -251,7 +244,7 @@ Public Class DialogTests
     ''' <summary>インポート画面で CSV を選び、列を対応付け、プレビューの行の色を colors に入れてからインポートする。</summary>
     Private Function Import(ByVal file As String, ByRef colors As String()) As String()
         Dim previewColors As String() = Nothing
-        Dim msgs = D.Open(Of frmImportData)(Sub() P.Invoke("btnImp_Click", F, EventArgs.Empty),
+        Dim msgs = D.Open(Of frmImportData)(P.Press("btnImp_Click"),
                                             Sub(w)
                                                 D.When(Function(f) f.GetType().GetFields(BindingFlags.Instance Or BindingFlags.NonPublic).Any(Function(fi) TypeOf fi.GetValue(f) Is FileDialog),
                                                        Sub(f) Dialogs.PickFile(f, file))
@@ -261,9 +254,9 @@ Public Class DialogTests
                                                     w.cmbフリガナ.SelectedIndex = 2 : w.cmb郵便番号.SelectedIndex = 3 : w.cmb住所１.SelectedIndex = 4
                                                     w.cmb住所２.SelectedIndex = 5 : w.cmb電話番号.SelectedIndex = 6 : w.cmb金額.SelectedIndex = 6
                                                     w.tabPage.SelectedIndex = 1
-                                                    Dialogs.Handler(w, "tabPage_Click")
+                                                    Program.Handler(w, "tabPage_Click")
                                                     previewColors = w.dataView.Items.Cast(Of ListViewItem).Select(Function(i) i.BackColor.Name).ToArray()
-                                                    Dialogs.Handler(w, "toolstripUpd_Click")
+                                                    Program.Handler(w, "toolstripUpd_Click")
                                                 End If
                                                 w.Dispose()
                                             End Sub)
@@ -272,9 +265,7 @@ Public Class DialogTests
     End Function
 
     Private Function Names() As String()
-        Dim list As New ArrayList
-        P.Run(Sub() FETCHCLS.fetch依頼人データ("select * from 依頼人データ order by データNo", list))
-        Return list.Cast(Of FETCHCLS.依頼人).Select(Function(r) r.依頼人名 & " " & r.フリガナ & " " & r.金額).ToArray()
+        Return P.Rows().Select(Function(r) r.依頼人名 & " " & r.フリガナ & " " & r.金額).ToArray()
     End Function
 
     <Fact>
@@ -302,12 +293,12 @@ Public Class DialogTests
     Public Sub ZipSearch_PrefectureCityAndTownGiveThePostcodeForTheEntryAndSubscriberTabs()
         For Each page In {0, 1}
             P.SelectTab(page)
-            D.Open(Of frmZipSearch)(Sub() P.Invoke("btnSearch_Click", F, EventArgs.Empty),
+            D.Open(Of frmZipSearch)(P.Press("btnSearch_Click"),
                                     Sub(w)
                                         w.cmbKen.SelectedItem = "東京都"
                                         w.cmbShi.SelectedItem = "千代田区"
                                         w.listCho.SelectedItem = "丸の内"
-                                        Dialogs.Handler(w, "listCho_Click")
+                                        Program.Handler(w, "listCho_Click")
                                         w.cmdOk.PerformClick()
                                     End Sub)
             If page = 0 Then
@@ -321,7 +312,7 @@ Public Class DialogTests
 
     ''' <summary>バックアップ画面で保存先を選び (選択画面の代わりに入力し)、上書きの指定をしてコピーする。</summary>
     Private Function Backup(ByVal dir As String, ByVal overwrite As Boolean) As String()
-        Return D.Open(Of frmDbBack)(D.Menu("toolstripBackUp_Click"),
+        Return D.Open(Of frmDbBack)(P.Press("toolstripBackUp_Click"),
                                     Sub(w)
                                         w.txtPath.Text = dir : w.btnCopy.Enabled = True : w.chkDup.Checked = overwrite
                                         w.btnCopy.PerformClick()
@@ -354,7 +345,7 @@ Public Class DialogTests
                                     "insert into 送付履歴データ values ('2026/01/11','加藤次郎','カトウジロウ','160-0022','東京都新宿区','03',8000,'0')"))
         P.SelectTab(4)
         Assert.Equal(3, P.Names(F.rirekiView).Length)
-        Dim msgs = D.Open(Of frmrirekiDel)(D.Menu("toolstripDel_Click"),
+        Dim msgs = D.Open(Of frmrirekiDel)(P.Press("toolstripDel_Click"),
                                            Sub(w)
                                                w.cmbNen.SelectedItem = "2026"
                                                w.cmbMonth.SelectedItem = "01"
@@ -372,7 +363,7 @@ Public Class DialogTests
     <Fact>
     Public Sub Help_OpensTheHelpPageCreatesTheShortcutAndShowsTheVersion()
         Dim help As String() = Nothing
-        D.Open(Of frmhelpWeb)(D.Menu("toolstripHelpR_Click"),
+        D.Open(Of frmhelpWeb)(P.Press("toolstripHelpR_Click"),
                               Sub(w)
                                   help = {w.Text, w.WebBrowser.Dock.ToString()}
                                   w.Close()
@@ -382,13 +373,13 @@ Public Class DialogTests
 
         Dim desktop = IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory), "payMent.desktop")
         If IO.File.Exists(desktop) Then IO.File.Delete(desktop)
-        Assert.Equal({"デスクトップにショートカットを作成します"}, P.Answer(D.Menu("toolstripHelpShortCut_Click"), DialogResult.Yes))
+        Assert.Equal({"デスクトップにショートカットを作成します"}, P.Answer(P.Press("toolstripHelpShortCut_Click"), DialogResult.Yes))
         Dim entry = IO.File.ReadAllText(desktop)
         Assert.Contains("Exec=mono """ & Application.ExecutablePath & """", entry)
         IO.File.Delete(desktop)
 
         Dim version As String = Nothing
-        D.Open(Of frmVer)(D.Menu("toolstripVer_Click"),
+        D.Open(Of frmVer)(P.Press("toolstripVer_Click"),
                           Sub(w)
                               version = String.Join(" ", w.Controls.OfType(Of Label).Select(Function(l) l.Text))
                               w.Close()

@@ -26,13 +26,7 @@ Public Class JobTests
     End Sub
 
     Private Function Save() As String()
-        Return P.Answer(Sub() P.Invoke("toolstripItemSave_Click", F, EventArgs.Empty), DialogResult.Yes)
-    End Function
-
-    Private Function Rows() As List(Of FETCHCLS.依頼人)
-        Dim list As New ArrayList
-        P.Run(Sub() FETCHCLS.fetch依頼人データ("select * from 依頼人データ order by データNo", list))
-        Return list.Cast(Of FETCHCLS.依頼人).ToList()
+        Return P.Answer(P.Press("toolstripItemSave_Click"), DialogResult.Yes)
     End Function
 
     <Fact>
@@ -54,7 +48,7 @@ Public Class JobTests
         Assert.Equal({"東京都千代田区", "丸の内"}, P.Run(Function() New String() {F.txt住所１.Text, F.txt住所２.Text}))
 
         Save()
-        Dim saved = Rows().Single()
+        Dim saved = P.Rows().Single()
         Assert.Equal({"山田太郎", "ヤマダタロウ", "東京都千代田区", "丸の内"}, {saved.依頼人名, saved.フリガナ, saved.住所１, saved.住所２})
         Assert.Equal(12000L, saved.金額)
         Assert.Equal("", P.Run(Function() F.txt依頼人名.Text))
@@ -65,13 +59,13 @@ Public Class JobTests
         Assert.Equal("12,000", P.Run(Function() F.txt金額.Text))
         P.Run(Sub() F.txt金額.Text = "15000")
         Save()
-        Dim updated = Rows().Single()
+        Dim updated = P.Rows().Single()
         Assert.Equal(saved.データNo, updated.データNo)
         Assert.Equal(15000L, updated.金額)
 
         Fill("佐藤花子", "さとうはなこ", "", "東京都新宿区", "", "03-0000-0000", "100")
         Assert.Equal({"郵便番号が未入力です"}, Save())
-        Assert.Single(Rows())
+        Assert.Single(P.Rows())
 
         Assert.Equal({"データをクリアします、よろしいですか"}, P.Answer(Sub() F.btnClear.PerformClick(), DialogResult.Yes))
         Assert.Equal("", P.Run(Function() F.txt依頼人名.Text & F.txt住所１.Text & F.txt電話番号.Text & F.txt金額.Text))
@@ -81,9 +75,9 @@ Public Class JobTests
     Public Sub B2_Entry_RefusesAnAmountThatIsNotANumber()
         P.SelectTab(0)
         Fill("佐藤花子", "さとうはなこ", "160-0022", "東京都新宿区", "", "03-0000-0000", "百円")
-        Dim before = Rows().Count
+        Dim before = P.Rows().Count
         Assert.Equal({"金額を数値で入力して下さい"}, Save())
-        Assert.Equal(before, Rows().Count)
+        Assert.Equal(before, P.Rows().Count)
     End Sub
 
     <Fact>
@@ -114,7 +108,7 @@ Public Class JobTests
         Next
 
         P.SelectTab(2)
-        Assert.Equal(Rows().Count, P.Names(F.yubinView).Length)
+        Assert.Equal(P.Rows().Count, P.Names(F.yubinView).Length)
         P.Run(Sub() F.cmbKen.SelectedItem = "大阪府")
         Assert.Equal({"鈴木一郎", "後藤三郎", "鈴木一郎"}, P.Names(F.yubinView))
 
@@ -136,9 +130,9 @@ Public Class JobTests
         P.SelectTab(2)
         Dim index = Array.IndexOf(P.Names(F.yubinView), "佐藤花子")
         P.Run(Sub() F.yubinView.Items(index).Selected = True)
-        Assert.Equal({"【佐藤花子】を削除します、よろしいですか"}, P.Answer(Sub() P.Invoke("yubinView_DoubleClick", F, EventArgs.Empty), DialogResult.Yes))
+        Assert.Equal({"【佐藤花子】を削除します、よろしいですか"}, P.Answer(P.Press("yubinView_DoubleClick"), DialogResult.Yes))
         Assert.DoesNotContain("佐藤花子", P.Names(F.yubinView))
-        Assert.DoesNotContain("佐藤花子", Rows().Select(Function(r) r.依頼人名))
+        Assert.DoesNotContain("佐藤花子", P.Rows().Select(Function(r) r.依頼人名))
 
         P.Run(Sub() FETCHCLS.exeSQL("insert into 送付履歴データ values ('2026/01/10','鈴木一郎','スズキイチロウ','530-0001','大阪府大阪市北区1-1','06-0000-0000',5000,'0');" &
                                     "insert into 送付履歴データ values ('2026/01/11','加藤次郎','カトウジロウ','160-0022','東京都新宿区1-1','06-0000-0000',8000,'0');" &
@@ -153,7 +147,7 @@ Public Class JobTests
     <Fact>
     Public Sub Z_Close_CompactsTheDatabaseAndEndsTheProgram()
         Dim mdb As String = IO.Path.Combine(Program.Dir, "pay.mdb")
-        Dim count = Rows().Count
+        Dim count = P.Rows().Count
         Dim old As New Date(2000, 1, 1)
         IO.File.SetLastWriteTime(mdb, old)
         F.BeginInvoke(New Action(AddressOf F.Close))

@@ -50,14 +50,19 @@ Public Class Program
         Form.Invoke(a)
     End Sub
 
-    ''' <summary>画面の Private なハンドラを、利用者の操作と同じ引数で呼ぶ。</summary>
-    Public Sub Click(ByVal handler As String)
-        Run(Sub() Invoke(handler, Form, EventArgs.Empty))
+    ''' <summary>画面の Private なイベント処理を、利用者の操作と同じ引数で呼ぶ (その画面のスレッドで)。</summary>
+    Public Shared Sub Handler(ByVal form As Form, ByVal name As String)
+        form.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(form, {form, EventArgs.Empty})
     End Sub
 
-    Public Function Invoke(ByVal name As String, ParamArray args() As Object) As Object
-        Return GetType(frmpayMent).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(Form, args)
+    ''' <summary>メイン画面のイベント処理 (メニュー・ボタン・一覧の操作) を呼ぶ処理。Run や Answer に渡す。</summary>
+    Public Function Press(ByVal name As String) As Action
+        Return Sub() Handler(Form, name)
     End Function
+
+    Public Sub Click(ByVal name As String)
+        Run(Press(name))
+    End Sub
 
     ''' <summary>
     ''' 開いたメッセージボックスに reply で答え、本文を texts に残す (テストが止まらないよう常に動く)。
@@ -98,6 +103,13 @@ Public Class Program
     ''' <summary>一覧の各行の 1 列目。</summary>
     Public Function Names(ByVal view As ListView) As String()
         Return Run(Function() view.Items.Cast(Of ListViewItem).Select(Function(i) i.Text).ToArray())
+    End Function
+
+    ''' <summary>依頼人データの行 (データNo の順)。</summary>
+    Public Function Rows() As List(Of FETCHCLS.依頼人)
+        Dim list As New ArrayList
+        Run(Sub() FETCHCLS.fetch依頼人データ("select * from 依頼人データ order by データNo", list))
+        Return list.Cast(Of FETCHCLS.依頼人).ToList()
     End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -251,22 +251,21 @@ Namespace Excel
             Row1 = r1 : Col1 = c1 : Row2 = r2 : Col2 = c2
         End Sub
 
-        Private Iterator Function Each_() As IEnumerable(Of Cell)
+        ''' <summary>範囲のすべてのセルに apply を行う。</summary>
+        Friend Sub ForAll(ByVal apply As Action(Of Cell))
             For r As Integer = Row1 To Row2
                 For c As Integer = Col1 To Col2
-                    Yield ws.GetCell(r, c)
+                    apply(ws.GetCell(r, c))
                 Next
             Next
-        End Function
+        End Sub
 
         Public Property Value As Object
             Get
                 Return ws.GetCell(Row1, Col1).Value
             End Get
             Set(ByVal v As Object)
-                For Each c As Cell In Each_()
-                    c.Value = v
-                Next
+                ForAll(Sub(c) c.Value = v)
             End Set
         End Property
 
@@ -275,9 +274,7 @@ Namespace Excel
                 Return ws.GetCell(Row1, Col1).NumberFormat
             End Get
             Set(ByVal v As String)
-                For Each c As Cell In Each_()
-                    c.NumberFormat = v
-                Next
+                ForAll(Sub(c) c.NumberFormat = v)
             End Set
         End Property
 
@@ -286,9 +283,7 @@ Namespace Excel
                 Return ws.GetCell(Row1, Col1).HorizontalAlignment
             End Get
             Set(ByVal v As Integer)
-                For Each c As Cell In Each_()
-                    c.HorizontalAlignment = v
-                Next
+                ForAll(Sub(c) c.HorizontalAlignment = v)
             End Set
         End Property
 
@@ -336,12 +331,6 @@ Namespace Excel
                 Return New Font(Me)
             End Get
         End Property
-
-        Friend Sub SetFontSize(ByVal size As Double)
-            For Each c As Cell In Each_()
-                c.FontSize = size
-            Next
-        End Sub
 
         ''' <summary>"$A$1:$H$10" の形の番地。</summary>
         Public ReadOnly Property Address As String
@@ -399,7 +388,7 @@ Namespace Excel
             End Get
             Set(ByVal v As Double)
                 fontSize = v
-                rng.SetFontSize(v)
+                rng.ForAll(Sub(c) c.FontSize = v)
             End Set
         End Property
     End Class

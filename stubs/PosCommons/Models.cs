@@ -445,31 +445,9 @@ namespace PosCommons.Model.ReturnModel
         public string unit { get; set; }
     }
 
-    public class ReturnOrderDiscout
+    /// <summary>A return's line discount: the columns of the sale's OrderDiscout.</summary>
+    public class ReturnOrderDiscout : PosCommons.Model.ProductModel.OrderDiscout
     {
-        public string BAR_CODES { get; set; }
-        public string BASE_ENTRY { get; set; }
-        public DateTime CREATED_STAMP { get; set; }
-        public DateTime CREATED_TX_STAMP { get; set; }
-        public string DOC_ID { get; set; }
-        public string EXT_NO { get; set; }
-        public string IS_SYNC { get; set; }
-        public DateTime LAST_UPDATED_STAMP { get; set; }
-        public DateTime LAST_UPDATED_TX_STAMP { get; set; }
-        public string LINE_NO { get; set; }
-        public string LINE_NO_BASE_ENTRY { get; set; }
-        public DateTime POSTING_DATE { get; set; }
-        public string PRODUCT_ID { get; set; }
-        public string PRODUCT_NAME { get; set; }
-        public string PRODUCT_PROMO_ID { get; set; }
-        public decimal? PROMO_AMOUNT { get; set; }
-        public string PROMO_TYPE { get; set; }
-        public string SERIAL_NO { get; set; }
-        public string STORE_ID { get; set; }
-        public string UDP1 { get; set; }
-        public string UDP2 { get; set; }
-        public string UDP3 { get; set; }
-        public string UDP4 { get; set; }
     }
 
     public class ReturnOrderHeadModel

@@ -30,14 +30,10 @@ namespace payment
         public SimpleButton simpleButton1;
         public SimpleButton simpleButtonBtn;
         private readonly Pay pay;
-        private readonly List<SaleItem> saleItems;
-        private readonly string wholeOrderPrice;
 
         public CRMCouponWin(Pay pay, List<SaleItem> saleItems, string wholeOrderPrice)
         {
             this.pay = pay;
-            this.saleItems = saleItems;
-            this.wholeOrderPrice = wholeOrderPrice;
             InitializeComponent();
             foreach (CouponModel coupon in pay.couponList)
                 listView1.Items.Add(new ListViewItem(new[] { coupon.couponName, coupon.couponInterests.ToString("F2") }) { Tag = coupon });

@@ -71,7 +71,7 @@ namespace payment
             this.tableLayoutPanel1.RowCount = 4;
             AddRow(this.tableLayoutPanel1, 0, this.label2, "应付金额", this.label4, amount);
             AddRow(this.tableLayoutPanel1, 1, this.label7, "已付金额", this.label_paid, amount);
-            AddRow(this.tableLayoutPanel1, 2, this.label8, "还需支付", this.label_stillPay, amount);
+            AddRow(this.tableLayoutPanel1, 2, this.label3, "还需支付", this.label_stillPay, amount);
             AddRow(this.tableLayoutPanel1, 3, this.label10, "找    零", this.label1_change, amount);
             this.label4.Paint += new PaintEventHandler(this.label4_Paint);
             this.label_paid.Paint += new PaintEventHandler(this.label_paid_Paint);
@@ -104,6 +104,8 @@ namespace payment
             this.panel3_promoInfo.Controls.Add(this.listBox_promoInfo);
             this.label5.Dock = DockStyle.Bottom;
             this.label6.Dock = DockStyle.Bottom;
+            this.label8.Dock = DockStyle.Bottom;
+            this.label8.Text = "0.00";
             this.button1.Text = "上一页";
             this.button1.Dock = DockStyle.Left;
             this.button1.Click += new System.EventHandler(this.button1_Click);
@@ -112,9 +114,10 @@ namespace payment
             this.button2.Click += new System.EventHandler(this.button2_Click);
             this.tableLayoutPanel2.Dock = DockStyle.Bottom;
             this.tableLayoutPanel2.Height = 36;
+            this.tableLayoutPanel2.ColumnCount = 2;
             this.tableLayoutPanel2.Controls.Add(this.button1);
             this.tableLayoutPanel2.Controls.Add(this.button2);
-            this.panel2.Controls.AddRange(new Control[] { this.panel3_promoInfo, this.label13, this.label5, this.label6, this.tableLayoutPanel2 });
+            this.panel2.Controls.AddRange(new Control[] { this.panel3_promoInfo, this.label13, this.label8, this.label5, this.label6, this.tableLayoutPanel2 });
             this.panel1.Controls.AddRange(new Control[] { this.gridControl1, this.panel2, this.tableLayoutPanel1, this.label1 });
 
             // 右侧：类别页签、支付方式按钮、操作按钮
@@ -124,22 +127,25 @@ namespace payment
             this.tableLayoutPanel3.Dock = DockStyle.Fill;
             this.tableLayoutPanel3.ColumnCount = 5;
             this.tableLayoutPanel3.Controls.AddRange(new Control[] { this.categoryBtn1, this.categoryBtn2, this.categoryBtn3, this.categoryBtn4, this.upDownButton2 });
-            foreach (Control c in this.tableLayoutPanel3.Controls) c.Dock = DockStyle.Fill;
+            this.tableLayoutPanel3.RowStyles.Add(new RowStyle(SizeType.Percent, 100f));
+            foreach (Control c in this.tableLayoutPanel3.Controls)
+            {
+                c.Dock = DockStyle.Fill;
+                this.tableLayoutPanel3.ColumnStyles.Add(new ColumnStyle(SizeType.Percent, 20f));
+            }
             this.upDownButton2.Load += new System.EventHandler(this.upDownButton2_Load);
             this.channelTabPanel.Controls.Add(this.tableLayoutPanel3);
             this.proBtnPan1.Dock = DockStyle.Fill;
             this.label9.Dock = DockStyle.Top;
-            this.label3.Dock = DockStyle.Top;
             Panel actions = new Panel();
             actions.Dock = DockStyle.Bottom;
             actions.Height = 64;
             SetButton(this.simpleButton_oneClear, "清除单行", this.simpleButton_oneClear_Click);
             SetButton(this.simpleButton_allClear, "全部清除", this.simpleButton_allClear_Click);
-            SetButton(this.takeUpBtn, "外卖", null);
             SetButton(this.simpleButton_return, "返 回", this.simpleButton_return_Click);
             SetButton(this.simpleButton_confirm, "确 认", this.simpleButton_confirm_Click);
-            actions.Controls.AddRange(new Control[] { this.simpleButton_confirm, this.simpleButton_return, this.takeUpBtn, this.simpleButton_allClear, this.simpleButton_oneClear });
-            this.storeChannelPanel.Controls.AddRange(new Control[] { this.proBtnPan1, this.label3, this.label9, this.channelTabPanel, actions });
+            actions.Controls.AddRange(new Control[] { this.simpleButton_confirm, this.simpleButton_return, this.simpleButton_allClear, this.simpleButton_oneClear });
+            this.storeChannelPanel.Controls.AddRange(new Control[] { this.proBtnPan1, this.label9, this.channelTabPanel, actions });
 
             this.ClientSize = new Size(1024, 640);
             this.Controls.Add(this.storeChannelPanel);
@@ -159,6 +165,7 @@ namespace payment
             value.Font = font;
             value.Text = "0.00";
             value.TextAlign = ContentAlignment.MiddleRight;
+            table.RowStyles.Add(new RowStyle(SizeType.Percent, 100f / table.RowCount));
             table.Controls.Add(caption, 0, row);
             table.Controls.Add(value, 1, row);
         }

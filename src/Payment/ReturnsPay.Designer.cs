@@ -109,10 +109,9 @@ namespace payment
             actions.Height = 64;
             Pay.SetButton(this.simpleButton_UP, "上一页", this.simpleButton_UP_Click);
             Pay.SetButton(this.simpleButton_DOWN, "下一页", this.simpleButton_DOWN_Click);
-            Pay.SetButton(this.takeUpBtn, "外卖", null);
             Pay.SetButton(this.simpleButton_return, "返 回", this.simpleButton_return_Click);
             Pay.SetButton(this.simpleButton_confirm, "确 认", this.simpleButton_confirm_Click);
-            actions.Controls.AddRange(new Control[] { this.simpleButton_confirm, this.simpleButton_return, this.takeUpBtn, this.simpleButton_DOWN, this.simpleButton_UP });
+            actions.Controls.AddRange(new Control[] { this.simpleButton_confirm, this.simpleButton_return, this.simpleButton_DOWN, this.simpleButton_UP });
             this.channelTabPanel.Controls.AddRange(new Control[] { this.gridControl2, this.label8, this.label3, this.label9, actions });
 
             this.ClientSize = new Size(1024, 640);

@@ -60,7 +60,14 @@ namespace DevExpress.XtraGrid
             get { return Binding.DataSource; }
             set
             {
+                bool changed = !ReferenceEquals(Binding.DataSource, value);
                 Binding.DataSource = value;
+                // Mono's DataGridView loses the ties of its columns to the rows' properties when the list changes: bind anew
+                if (changed)
+                {
+                    base.DataSource = null;
+                    base.DataSource = Binding;
+                }
                 RefreshDataSource();
             }
         }
@@ -95,7 +102,6 @@ namespace DevExpress.XtraGrid.Columns
     {
         private string caption = "";
         private string fieldName = "";
-        private bool visible;
         private int visibleIndex = -1;
         private int width = 75;
         private RepositoryItem columnEdit;
@@ -107,7 +113,12 @@ namespace DevExpress.XtraGrid.Columns
         /// <summary>The property of the data source's rows that the column shows.</summary>
         public string FieldName { get { return fieldName; } set { fieldName = value; Changed(); } }
 
-        public bool Visible { get { return visible; } set { visible = value; Changed(); } }
+        /// <summary>A column is shown while its VisibleIndex is 0 or more; showing one puts it last.</summary>
+        public bool Visible
+        {
+            get { return visibleIndex >= 0; }
+            set { if (value != Visible) VisibleIndex = value ? (View?.Columns.Count(c => c.Visible) ?? 0) : -1; }
+        }
 
         public int VisibleIndex { get { return visibleIndex; } set { visibleIndex = value; Changed(); } }
 

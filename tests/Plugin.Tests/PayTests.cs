@@ -26,8 +26,9 @@ namespace Plugin.Tests
         public void Payment1_CashAndCard_SavesTheOrderOpensTheDrawerAndPrints()
         {
             string tabs = null, afterCash = null, afterCard = null;
+            string[] hidden = null;
             Cashier cashier = new Cashier(new[] { new[] { "现金", "20" } })
-                .Then(p => afterCash = Labels(p));
+                .Then(p => afterCash = Labels(p) + " " + Till.Shown(p.gridControl1)).Then(p => hidden = Till.Hidden(p));
             cashier.Then(p => tabs = Tabs(p)).Then(p => Press(p, "▼", cashier)).Then(p => tabs += " | " + Tabs(p))
                 .Then(p => Press(p, "▲", cashier)).Then(p => Press(p, "券类支付", cashier)).Then(p => tabs += " | " + Methods(p))
                 .Then(p => Press(p, "常用支付", cashier));
@@ -35,7 +36,8 @@ namespace Plugin.Tests
             Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", cashier);
 
             Assert.Equal("常用支付,券类支付,外卖支付,会员支付 | 团购支付,,, | 券码核销,米雅券", tabs);
-            Assert.Equal("20.00/12.50/0.00", afterCash);
+            Assert.Equal("20.00/12.50/0.00 1|现金|20|", afterCash);
+            Assert.Empty(hidden);
             Assert.Equal("35.00/0.00/2.50", afterCard);
             string order = HostSale.LastOrderId;
             Assert.NotNull(order);
@@ -70,9 +72,10 @@ namespace Plugin.Tests
             string afterOne = null, afterAll = null;
             PayItem settled = new PayItem { payItemIndex = 3, payMethod = "移动支付", payMethodTypeId = "MOBILEPAYMENTS", maxAmount = 1, isSuccess = true };
             Cashier cashier = new Cashier(new[] { new[] { "现金", "10" }, new[] { "银行卡", "5" }, new[] { "清除单行", "1" } });
-            cashier.Then(p => afterOne = Labels(p)).Then(p => p.payList.Add(settled))
+            // the lines change as the plug-in changes them: the list, then the grid read anew
+            cashier.Then(p => afterOne = Labels(p)).Then(p => { p.payList.Add(settled); p.gridControl1.RefreshDataSource(); })
                 .Then(p => Press(p, "全部清除", cashier)).Then(p => Press(p, "清除单行", cashier, "1"))
-                .Then(p => p.payList.Remove(settled)).Then(p => Press(p, "全部清除", cashier)).Then(p => afterAll = Labels(p) + " " + p.payList.Count)
+                .Then(p => { p.payList.Remove(settled); p.gridControl1.RefreshDataSource(); }).Then(p => Press(p, "全部清除", cashier)).Then(p => afterAll = Labels(p) + " " + p.payList.Count)
                 .Then(p => Press(p, "返 回", cashier));
             HostSale sale = Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", cashier);
 

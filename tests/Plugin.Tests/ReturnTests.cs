@@ -61,12 +61,15 @@ namespace Plugin.Tests
         public void RefundButton_CardChecksTheLimit_CashOpensTheKeypad_AndAnOverRefundIsRefused()
         {
             string afterCard = null, afterCash = null;
-            Cashier cashier = new Cashier(new[] { new[] { "退款", "EFT_POS" } }).OnReturns(r => afterCard = Lines(r) + " | " + Methods(r));
+            string[] hidden = null;
+            Cashier cashier = new Cashier(new[] { new[] { "退款", "EFT_POS" } }).OnReturns(r => afterCard = Lines(r) + " | " + Methods(r) + " | " + Till.Shown(r.gridControl1));
+            cashier.OnReturns(r => hidden = Till.Hidden(r));
             cashier.OnReturns(r => cashier.Press(r, new[] { "退款", "CASH", "40" })).OnReturns(r => afterCash = Lines(r));
             cashier.OnReturns(r => r.Close());
             Refund(order, "returns", cashier);
 
-            Assert.Equal("EFT_POS 15 | 15.00/17.50 | CASH 20", afterCard);
+            Assert.Equal("EFT_POS 15 | 15.00/17.50 | CASH 20 | 1|银行卡|15|撤销|修改", afterCard);
+            Assert.Empty(hidden);
             Assert.Contains("退货金额不能超过还需支付金额17.50", cashier.Messages);
             Assert.Equal("EFT_POS 15 | 15.00/17.50", afterCash);
         }

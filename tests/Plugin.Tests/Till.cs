@@ -49,13 +49,28 @@ namespace Plugin.Tests
             {
                 try { cashier.Start(); run(); }
                 catch (Exception e) { error = e; }
-                finally { cashier.Stop(); }
+                finally
+                {
+                    cashier.Stop();
+                    // a step that failed leaves its windows open: none is left for the next test's cashier
+                    foreach (System.Windows.Forms.Form window in System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().ToList())
+                        window.Dispose();
+                }
             });
             ui.SetApartmentState(ApartmentState.STA);
             ui.Start();
             ui.Join();
             if (error != null) throw error;
         }
+
+        /// <summary>The rows of a grid as the cashier sees them: "cell|cell" a row, rows joined by ";".</summary>
+        public static string Shown(System.Windows.Forms.DataGridView grid) => string.Join(";", grid.Rows.Cast<System.Windows.Forms.DataGridViewRow>()
+            .Select(r => string.Join("|", r.Cells.Cast<System.Windows.Forms.DataGridViewCell>().Select(c => c.FormattedValue))));
+
+        /// <summary>The captions and amounts of a window that do not fit in their place (too low for their font, or below their container's edge).</summary>
+        public static string[] Hidden(System.Windows.Forms.Control window) => window.Controls.Cast<System.Windows.Forms.Control>()
+            .SelectMany(c => (c.Visible && c.Text != "" && (c is System.Windows.Forms.Label || c is System.Windows.Forms.Button)
+                && (c.Height < c.Font.Height || c.Bottom > window.ClientSize.Height) ? new[] { c.Text } : new string[0]).Concat(Hidden(c))).ToArray();
 
         /// <summary>The address of the StoreServer that Serve started.</summary>
         public static string Address;

@@ -49,6 +49,26 @@ namespace Plugin.Tests
             Assert.Null(HostSale.LastOrderId);
             Assert.Equal(5m, Till.Balance("880000000002"));
         }
+
+        [Fact]
+        public void MemberBalance_TakenByPhoneNumOnLoad_IsDeductedOnConfirm()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "*", "手机号" }, new[] { "现金", "27.5" }, new[] { "确 认" } });
+            Till.Sell(Crm("13800000002", "\"memberLeftMoney\": \"5\", \"partyIntegral\": \"50\""), cashier);
+
+            Assert.Equal(new[] { "CASH 27.5", "CRMMEMBERPAYMENTS 5" }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal(0m, Till.Balance("880000000002"));
+        }
+
+        [Fact]
+        public void MemberBalance_LeftUnused_PaysNothingFromIt()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "*", "不使用余额" }, new[] { "现金", "32.5" }, new[] { "确 认" } });
+            Till.Sell(Crm("13800000002", "\"memberLeftMoney\": \"5\""), cashier);
+
+            Assert.Equal(new[] { "CASH 32.5" }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal(5m, Till.Balance("880000000002"));
+        }
     
         [Fact]
         public void MobilePay_TakesAValidCodeOncePerOrder()

@@ -1,44 +1,10 @@
 Namespace payMent
 ''' <summary>
-''' 払込取扱票の印刷画面 (印刷メニューの払込取扱票から開く)。
-''' flagSet で印を付けた依頼人を一覧にし、frmpayMent の印刷処理 (intPrint / printMei) で払込取扱票を印刷して、
-''' 印刷した依頼人を送付履歴データに書き込む。
+''' Slip print dialog, opened from the Print menu's slip item. Lists the requesters marked by
+''' flagSet, prints their slips through frmpayMent's print routines (intPrint / printMei) and writes
+''' the printed requesters to 送付履歴データ.
 ''' </summary>
 Public Class frmyubinPrint
-    Inherits System.Windows.Forms.Form
-
-    Friend lblCnt As New Label
-    Friend WithEvents printView As New ListView
-    Friend WithEvents btnPreview As New Button
-    Friend WithEvents btnPrint As New Button
-    Friend WithEvents btnEnd As New Button
-
-    Public Sub New()
-        Me.Text = "払込取扱票印刷"
-        Me.FormBorderStyle = FormBorderStyle.FixedSingle
-        Me.MaximizeBox = False
-        Me.StartPosition = FormStartPosition.CenterParent
-        Me.ClientSize = New Size(560, 330)
-        lblCnt.SetBounds(12, 10, 400, 20)
-        With printView
-            .SetBounds(12, 34, 536, 250)
-            .View = View.Details
-            .FullRowSelect = True
-            .Columns.Add("依頼人名", 130)
-            .Columns.Add("郵便番号", 70)
-            .Columns.Add("住所", 240)
-            .Columns.Add("金額", 80, HorizontalAlignment.Right)
-        End With
-        btnPreview.Text = "プレビュー(&V)"
-        btnPreview.SetBounds(260, 294, 92, 26)
-        btnPrint.Text = "印刷(&P)"
-        btnPrint.SetBounds(358, 294, 92, 26)
-        btnEnd.Text = "閉じる(&E)"
-        btnEnd.SetBounds(456, 294, 92, 26)
-        btnEnd.DialogResult = DialogResult.Cancel
-        Me.Controls.AddRange(New Control() {lblCnt, printView, btnPreview, btnPrint, btnEnd})
-        Me.CancelButton = btnEnd
-    End Sub
 
     Private Sub frmyubinPrint_VisibleChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.VisibleChanged
         If Not Me.Visible Then Exit Sub
@@ -91,7 +57,8 @@ Public Class frmyubinPrint
     End Sub
 
     ''' <summary>
-    ''' 印を付けた依頼人を送付履歴データに一つのトランザクションで書き込む (作成日は今日、削除フラグは "0")。
+    ''' Writes the marked requesters to 送付履歴データ in one transaction, dated today with
+    ''' 削除フラグ "0".
     ''' </summary>
     Private Function 履歴書込() As Boolean
         Dim engine As New DAO.DBEngine

@@ -17,9 +17,6 @@ Namespace Excel
         Private bookName As String
         Private blnVisible As Boolean
 
-        ''' <summary>最後に書き出したファイル。</summary>
-        Public Shared Property LastSaved As String
-
         Public ReadOnly Property Workbooks As Workbooks
             Get
                 Return New Workbooks(Me)
@@ -76,7 +73,6 @@ Namespace Excel
             sb.Append(body)
             sb.AppendLine("</Workbook>")
             IO.File.WriteAllText(file, sb.ToString, New UTF8Encoding(False))
-            LastSaved = file
             Console.WriteLine("Excel: " & file)
         End Sub
     End Class

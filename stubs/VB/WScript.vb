@@ -25,7 +25,7 @@ Namespace IWshRuntimeLibrary
         Public Property IconLocation As String
         Public Property WorkingDirectory As String
 
-        Public ReadOnly Property FullName As String
+        Private ReadOnly Property FullName As String
             Get
                 Return Path.ChangeExtension(link, ".desktop")
             End Get

@@ -202,9 +202,11 @@ Public Class DialogTests
         Assert.Contains("郵便商会", last)
     End Sub
 
+    ''' <summary>Excel の代わりがマイドキュメントに書き出した最新のブック (読んだら消す)。</summary>
     Private Function Sheet() As String
-        Dim xml = IO.File.ReadAllText(Excel.Application.LastSaved)
-        IO.File.Delete(Excel.Application.LastSaved)
+        Dim file = New IO.DirectoryInfo(Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments)).GetFiles("Book*_*.xml").OrderBy(Function(f) f.LastWriteTime).Last().FullName
+        Dim xml = IO.File.ReadAllText(file)
+        IO.File.Delete(file)
         Return xml
     End Function
 

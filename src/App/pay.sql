@@ -27,6 +27,11 @@ create table 送付履歴データ(
   金額 long not null,
   削除フラグ text not null);
 create index 送付履歴Ix on 送付履歴データ(作成日);
+-- 試用期限 (LIMIT_Z が空なら、初回起動時に limitSet が二か月後の日付を書く)
+create table MDBLOCK(
+  ID text not null,
+  LIMIT_Z text not null);
+insert into MDBLOCK values ('1', '');
 -- 郵便番号表 (いくつかの都道府県の抜粋)
 create table ziptb(
   zipcode text not null,

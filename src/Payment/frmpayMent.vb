@@ -55,6 +55,7 @@ Partial Public Class frmpayMent
 
 
             toolStripMenuSet(Me.ToolStrip)
+            limitSet(Nothing)
 
             '履歴テーブル作成
             If Not FETCHCLS.tbExist("送付履歴データ") Then

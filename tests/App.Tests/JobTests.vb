@@ -36,8 +36,46 @@ Public Class JobTests
                      P.Run(Function() F.ToolStrip.Items.Cast(Of ToolStripItem).Select(Function(i) i.Text).ToArray()))
         Threading.Thread.Sleep(300)
         Assert.True(IsDate(P.Run(Function() F.ToolStripStatusLabelDate.Text)))
+        Assert.EndsWith("まで試用できます。", P.Run(Function() F.ToolStripStatusLimit.Text))
         Assert.Equal({"全て", "北海道", "東京都", "神奈川県", "愛知県", "京都府", "大阪府", "福岡県"},
                      P.Run(Function() F.cmbKen.Items.Cast(Of Object).Select(Function(i) CStr(i)).ToArray()))
+    End Sub
+
+    <Fact>
+    Public Sub A2_Trial_PastItsEndTurnsSaveAndPrintOffAndOpensTheLogIn()
+        ' 期限切れの pay.mdb の写しを持つフォルダから、別のアプリケーションドメインで起動する
+        Dim dir = IO.Path.Combine(IO.Path.GetTempPath(), "payMent-expired")
+        Dialogs.Sh("rm", "-rf """ & dir & """")
+        Dialogs.Sh("cp", "-r """ & Program.Dir & """ """ & dir & """")
+        Dim db = New DAO.DBEngine().OpenDatabase(IO.Path.Combine(dir, "pay.mdb"))
+        db.Execute("update MDBLOCK set LIMIT_Z = '2000/01/01'")
+        db.Close()
+        Dim domain = AppDomain.CreateDomain("expired", Nothing, New AppDomainSetup With {.ApplicationBase = dir})
+        domain.DoCallBack(AddressOf StartExpired)
+        Assert.Equal({"評価期間が終了しました。", "評価期間が終了しました。", "False", "False"}, DirectCast(domain.GetData("shown"), String()))
+        AppDomain.Unload(domain)
+    End Sub
+
+    ''' <summary>起動中に開く frmlogIn を閉じるボタンで閉じ、その本文とメイン画面の状態を "shown" に残す。</summary>
+    Private Shared Sub StartExpired()
+        Dim logIn As String = Nothing
+        Dim closer As New Threading.Thread(Sub()
+                                               Do While logIn Is Nothing
+                                                   Threading.Thread.Sleep(200)
+                                                   Dim w = Application.OpenForms.OfType(Of frmlogIn)().FirstOrDefault(Function(f) f.Visible)
+                                                   If w IsNot Nothing Then
+                                                       w.Invoke(New Action(AddressOf w.btnEnd.PerformClick))
+                                                       logIn = w.lblMsg.Text
+                                                   End If
+                                               Loop
+                                           End Sub) With {.IsBackground = True}
+        closer.Start()
+        Dim p As New Program()
+        closer.Join(30000)
+        AppDomain.CurrentDomain.SetData("shown", p.Run(Function() New String() {logIn, p.Form.ToolStripStatusLimit.Text,
+                                                                              CStr(p.Form.ToolStrip.Items(0).Enabled), CStr(p.Form.ToolStrip.Items(2).Enabled)}))
+        p.Dispose()
+        p.UiThread.Join(30000)
     End Sub
 
     <Fact>

@@ -185,6 +185,9 @@ Partial Public Class frmpayMent
             errProc("frmpayMent_btnZipSearch_Click", ex.ToString)
         End Try
     End Sub
+    Private Sub txt郵便番号_TextChanged(sender As System.Object, e As System.EventArgs) Handles txt郵便番号.TextChanged
+        btnZipSearch.Enabled = True
+    End Sub
     Private Sub yubinTab_Click(sender As System.Object, e As System.EventArgs) Handles yubinTab.Click
 
         Dim 郡番 As String = Nothing

@@ -101,6 +101,11 @@ Public Class JobTests
         Assert.Equal(saved.データNo, updated.データNo)
         Assert.Equal(15000L, updated.金額)
 
+        ' 書き込みの後も次の依頼人の郵便番号で住所を引ける
+        Fill("佐藤花子", "さとうはなこ", "160-0022", "", "", "03-0000-0000", "100")
+        P.Run(Sub() F.btnZipSearch.PerformClick())
+        Assert.Equal({"東京都新宿区", "新宿"}, P.Run(Function() New String() {F.txt住所１.Text, F.txt住所２.Text}))
+
         Fill("佐藤花子", "さとうはなこ", "", "東京都新宿区", "", "03-0000-0000", "100")
         Assert.Equal({"郵便番号が未入力です"}, Save())
         Assert.Single(P.Rows())

@@ -55,6 +55,7 @@ Partial Public Class frmpayMent
 
 
             toolStripMenuSet(Me.ToolStrip)
+            limitSet(Nothing)
 
             '履歴テーブル作成
             If Not FETCHCLS.tbExist("送付履歴データ") Then
@@ -183,6 +184,9 @@ Partial Public Class frmpayMent
         Catch ex As Exception
             errProc("frmpayMent_btnZipSearch_Click", ex.ToString)
         End Try
+    End Sub
+    Private Sub txt郵便番号_TextChanged(sender As System.Object, e As System.EventArgs) Handles txt郵便番号.TextChanged
+        btnZipSearch.Enabled = True
     End Sub
     Private Sub yubinTab_Click(sender As System.Object, e As System.EventArgs) Handles yubinTab.Click
 

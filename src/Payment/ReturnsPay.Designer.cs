@@ -128,7 +128,6 @@ namespace payment
         {
             column.Caption = caption;
             column.FieldName = fieldName;
-            column.Visible = true;
             column.VisibleIndex = index;
         }
     }

@@ -4,6 +4,7 @@ using System.Data;
 using System.IO;
 using System.Linq;
 using System.Threading;
+using System.Windows.Forms;
 using Newtonsoft.Json.Linq;
 using PosCommons.Database;
 using PosHost;
@@ -53,7 +54,7 @@ namespace Plugin.Tests
                 {
                     cashier.Stop();
                     // a step that failed leaves its windows open: none is left for the next test's cashier
-                    foreach (System.Windows.Forms.Form window in System.Windows.Forms.Application.OpenForms.Cast<System.Windows.Forms.Form>().ToList())
+                    foreach (Form window in Application.OpenForms.Cast<Form>().ToList())
                         window.Dispose();
                 }
             });
@@ -64,12 +65,12 @@ namespace Plugin.Tests
         }
 
         /// <summary>The rows of a grid as the cashier sees them: "cell|cell" a row, rows joined by ";".</summary>
-        public static string Shown(System.Windows.Forms.DataGridView grid) => string.Join(";", grid.Rows.Cast<System.Windows.Forms.DataGridViewRow>()
-            .Select(r => string.Join("|", r.Cells.Cast<System.Windows.Forms.DataGridViewCell>().Select(c => c.FormattedValue))));
+        public static string Shown(DataGridView grid) => string.Join(";", grid.Rows.Cast<DataGridViewRow>()
+            .Select(r => string.Join("|", r.Cells.Cast<DataGridViewCell>().Select(c => c.FormattedValue))));
 
         /// <summary>The captions and amounts of a window that do not fit in their place (too low for their font, or below their container's edge).</summary>
-        public static string[] Hidden(System.Windows.Forms.Control window) => window.Controls.Cast<System.Windows.Forms.Control>()
-            .SelectMany(c => (c.Visible && c.Text != "" && (c is System.Windows.Forms.Label || c is System.Windows.Forms.Button)
+        public static string[] Hidden(Control window) => window.Controls.Cast<Control>()
+            .SelectMany(c => (c.Visible && c.Text != "" && (c is Label || c is Button)
                 && (c.Height < c.Font.Height || c.Bottom > window.ClientSize.Height) ? new[] { c.Text } : new string[0]).Concat(Hidden(c))).ToArray();
 
         /// <summary>The address of the StoreServer that Serve started.</summary>

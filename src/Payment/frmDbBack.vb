@@ -96,8 +96,8 @@ Public Class frmDbBack
                 'ファイルコピー終了後、Cursorsをデフォルトに戻す
                 System.Windows.Forms.Cursor.Current = Cursors.Default
                 MsgBox("バックアップが完了しました", MsgBoxStyle.Information, "payMent")
-                'フォーム解放
-                Me.Dispose()
+                'フォームを閉じる (FormClosing で解放)
+                Me.Close()
             End If
 
         Catch ex As Exception

@@ -117,7 +117,8 @@ Public Class frmLabelPrint
     '終了　メニュー/ツールバー　イベント
     Private Sub toolstripEnd_Click(ByVal sender As Object, ByVal e As EventArgs)
         Try
-            ' Disposing the form closes it.
+            ' Close gives the main window back; Dispose releases this instance.
+            Close()
             Dispose()
         Catch ex As Exception
             errProc("frmLabelPrint-toolstripEnd_Click", ex.ToString)

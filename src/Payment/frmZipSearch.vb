@@ -223,6 +223,7 @@ Public Class frmZipSearch
 
                 End With
 
+                Me.Close()
                 Me.Dispose()
             Else
 
@@ -241,6 +242,7 @@ Public Class frmZipSearch
     Private Sub cmdEnd_Click(ByVal sebder As System.Object, ByVal e As System.EventArgs) Handles cmdEnd.Click
 
         Try
+            Me.Close()
             Me.Dispose()
         Catch ex As Exception
 

@@ -750,7 +750,7 @@ Partial Public Class frmpayMent
         ar五十音(5) = "マ"
         ar五十音(6) = "ヤ"
         ar五十音(7) = "ラ"
-        ar五十音(8) = "ヲ"
+        ar五十音(8) = "ワ"
         ar五十音(9) = "ン"
 
         ' chkKana's Click handler is detached while the query runs and re-attached before return.

@@ -136,6 +136,7 @@ Partial Public Class frmpayMent
             Dim listItem As System.Windows.Forms.ListViewItem
 
 
+            rirekiView.Items.Clear()
             If COMMONMDL.送付履歴Array.Count > 0 Then
                     TmpView = rirekiView
 

@@ -67,8 +67,9 @@ Public Class frmrirekiDel
         '　フォームを閉じます。
         '-------------------------------------------------------------------------------------------------------------
         Try
-            ' Dispose closes the form and releases its controls, so this instance cannot be shown
-            ' again.
+            ' Close gives the main window back; Dispose releases the form, so the next opening
+            ' starts fresh.
+            Me.Close()
             Me.Dispose()                                                                            ' フォーム閉じる
         Catch ex As Exception
             COMMONMDL.errProc("frmrirekiDel-btnEnd_Click", ex.ToString)

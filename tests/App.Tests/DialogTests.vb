@@ -61,7 +61,10 @@ Public Class Dialogs
     Public Function Open(Of T As Form)(ByVal action As Action, ByVal handle As Action(Of T), Optional ByVal answer As DialogResult = DialogResult.Yes) As String()
         Dim tm = P.Run(Function() [When](Function(f) TypeOf f Is T, Sub(f) handle(DirectCast(f, T))))
         Try
-            Return P.Answer(action, answer)
+            Dim msgs = P.Answer(action, answer)
+            ' 画面が自分のボタンで閉じたあと、メイン画面がまた入力を受け付ける
+            Assert.True(P.Run(Function() P.Form.Enabled))
+            Return msgs
         Finally
             P.Run(Sub() tm.Dispose())
         End Try
@@ -187,7 +190,7 @@ Public Class DialogTests
                                                 w.cmbStart.SelectedIndex = 11
                                                 w.chk差出人.Checked = True
                                                 Program.Handler(w, "toolStriItemPrint_Click")
-                                                w.Dispose()
+                                                Program.Handler(w, "toolstripEnd_Click")
                                             End Sub)
         Assert.Equal({"14", "True"}, shown)
         Assert.Equal({"宛名ラベル印刷（差出人付）を開始します" & vbCrLf & "用紙セットを確認して下さい。"}, msgs)
@@ -260,7 +263,8 @@ Public Class DialogTests
                                                     previewColors = w.dataView.Items.Cast(Of ListViewItem).Select(Function(i) i.BackColor.Name).ToArray()
                                                     Program.Handler(w, "toolstripUpd_Click")
                                                 End If
-                                                w.Dispose()
+                                                ' 閉じたあと次のインポートは新しい画面で
+                                                Program.Handler(w, "toolstripEnd_Click") : w.Dispose()
                                             End Sub)
         colors = previewColors
         Return msgs
@@ -318,7 +322,7 @@ Public Class DialogTests
                                     Sub(w)
                                         w.txtPath.Text = dir : w.btnCopy.Enabled = True : w.chkDup.Checked = overwrite
                                         w.btnCopy.PerformClick()
-                                        If Not w.IsDisposed Then w.Dispose()
+                                        If Not w.IsDisposed Then w.Close()
                                     End Sub)
     End Function
 
@@ -360,6 +364,15 @@ Public Class DialogTests
         Dim deleted As New ArrayList
         P.Run(Sub() FETCHCLS.fetch送付履歴データ("select * from 送付履歴データ where 削除フラグ = '1'", deleted, False, True))
         Assert.Equal({"後藤三郎"}, deleted.Cast(Of FETCHCLS.送付履歴).Select(Function(h) h.依頼人名))
+
+        ' 全て削除すると一覧は空になる
+        D.Open(Of frmrirekiDel)(P.Press("toolstripDel_Click"),
+                                Sub(w)
+                                    w.cmbNen.SelectedItem = "2026" : w.cmbMonth.SelectedItem = "01" : w.cmbDay.SelectedItem = "12"
+                                    w.btnOk.PerformClick()
+                                    w.btnEnd.PerformClick()
+                                End Sub)
+        Assert.Empty(P.Names(F.rirekiView))
     End Sub
 
     <Fact>

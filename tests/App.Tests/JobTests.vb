@@ -145,7 +145,8 @@ Public Class JobTests
                        ({"加藤次郎", "かとうじろう", "160-0022", "東京都新宿区", "8000"}),
                        ({"後藤三郎", "ごとうさぶろう", "542-0076", "大阪府大阪市中央区", "3000"}),
                        ({"鈴木一郎", "すずきいちろう", "530-0001", "大阪府大阪市北区", "7000"}),
-                       ({"佐藤花子", "さとうはなこ", "160-0022", "東京都新宿区", "100"})}
+                       ({"佐藤花子", "さとうはなこ", "160-0022", "東京都新宿区", "100"}),
+                       ({"和田健", "わだけん", "160-0022", "東京都新宿区", "200"})}
             Fill(r(0), r(1), r(2), r(3), "1-1", "06-0000-0000", r(4))
             Save()
         Next
@@ -162,6 +163,9 @@ Public Class JobTests
         Assert.Equal({"後藤三郎"}, P.Names(F.yubinView))
         P.Run(Sub() F.cmbKen.SelectedItem = "全て")
         Assert.Equal({"加藤次郎", "後藤三郎"}, P.Names(F.yubinView))
+        ' ラ～ロ迄: ワ (ワダ) は入らない
+        P.Run(Sub() F.cmbkana.SelectedItem = "ラ～ロ迄")
+        Assert.Empty(P.Names(F.yubinView))
 
         P.Run(Sub() F.chkKana.Checked = False)
         P.Click("chkKana_Click")

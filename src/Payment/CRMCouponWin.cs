@@ -84,7 +84,7 @@ namespace payment
             points.textEdit1_totalIntegral.Text = pay.partyIntegral;
             points.textEdit1_integralAmount.Text = tier.AMOUNT;
             points.textEdit1_stillAmount.Text = pay.label_stillPay.Text;
-            points.textEdit1_payAmount.Text = Math.Min(Convert.ToDecimal(tier.AMOUNT), Convert.ToDecimal(pay.label_stillPay.Text)).ToString("F2");
+            points.textEdit1_payAmount.Text = Math.Min(Convert.ToDecimal(tier.AMOUNT), Convert.ToDecimal(pay.label_stillPay.Text)).ToString();
             points.ShowDialog(pay);
             Close();
         }

@@ -163,9 +163,10 @@ namespace Plugin.Tests
         }
 
         [Fact]
-        public void Points_PayTheirAmountAndAreSubtractedOnConfirm()
+        public void Points_PayThePrefilledAmountAndAreSubtractedInFullOnConfirm()
         {
-            Cashier cashier = new Cashier(new[] { new[] { "*", "积分", "10" }, new[] { "现金", "30" }, new[] { "确 认" } });
+            // 积分 prefills the exchange tier's 10 and it is accepted as it stands
+            Cashier cashier = new Cashier(new[] { new[] { "*", "积分" }, new[] { "现金", "30" }, new[] { "确 认" } });
             Till.Sell(Crm("13800000001", "\"partyIntegral\": \"5000\""), cashier);
 
             Assert.Equal(new[] { "CASH 30", "CRMJIFEN_PAY 10" }, Till.Pays(HostSale.LastOrderId));

@@ -18,6 +18,7 @@ namespace payment
     /// 可抵金额取积分抵现兑换表（Pay.zYPosIntegralsList）会员积分够兑的最高一档。
     /// 余额页（panel2 显示）按手机号（phoneNum）把会员余额记为会员储值付（CRMMEMBERPAYMENTS）一行，
     /// 金额不超过余额与仍需支付，确认订单时扣余额；按“不使用余额”不付款离开。
+    /// 积分页（panel4 显示）显示会员积分，按“不使用积分”不付款离开。
     /// </summary>
     public class CRMCouponWin : PosCommons.Moudule.BaseForm
     {
@@ -89,6 +90,16 @@ namespace payment
             Close();
         }
 
+        /// <summary>余额页、积分页：显示会员的余额或积分，按钮不付款离开。</summary>
+        private static Panel MemberPanel(string shown, string leave)
+        {
+            var panel = new Panel { Dock = DockStyle.Top, Height = 60 };
+            panel.Controls.AddRange(new Control[] {
+                new Label { Text = shown, Dock = DockStyle.Fill, TextAlign = ContentAlignment.MiddleLeft, Font = new Font("SimSun", 14f) },
+                new SimpleButton { Text = leave, Dock = DockStyle.Right, Width = 130, DialogResult = DialogResult.Cancel } });
+            return panel;
+        }
+
         private void InitializeComponent()
         {
             var tabs = new Panel { Dock = DockStyle.Top, Height = 60 };
@@ -98,11 +109,8 @@ namespace payment
             jfButton.Click += (s, e) => PayByPoints();
             phoneNum.Click += (s, e) => PayByBalance();
             tabs.Controls.AddRange(new Control[] { jfButton, CounponNum, phoneNum });
-            panel2 = new Panel { Dock = DockStyle.Top, Height = 60 };
-            panel2.Controls.AddRange(new Control[] {
-                new Label { Text = "会员余额：" + LeftMoney.ToString("F2"), Dock = DockStyle.Fill, TextAlign = ContentAlignment.MiddleLeft, Font = new Font("SimSun", 14f) },
-                new SimpleButton { Text = "不使用余额", Dock = DockStyle.Right, Width = 130, DialogResult = DialogResult.Cancel } });
-            panel4 = new Panel { Dock = DockStyle.Top, Height = 60 };
+            panel2 = MemberPanel("会员余额：" + LeftMoney.ToString("F2"), "不使用余额");
+            panel4 = MemberPanel("会员积分：" + pay.partyIntegral, "不使用积分");
             listView1 = new ListView { Dock = DockStyle.Fill, View = View.Details, FullRowSelect = true, MultiSelect = false, HideSelection = false };
             listView1.Columns.Add("优惠券", 260);
             listView1.Columns.Add("金额", 100);

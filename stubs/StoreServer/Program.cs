@@ -189,7 +189,8 @@ namespace StoreServer
         {
             JObject m = Member((string)r["phone"]);
             if (m == null) return J(new { code = "404", msg = "会员不存在", result = new object[0] });
-            return J(new { code = "200", msg = "成功", result = FreeCoupons(m).Select(c => new { couponCode = (string)c["id"], couponName = (string)c["title"],
+            decimal order = r["productData"].Sum(p => Dec(p["actualAmount"]));
+            return J(new { code = "200", msg = "成功", result = FreeCoupons(m, order).Select(c => new { couponCode = (string)c["id"], couponName = (string)c["title"],
                 couponInterests = Money(CouponValue(c)), couponFlAmount = Money(Dec(c["billingAmount"])), type = (int)c["type"], validTimeEnd = (string)c["endAt"], available = 1 }) });
         }
 
@@ -375,7 +376,8 @@ namespace StoreServer
             {
                 case "FilterAvailableCoupons":
                     if (m == null) return QmFail("会员不存在");
-                    return QmOk(FreeCoupons(m).Select(c => new { id = (string)c["id"], endAt = (string)c["endAt"],
+                    decimal price = Dec(p["discount_price"]);
+                    return QmOk(FreeCoupons(m, price > 0 ? price : p["trade_marks"].Sum(t => Dec(t["price"]) * Dec(t["num"]))).Select(c => new { id = (string)c["id"], endAt = (string)c["endAt"],
                         coupon = new { title = (string)c["title"], amount = Money(Dec(c["amount"])), coupon_type = (int)c["type"], status = 1 },
                         couponTemplate = new { discountAmount = Money(Dec(c["discountAmount"])), otherInfos = new { billingAmount = Money(Dec(c["billingAmount"])) } } }));
                 case "BalanceDeduction":
@@ -447,7 +449,9 @@ namespace StoreServer
         static JObject Member(string key) =>
             seed["members"].Children<JObject>().FirstOrDefault(m => key != null && ((string)m["partyId"] == key || (string)m["customerId"] == key));
 
-        static IEnumerable<JObject> FreeCoupons(JObject m) => m["coupons"].Children<JObject>().Where(c => !(bool)c["used"]);
+        /// <summary>The member's unused coupons; with an order's amount, only those whose threshold (billingAmount) it reaches.</summary>
+        static IEnumerable<JObject> FreeCoupons(JObject m, decimal order = decimal.MaxValue) =>
+            m["coupons"].Children<JObject>().Where(c => !(bool)c["used"] && Dec(c["billingAmount"]) <= order);
         static decimal CouponValue(JObject c) => (int)c["type"] == 1 ? Dec(c["discountAmount"]) : Dec(c["amount"]);
 
         /// <summary>What is still debited on an account: its debits less its credits back.</summary>

@@ -141,14 +141,17 @@ namespace Plugin.Tests
             Assert.Equal("MT20261215001", Till.Rows("SELECT EXTERNAL_ID FROM ORDER_HEADER WHERE ORDER_ID=@id", HostSale.LastOrderId).Rows[0][0]);
         }
     
-        [Fact]
-        public void MemberCoupons_AreOfferedOnLoad_TheChosenOneIsConsumedOnConfirm()
+        [Theory]
+        [InlineData(2, "19", "CRMQUAN_PAY 5", "QC1001")] // 24.00: 满50减10 is not offered, the first is the 9折券
+        [InlineData(5, "50", "CRMQUAN_PAY 10", "QC1002")] // 60.00: 满50减10 is offered first
+        public void MemberCoupons_AreOfferedOnLoadUpToTheSale_TheChosenOneIsConsumedOnConfirm(int teas, string cash, string coupon, string left)
         {
-            Cashier cashier = new Cashier(new[] { new[] { "*", "确定" }, new[] { "现金", "30" }, new[] { "确 认" } });
-            Till.Sell(Crm("13800000001", "\"isShare\": \"yes\""), cashier);
+            Cashier cashier = new Cashier(new[] { new[] { "*", "确定" }, new[] { "现金", cash }, new[] { "确 认" } });
+            Till.Sell("{ \"mode\": \"paymentcrm\", \"partyId\": \"13800000001\", \"isShare\": \"yes\", \"items\": [ { \"productId\": \"P001\", "
+                + "\"productName\": \"招牌奶茶\", \"saleNum\": " + teas + ", \"unitPrice\": 12.00 } ] }", cashier);
 
-            Assert.Equal(new[] { "CASH 30", "CRMQUAN_PAY 10" }, Till.Pays(HostSale.LastOrderId));
-            Assert.Equal(new[] { "QC1002" }, Till.FreeCoupons());
+            Assert.Equal(new[] { "CASH " + cash, coupon }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal(new[] { left }, Till.FreeCoupons());
         }
 
         [Fact]

@@ -215,15 +215,15 @@ namespace Plugin.Tests
             Assert.Equal(200m, Till.Balance("880000000001"));
         }
 
-        /// <summary>Returns the member's order, paid with cash 22.50 and what the Pay window's first touch (step "*") took, through ReturnsPay:
+        /// <summary>Returns the member's order, paid with the cash and what the Pay window's first touch (step "*") took, through ReturnsPay:
         /// the member's line that it restored, and whether the return was saved.</summary>
-        private static string MemberLineReturned(string more, string[] first)
+        private static string MemberLineReturned(string more, string[] first, string cash)
         {
             Till.Sell("{ \"mode\": \"paymentcrm\", \"partyId\": \"13800000001\", " + more + ", " + Till.Lines + " }",
-                new Cashier(new[] { first, new[] { "现金", "22.5" }, new[] { "确 认" } }));
+                new Cashier(new[] { first, new[] { "现金", cash }, new[] { "确 认" } }));
             string restored = null;
             Cashier cashier = new Cashier(new string[0][]).OnReturns(r => restored = ReturnTests.PayList(r));
-            cashier.OnReturns(r => cashier.Press(r, new[] { "退款", "CASH", "22.50" })).OnReturns(r => cashier.Press(r, new[] { "确 认" }));
+            cashier.OnReturns(r => cashier.Press(r, new[] { "退款", "CASH", cash })).OnReturns(r => cashier.Press(r, new[] { "确 认" }));
             bool saved = ReturnTests.Refund(HostSale.LastOrderId, "returns", cashier).saved;
             return restored + " " + saved;
         }
@@ -231,10 +231,10 @@ namespace Plugin.Tests
         [Fact]
         public void Confirm_GivesTheMembersCouponAndPointsBack()
         {
-            Assert.Equal("CRMQUAN_PAY 10 True", MemberLineReturned("\"isShare\": \"yes\"", new[] { "*", "确定" }));
-            // the sale took QC1001, the member's first coupon
+            Assert.Equal("CRMQUAN_PAY 5 True", MemberLineReturned("\"isShare\": \"yes\"", new[] { "*", "确定" }, "27.5"));
+            // the sale took QC1002, the first coupon whose threshold a 32.50 sale reaches
             Assert.Equal(new[] { "QC1001", "QC1002" }, Till.FreeCoupons());
-            Assert.Equal("CRMJIFEN_PAY 10 True", MemberLineReturned("\"partyIntegral\": \"5000\"", new[] { "*", "积分", "10" }));
+            Assert.Equal("CRMJIFEN_PAY 10 True", MemberLineReturned("\"partyIntegral\": \"5000\"", new[] { "*", "积分", "10" }, "22.5"));
             Assert.Equal("0", (string)Till.Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=5000")["status"]);
         }
 

@@ -106,8 +106,8 @@ namespace Plugin.Tests
             return (decimal)card["cashAmount"] + (decimal)card["rebateAmount"];
         }
 
-        /// <summary>The member 13800000001's coupons not used yet.</summary>
-        public static string[] FreeCoupons() => Post("coupontoziyan/usableCouponList", "{\"phone\":\"13800000001\"}")["result"].Select(c => (string)c["couponCode"]).ToArray();
+        /// <summary>The member 13800000001's coupons not used yet (for an order of 100.00, above their thresholds).</summary>
+        public static string[] FreeCoupons() => Post("coupontoziyan/usableCouponList", "{\"phone\":\"13800000001\",\"productData\":[{\"actualAmount\":\"100\"}]}")["result"].Select(c => (string)c["couponCode"]).ToArray();
 
         /// <summary>The order's payment lines, as "method amount".</summary>
         public static string[] Pays(string orderId) => Rows("SELECT PAYMENT_METHOD_TYPE_ID, MAX_AMOUNT FROM PAYMENT WHERE ORDER_ID=@id ORDER BY PAYMENT_METHOD_TYPE_ID", orderId)

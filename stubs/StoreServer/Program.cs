@@ -111,7 +111,7 @@ namespace StoreServer
             if ((bool)c["used"]) return J(new { code = "1", msg = "券码已使用" });
             c["used"] = true;
             return J(new { code = "0", msg = "验券成功", data = new { code = (string)c["code"], name = (string)c["title"],
-                listMarketAmount = Cents(c["value"]), payAmount = Cents(c["price"]) } });
+                listMarketAmount = Cents(c["value"]), originalAmount = Cents(c["value"]), payAmount = Cents(c["price"]) } });
         }
 
         static string DouyinCancel(JObject r)

@@ -24,10 +24,10 @@ namespace Sale
             };
         }
 
-        /// <summary>Back from the Pay window without paying.</summary>
+        /// <summary>Back from the Pay window without paying (showPayment's window hands over no sale).</summary>
         public void returnSale(object sale)
         {
-            ((PosHost.HostSale)sale).returned = true;
+            if (sale is PosHost.HostSale s) s.returned = true;
             Console.WriteLine("[Sale] back to the sale screen");
         }
 

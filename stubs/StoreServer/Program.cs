@@ -376,8 +376,9 @@ namespace StoreServer
             {
                 case "FilterAvailableCoupons":
                     if (m == null) return QmFail("会员不存在");
-                    decimal price = Dec(p["discount_price"]);
-                    return QmOk(FreeCoupons(m, price > 0 ? price : p["trade_marks"].Sum(t => Dec(t["price"]) * Dec(t["num"]))).Select(c => new { id = (string)c["id"], endAt = (string)c["endAt"],
+                    // the order's amount: its lines (trade_marks) less the order promotion's discount (discount_price)
+                    decimal price = p["trade_marks"].Sum(t => Dec(t["price"]) * Dec(t["num"])) - Dec(p["discount_price"]);
+                    return QmOk(FreeCoupons(m, price).Select(c => new { id = (string)c["id"], endAt = (string)c["endAt"],
                         coupon = new { title = (string)c["title"], amount = Money(Dec(c["amount"])), coupon_type = (int)c["type"], status = 1 },
                         couponTemplate = new { discountAmount = Money(Dec(c["discountAmount"])), otherInfos = new { billingAmount = Money(Dec(c["billingAmount"])) } } }));
                 case "BalanceDeduction":

@@ -350,9 +350,23 @@ namespace payment
                                     }
                                     else
                                     {
-                                        // On the backup address, any reply other than the
-                                        // network-error text goes straight to the payment step
-                                        // without reading its body.
+                                        // On the backup address, the reply must report a
+                                        // successful reversal before the payment step opens.
+                                        Jresult = (JObject)JsonConvert.DeserializeObject(result);
+                                        var reverseList = Jresult?["code"]?.ToString() == "200" ? (Jresult["data"] as JObject)?["certificateReverseResultList"] as JArray : null;
+                                        if (reverseList == null || reverseList.Count == 0 || !(reverseList.Last["result"]?.ToString() ?? "").Contains("SUCCESS"))
+                                        {
+                                            dialog.title.Text = "提示信息";
+                                            dialog.dialogImg.Image = System.Drawing.SystemIcons.Information.ToBitmap();
+                                            dialog.message.Text = "撤销券码失败，请重新扫码！";
+                                            dialog.confirmBtn.Enabled = true;
+                                            ChangeDialog.second = 3;
+                                            ChangeDialog.dialog.timer1.Enabled = true;
+                                            dialog.StartPosition = FormStartPosition.CenterParent;
+                                            textEdit_couponCode.Text = "";
+                                            dialog.ShowDialog();
+                                            return;
+                                        }
                                         CouponInfo couponInfo = new CouponInfo();
                                         payMethod.couponCode = exter_no;
                                         payMethod.saleOrderId = out_biz_no;
@@ -684,7 +698,7 @@ namespace payment
                             string item_relations = data_JObject["certificatePrepareInfoList"].ToString();
                             // An empty certificatePrepareInfoList is reported as an already used
                             // voucher.
-                            if (item_relations.ToString() == "")
+                            if (item_relations.ToString() == "" || !JToken.Parse(item_relations).HasValues)
                             {
                                 dialog.title.Text = "提示信息";
                                 dialog.message.Text = "该券码已使用！";
@@ -702,9 +716,8 @@ namespace payment
                             if (jArray.Count > 0)
                             {
                                 // Each entry overwrites couponInfo, so only the last voucher in
-                                // the list is redeemed. If the list is empty, dealValue stays
-                                // null, Convert.ToDecimal reads it as 0, and the check below
-                                // passes.
+                                // the list is redeemed. An empty list has already returned
+                                // above.
                                 for (int i = 0; i < jArray.Count(); i++)
                                 {
                                     couponInfo.dealValue = jArray[i]["amountInfo"]["originalPrice"].ToString();
@@ -1011,9 +1024,9 @@ namespace payment
                     
                     if (result_list.Count > 0 )
                     {
-                        // Each matching row sets its MAX_AMOUNT, with two decimals, as the locked
-                        // refund amount and opens the payment step over returnsPay. No sale order
-                        // id is set on this path.
+                        // The first matching row sets its MAX_AMOUNT, with two decimals, as the
+                        // locked refund amount and opens the payment step over returnsPay once.
+                        // No sale order id is set on this path.
                         foreach (var dict in result_list)
                         {
                             CouponInfo couponInfo = new CouponInfo();
@@ -1023,6 +1036,7 @@ namespace payment
                             payMethod.couponInfo = couponInfo;
                             payMethod.ShowDialog(returnsPay);
                             Close();
+                            break;
                         }
                     }
                     else

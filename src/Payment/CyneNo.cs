@@ -118,9 +118,8 @@ namespace payment
                 dtl.productStoreId = UserLoginModel.PRODUCT_STORE_ID;
                 dtl.createId = createdBy;
                 dtl.prePaid = payMethodTypeId;
-                // dtlList lives as long as the form, so preNumber counts from 1 across every OK
-                // press. A failed charge leaves its entry in the list, and later presses send it
-                // again.
+                // dtlList lives as long as the form, so preNumber follows the entries kept in it.
+                // A declined charge takes its entry back out of the list before the cashier retries.
                 dtl.preNumber = (dtlList.Count + 1).ToString();
                 dtl.type = "S";//核销
                 dtl.amount = Convert.ToDecimal(this.textEdit1_payAmount.Text).ToString();
@@ -153,6 +152,7 @@ namespace payment
                         // Other failures keep the dialog open, so the cashier can change the
                         // amount and retry.
                         NewMessageDialog.showDialog("提示消息", "扣卡失败!");
+                        dtlList.Remove(dtl);
                         return;
                     }
                 }

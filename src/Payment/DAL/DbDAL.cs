@@ -230,8 +230,9 @@ namespace payment.DAL
                     {
                         returnBaseModel.flag = "F";
                         returnBaseModel.msg = "创建该门店过账日期失败";
+                        return returnBaseModel;
                     }
-                    // postingDate is set to today even when the insert did not affect exactly one
+                    // postingDate is set to today only when the insert affected exactly one
                     // row.
                     postingDate = now;
                 }

@@ -306,7 +306,7 @@ namespace Payment
                      Trace.WriteLine("payment started with id " + ctx.ID);
                      // The return URL carries the payment id under IdPaymentParameterName, which
                      // is what the ReturnCommand page reads.
-                     return $"{prefix + realHost}?{IdPaymentParameterName}={ctx.ID}";
+                     return $"{prefix + realHost}/{ReturnCommand}?{IdPaymentParameterName}={ctx.ID}";
                    },
                    (url) => args.Response = HttpResponse.Redirect(url, false));
     }

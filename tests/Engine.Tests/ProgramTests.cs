@@ -66,6 +66,7 @@ public class ProgramTests(RunningProgram program) : IClassFixture<RunningProgram
         var response = program.Client.GetAsync(program.Root + "/pay?amount=45.30&description=Order&paymentmethod=CreditCard").Result;
         Assert.Equal(HttpStatusCode.Redirect, response.StatusCode);
         Assert.StartsWith(program.Root + "/payment/simulation?idpayment=", response.Headers.Location!.ToString());
+        Assert.Contains("&ReturnUrl=" + WebUtility.UrlEncode(program.Root + "/paymentreturn?idpayment="), response.Headers.Location!.ToString());
     }
 
     [Fact]

@@ -331,7 +331,7 @@ namespace GarreMex.Payment
             ctx =>
             {
                 System.Diagnostics.Trace.WriteLine($"payment started with id {ctx.ID}");
-                return prefix + realHost + "?idpayment=" + ctx.ID;
+                return prefix + realHost + "/" + ReturnCommand + "?idpayment=" + ctx.ID;
             },
             url =>
             {

@@ -199,7 +199,7 @@ namespace payment
                                 }
                                 else
                                 {
-                                    getDYRevokeCoupn(jsonDYRevoke);
+                                    getDYRevokeCoupn((JObject)JsonConvert.DeserializeObject(result));
                                 }
                             }
                             else
@@ -328,8 +328,8 @@ namespace payment
                             logger.Debug("ALIPAY_PAY 支付方式撤销接口返回 " + result);
                             JObject jsonAlipayRevoke = (JObject)JsonConvert.DeserializeObject(result);
                             // Same network-failure marker and single retry as the DYLK_PAY
-                            // reversal. A retry that returns anything else goes straight to the
-                            // refund screen.
+                            // reversal. A retry that returns anything else opens the refund screen
+                            // only when it confirms the reversal.
                             if (result.Contains("网络异常"))
                             {
                                 string NetWork = "MTCOUPON_URL";
@@ -352,6 +352,21 @@ namespace payment
                                 }
                                 else
                                 {
+                                    jsonAlipayRevoke = (JObject)JsonConvert.DeserializeObject(result);
+                                    JToken lastReverse = jsonAlipayRevoke["code"].ToString() == "200" ? jsonAlipayRevoke["data"]["certificateReverseResultList"].LastOrDefault() : null;
+                                    if (lastReverse == null || !lastReverse["result"].ToString().Contains("SUCCESS"))
+                                    {
+                                        dialog.title.Text = "提示信息";
+                                        dialog.dialogImg.Image = SystemIcons.Information.ToBitmap();
+                                        dialog.message.Text = "撤销券码失败，请重新扫码！";
+                                        dialog.confirmBtn.Enabled = true;
+                                        ChangeDialog.second = 3;
+                                        ChangeDialog.dialog.timer1.Enabled = true;
+                                        dialog.StartPosition = FormStartPosition.CenterParent;
+                                        textEdit_couponCode.Text = "";
+                                        dialog.ShowDialog();
+                                        return;
+                                    }
                                     CheckCouponCode.CouponInfo info1 = new CheckCouponCode.CouponInfo();
                                     payMethod.couponCode = originalOrderNoList;
                                     payMethod.saleOrderId = caseNo;
@@ -521,7 +536,7 @@ namespace payment
                                 }
                                 else
                                 {
-                                    getDYCoupn(jsonDYV);
+                                    getDYCoupn((JObject)JsonConvert.DeserializeObject(result));
                                 }
                             }
                             else
@@ -766,7 +781,7 @@ namespace payment
                                         // fee is couponInterests, formatted as a double.
                                         string chajson = "{\"cardCode\":" + JsonConvert.ToString(cardcode) + ",\"fee\":\"" + Convert.ToDouble(resultJDataObject["couponInterests"]).ToString()
                                             + "\",\"orderNum\":\"" + this.pay.orderId + "\",\"type\":\"2\""
-                                            + ",\"storeId\":\"" + UserLoginModel.USER_LOGIN_ID + "\"}";
+                                            + ",\"storeId\":\"" + UserLoginModel.PRODUCT_STORE_ID + "\"}";
 
 
                                         string adress1 = SystemCommon.getStringSystemParam("CRMPAY_URL");
@@ -940,7 +955,7 @@ namespace payment
 
                             // An empty certificatePrepareInfoList is taken to mean the code was
                             // already redeemed.
-                            if (list.ToString() == "")
+                            if (list.ToString() == "" || list.ToString() == "[]")
                             {
                                 dialog.title.Text = "提示信息";
                                 dialog.message.Text = "该券码已使用！";
@@ -1266,7 +1281,7 @@ namespace payment
                         List<Dictionary<string, Object>> dicList = db.getDictionaryList(sql);
                         if (dicList.Count > 0)
                         {
-                            // Each matching row opens the refund screen over returnsPay.
+                            // The first matching row opens the refund screen over returnsPay once.
                             // saleOrderId is not set on this path.
                             foreach (Dictionary<string, Object> dic in dicList)
                             {
@@ -1277,6 +1292,7 @@ namespace payment
                             payMethod.couponInfo = info;
                             payMethod.ShowDialog(returnsPay);
                             this.Close();
+                            break;
                             }
                         }
                         else

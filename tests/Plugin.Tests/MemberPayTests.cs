@@ -128,6 +128,7 @@ namespace Plugin.Tests
 
             Assert.Equal(new[] { "该券已在S002于2024-01-01 10:00:00，已核销", "单笔订单仅能使用一张优惠券！" }, cashier.Messages);
             Assert.Equal(new[] { "CASH 50", "CRMQUAN_PAY_YY 15" }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal("S001", (string)Till.Post("coupontoziyan/verifyCoupon", "{\"couponCode\":\"YY0000000000000000001\"}")["result"]["store"]);
         }
     
         [Fact]

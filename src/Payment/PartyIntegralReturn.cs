@@ -141,7 +141,9 @@ namespace payment
         {
             // Points are the amount times integralReturnPercent; for example, 12.50 at a rate of 2
             // gives 25.00. This runs on every edit, outside any try block.
-            textEdit1_returnIntegral.Text = (Convert.ToDecimal(textEdit1_returnAmount.Text) * Convert.ToDecimal(integralReturnPercent)).ToString();
+            decimal returnAmount;
+            decimal.TryParse(textEdit1_returnAmount.Text, out returnAmount);
+            textEdit1_returnIntegral.Text = (returnAmount * Convert.ToDecimal(integralReturnPercent)).ToString();
         }
 
         protected override void Dispose(bool disposing)

@@ -141,9 +141,9 @@ namespace payment
                             }
                         }
                         // These are items carrying a real item-level promotion. An empty ID and
-                        // the "noPromo" marker both count as none, but a null promoPlanId still
-                        // passes this filter.
-                        var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => w.promoPlanId != "" && w.promoPlanId != "noPromo" ).ToList();
+                        // the "noPromo" marker both count as none, and so does a null
+                        // promoPlanId.
+                        var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => !string.IsNullOrEmpty(w.promoPlanId) && w.promoPlanId != "noPromo" ).ToList();
                         if (!string.IsNullOrEmpty(orderPromoId))
                         {
                             // The order-level promotion is recorded before the rejection just
@@ -507,7 +507,7 @@ namespace payment
                                 promoIdStr = sl.promoPlanId; //记录促销活动ID
                             }
                         }
-                        var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => w.promoPlanId != "" && w.promoPlanId != "noPromo" ).ToList();
+                        var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => !string.IsNullOrEmpty(w.promoPlanId) && w.promoPlanId != "noPromo" ).ToList();
                         if (!string.IsNullOrEmpty(orderPromoId))
                         {
                             this.promoList.Add(orderPromoId); //记录全单促销活动ID
@@ -540,7 +540,7 @@ namespace payment
                                     promoIdStr = sl.promoPlanId; //记录促销活动ID
                                 }
                             }
-                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => w.promoPlanId != "" && w.promoPlanId != "noPromo" ).ToList();
+                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => !string.IsNullOrEmpty(w.promoPlanId) && w.promoPlanId != "noPromo" ).ToList();
                             if (!string.IsNullOrEmpty(orderPromoId))
                             {
                                 this.promoList.Add(orderPromoId); //记录全单促销活动ID
@@ -614,7 +614,7 @@ namespace payment
                                     promoIdStr = sl.promoPlanId; //记录促销活动ID
                                 }
                             }
-                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => w.promoPlanId != "" && w.promoPlanId != "noPromo" ).ToList();
+                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => !string.IsNullOrEmpty(w.promoPlanId) && w.promoPlanId != "noPromo" ).ToList();
                             if (!string.IsNullOrEmpty(orderPromoId))
                             {
                                 this.promoList.Add(orderPromoId); //记录全单促销活动ID
@@ -692,7 +692,7 @@ namespace payment
                                     promoIdStr = sl.promoPlanId; //记录促销活动ID
                                 }
                             }
-                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => w.promoPlanId != "" && w.promoPlanId != "noPromo" ).ToList();
+                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => !string.IsNullOrEmpty(w.promoPlanId) && w.promoPlanId != "noPromo" ).ToList();
                             if (!string.IsNullOrEmpty(orderPromoId))
                             {
                                 this.promoList.Add(orderPromoId); //记录全单促销活动ID
@@ -780,7 +780,7 @@ namespace payment
                                     promoIdStr = sl.promoPlanId; //记录促销活动ID
                                 }
                             }
-                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => w.promoPlanId != "" && w.promoPlanId != "noPromo" ).ToList();
+                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => !string.IsNullOrEmpty(w.promoPlanId) && w.promoPlanId != "noPromo" ).ToList();
                             if (!string.IsNullOrEmpty(orderPromoId))
                             {
                                 this.promoList.Add(orderPromoId); //记录全单促销活动ID
@@ -835,7 +835,7 @@ namespace payment
                                     promoIdStr = sl.promoPlanId; //记录促销活动ID
                                 }
                             }
-                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => w.promoPlanId != "" && w.promoPlanId != "noPromo" ).ToList();
+                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => !string.IsNullOrEmpty(w.promoPlanId) && w.promoPlanId != "noPromo" ).ToList();
                             if (!string.IsNullOrEmpty(orderPromoId))
                             {
                                 this.promoList.Add(orderPromoId); //记录全单促销活动ID
@@ -874,7 +874,7 @@ namespace payment
                                     promoIdStr = sl.promoPlanId; //记录促销活动ID
                                 }
                             }
-                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => w.promoPlanId != "" && w.promoPlanId != "noPromo" ).ToList();
+                            var itemPromoList = ((OutRes)res).saleItemsOut.Where(w => !string.IsNullOrEmpty(w.promoPlanId) && w.promoPlanId != "noPromo" ).ToList();
                             if (!string.IsNullOrEmpty(orderPromoId))
                             {
                                 this.promoList.Add(orderPromoId); //记录全单促销活动ID

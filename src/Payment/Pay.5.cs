@@ -474,8 +474,8 @@ namespace payment
                                     // prams is left without its closing brace. The trailing "}}"
                                     // of body closes both objects, so the two strings have to
                                     // change together.
-                                    string prams = "{\"balance\":\"" + mpi.maxAmount +
-                                                   "00\",\"bizId\":\"" + orderId +
+                                    string prams = "{\"balance\":\"" + Convert.ToInt32(mpi.maxAmount * 100) +
+                                                   "\",\"bizId\":\"" + orderId +
                                                    "\",\"customerId\":\"" + customerId +
                                                    "\",\"multi_mark\":\"" + UserLoginModel.PRODUCT_STORE_ID + "\"";
 
@@ -639,8 +639,13 @@ namespace payment
                             }
                             else
                             {
-                                // A method without a branch here is taken as already settled. No
+                                // A method without a branch here is taken as already settled, except
+                                // member card entries, which the card deduction below settles. No
                                 // remote call is made for it, and it counts as paid from now on.
+                                if (mpi.isChange == "V" || mpi.payMethodTypeId.Contains("VIP"))
+                                {
+                                    continue;
+                                }
                                 mpi.isSuccess = true;
                                 continue;
                             }
@@ -687,6 +692,10 @@ namespace payment
                                 NewMessageDialog.showDialog("提示信息", NewMessageDialog.MessageDialogStyle.Affirm, rs.msg);
                                 return;
                             }
+                        }
+                        foreach (PayItem ci in cardItem)
+                        {
+                            ci.isSuccess = true;
                         }
                         #endregion
 
@@ -1238,11 +1247,11 @@ namespace payment
                                                     item.UNIT_PRICE = itemList[i].realPay;
                                                 }
                                             }
-                                            else if ((itemList[i].promoPlanId != null && itemList[i].promoSharing.ToString().Contains("N")) && (itemList[i].isGift != null && !itemList[i].isGift.ToString().Contains("Y")))
+                                            else if ((itemList[i].promoPlanId != null && itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("N")) && (itemList[i].isGift != null && !itemList[i].isGift.ToString().Contains("Y")))
                                             {
                                                 item.UNIT_PRICE = itemList[i].realPay;
                                             }
-                                            else if ((itemList[i].promoPlanId != null && itemList[i].promoSharing.ToString().Contains("N")) && itemList[i].isGift == null)
+                                            else if ((itemList[i].promoPlanId != null && itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("N")) && itemList[i].isGift == null)
                                             {
                                                 item.UNIT_PRICE = itemList[i].realPay;
                                             }
@@ -2084,18 +2093,13 @@ namespace payment
                                     {
                                         encoder.QRCodeErrorCorrect = QRCodeEncoder.ERROR_CORRECTION.M;
                                         string qrCodeUrl = SystemCommon.getStringSystemParam("EVALUATE");
-                                        if (qrCodeUrl == "")
+                                        if (qrCodeUrl != null && qrCodeUrl != "")
                                         {
-                                            return;
+                                            url = qrCodeUrl + "?storeId=" + UserLoginModel.PRODUCT_STORE_ID + "&storeName=" + System.Web.HttpUtility.UrlEncode(UserLoginModel.STORE_NAME, System.Text.Encoding.GetEncoding("UTF-8")) + "&orderNum=" + orderId;
+                                            System.Drawing.Bitmap img = encoder.Encode(url.ToString(), System.Text.Encoding.GetEncoding("GB2312"));
+                                            EnglishCustomerScreen.getInstance().pictureBox1.Image = img;
+                                            CustomerScreen.getInstance().pictureBox1.Image = img;
                                         }
-                                        if (qrCodeUrl == null)
-                                        {
-                                            return;
-                                        }
-                                        url = qrCodeUrl + "?storeId=" + UserLoginModel.PRODUCT_STORE_ID + "&storeName=" + System.Web.HttpUtility.UrlEncode(UserLoginModel.STORE_NAME, System.Text.Encoding.GetEncoding("UTF-8")) + "&orderNum=" + orderId;
-                                        System.Drawing.Bitmap img = encoder.Encode(url.ToString(), System.Text.Encoding.GetEncoding("GB2312"));
-                                        EnglishCustomerScreen.getInstance().pictureBox1.Image = img;
-                                        CustomerScreen.getInstance().pictureBox1.Image = img;
                                     }
                                     catch
                                     {
@@ -3093,12 +3097,11 @@ namespace payment
                             ret.LINE_NO = returnItemList[i].orderLineNo;
                             ret.PRODUCT_STORE_ID = storeId;
                             ret.POSTING_DATE = postingDate;
-                            // BOM_AMOUNT and PRODUCT_PROMO_ID come from the stored order line at
-                            // the same list position as the returned item. Returned items are
-                            // therefore expected in the order and count of the ORDER_ITEM rows
-                            // read above.
-                            ret.BOM_AMOUNT = lisItem[i].BASE_PRICE;
-                            ret.PRODUCT_PROMO_ID = lisItem[i].PROMO_ID;
+                            // BOM_AMOUNT and PRODUCT_PROMO_ID come from the stored order line with
+                            // the returned item's line number and product.
+                            OrderItemModel baseLine = lisItem.FirstOrDefault(l => Convert.ToString(l.ORDER_ITEM_SEQ_ID) == Convert.ToString(returnItemList[i].orderLineNo) && l.PRODUCT_ID == returnItemList[i].productId) ?? lisItem[i];
+                            ret.BOM_AMOUNT = baseLine.BASE_PRICE;
+                            ret.PRODUCT_PROMO_ID = baseLine.PROMO_ID;
                             ret.PRODUCT_ID = returnItemList[i].productId;
                             ret.PRODUCT_NAME = returnItemList[i].productName;
                             ret.BATCH_ID = "";
@@ -3280,6 +3283,11 @@ namespace payment
                                 if ((Convert.ToDecimal(detailItem.quantity) > detailItem.returnQuantity) || (detailItem.returnQuantity == null))
                                 {
                                     updateReturnStatus(serialNum, 2);
+                                    List<PayItem> partCashPayItem = payList.Where(w => w.payMethodTypeId == "CASH").ToList();
+                                    if (partCashPayItem != null && partCashPayItem.Count > 0)
+                                    {
+                                        OpenCashDrawerEx();
+                                    }
                                     if (printPapearType.Equals("2"))
                                     {
                                         if (scPrintName.Contains("58mm Series Printer"))

@@ -166,17 +166,17 @@ namespace Plugin.Tests
             Assert.Equal(new[] { "QC1001" }, Till.FreeCoupons());
         }
 
-        [Fact]
-        public void Points_PayThePrefilledAmountAndAreSubtractedInFullOnConfirm()
+        [Theory]
+        [InlineData(new[] { "*", "积分" }, "10", "4000")] // 积分 prefills the exchange tier's 10 and it is accepted as it stands
+        [InlineData(new[] { "*", "积分", "5.5" }, "5.5", "4450")] // a typed amount with cents takes a hundred points a yuan
+        public void Points_PayThePrefilledOrTypedAmountAndAreSubtractedInFullOnConfirm(string[] points, string paid, string left)
         {
-            // 积分 prefills the exchange tier's 10 and it is accepted as it stands
-            Cashier cashier = new Cashier(new[] { new[] { "*", "积分" }, new[] { "现金", "30" }, new[] { "确 认" } });
+            Cashier cashier = new Cashier(new[] { points, new[] { "现金", "30" }, new[] { "确 认" } });
             Till.Sell(Crm("13800000001", "\"partyIntegral\": \"5000\""), cashier);
 
-            Assert.Equal(new[] { "CASH 30", "CRMJIFEN_PAY 10" }, Till.Pays(HostSale.LastOrderId));
-            // 10.00 took 1000 of the 5000 points
-            Assert.Equal("会员积分不足", (string)Till.Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=4001")["message"]);
-            Assert.Equal("0", (string)Till.Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=4000")["status"]);
+            Assert.Equal(new[] { "CASH 30", "CRMJIFEN_PAY " + paid }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal("会员积分不足", (string)Till.Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=" + (int.Parse(left) + 1))["message"]);
+            Assert.Equal("0", (string)Till.Ask("consumer/integralsubtract", "partyId=13800000001&integralNumber=" + left)["status"]);
         }
 
         [Fact]

@@ -52,6 +52,17 @@ namespace Plugin.Tests
         }
 
         [Fact]
+        public void Payment1_WithOrderEvaluationOnAndNoEvaluateUrl_StillOpensTheDrawerAndPrints()
+        {
+            new PosCommons.Database.DataBase().update("UPDATE PRODUCT_STORE SET IS_ORDER_EVALUATE = 'Y'");
+            new PosCommons.Database.DataBase().update("DELETE FROM SYSTEM_PARAM WHERE PARAM_NAME = 'EVALUATE'");
+            Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", new Cashier(new[] { new[] { "现金", "40" }, new[] { "确 认" } }));
+
+            Assert.Contains("OpenCashDrawerEx", File.ReadAllText("devices.log"));
+            Assert.True(File.Exists(Path.Combine("receipts", HostSale.LastOrderId + ".txt")));
+        }
+
+        [Fact]
         public void Confirm_IsRefusedWhileAmountIsDue_AndCashOf1000IsConfirmedAndGivesChange()
         {
             string change = null;

@@ -538,6 +538,10 @@ namespace payment
                             using (TcpClient tcpclient = new TcpClient())
                             {
                                 tcpclient.Connect(ipAddress, Convert.ToInt32(port));
+                                if (busTcpClient != null)
+                                {
+                                    busTcpClient.ConnectClose();
+                                }
                                 busTcpClient = new ModbusTcpNet(ipAddress, Convert.ToInt32(port), 1);
                                 OperateResult connect = busTcpClient.ConnectServer();
                                 // Coil 23 is the motor state, register 11 is the stop reason and
@@ -554,6 +558,7 @@ namespace payment
                                     // The register 11 value is used as the cornet key, so rows for
                                     // that box number get the new status.
                                     updateTemp(tempResion.ToString(), "2");//修改下料成功信号
+                                    getTemp();
                                     if (storeTastes != null && storeTastes.Count() > 0)
                                     {
                                         readDdata();
@@ -574,6 +579,7 @@ namespace payment
                                         // 3.
                                         master.WriteSingleCoil(slaveId, address, state);
                                         updateTemp(tempResion.ToString(), "3");
+                                        getTemp();
                                         if (storeTastes != null && storeTastes.Count() > 0)
                                         {
                                             readDdata();

@@ -44,6 +44,15 @@ namespace HslCommunication.ModBus
             });
         }
 
+        public OperateResult ConnectClose()
+        {
+            return Run(() =>
+            {
+                client?.Close();
+                return true;
+            });
+        }
+
         /// <summary>Reads one coil (function 1) at the address.</summary>
         public OperateResult<bool> ReadCoil(string address)
         {

@@ -218,7 +218,7 @@ namespace payment
                 {
                     // Each row adds its amount to the paid total, and the totals are recomputed by
                     // pay before the row is recorded.
-                    paid += Convert.ToDouble(dr["MAX_AMOUNT"] != null ? dr["MAX_AMOUNT"] : "0");
+                    paid += Convert.ToDouble(dr["MAX_AMOUNT"] != DBNull.Value ? dr["MAX_AMOUNT"] : "0");
                     this.label_paid.Text = paid.ToString("F2");
                     pay(paid, balance);
                     PayItem payItem = new PayItem();
@@ -230,7 +230,7 @@ namespace payment
                     // shouldAmount records the balance as it was read before the loop, not a value
                     // updated per row.
                     payItem.shouldAmount = Convert.ToDecimal(balance);
-                    payItem.maxAmount = Convert.ToDecimal(dr["MAX_AMOUNT"] != null ? dr["MAX_AMOUNT"] : "0");
+                    payItem.maxAmount = Convert.ToDecimal(dr["MAX_AMOUNT"] != DBNull.Value ? dr["MAX_AMOUNT"] : "0");
                     payItem.payMethodTypeId = dr["PAYMENT_METHOD_TYPE_ID"] != null ? dr["PAYMENT_METHOD_TYPE_ID"].ToString() : "";
                     // Reloaded rows start as not paid.
                     payItem.statusId = "PMNT_NOT_PAID";

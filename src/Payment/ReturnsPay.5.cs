@@ -119,7 +119,7 @@ namespace payment
                 {
                     // paid is a running total, so each VIP payment adds its full MAX_AMOUNT to the
                     // paid label, and pay is called again with the new total after every row.
-                    paid += Convert.ToDouble(d["MAX_AMOUNT"] != null ? d["MAX_AMOUNT"] : "0");
+                    paid += Convert.ToDouble(d["MAX_AMOUNT"] != DBNull.Value ? d["MAX_AMOUNT"] : "0");
                     label_paid.Text = paid.ToString("F2");
                     pay(paid, amount);
 
@@ -131,7 +131,7 @@ namespace payment
                     payItem.paymentId = SetUpUUID.getPaymentUUID();
                     payItem.payMethod = d["DESCRIPTION"] != null ? d["DESCRIPTION"].ToString() : "";
                     payItem.shouldAmount = Convert.ToDecimal(amount);
-                    payItem.maxAmount = Convert.ToDecimal(d["MAX_AMOUNT"] != null ? d["MAX_AMOUNT"] : "0");
+                    payItem.maxAmount = Convert.ToDecimal(d["MAX_AMOUNT"] != DBNull.Value ? d["MAX_AMOUNT"] : "0");
                     payItem.payMethodTypeId = d["PAYMENT_METHOD_TYPE_ID"] != null ? d["PAYMENT_METHOD_TYPE_ID"].ToString() : "";
                     payItem.statusId = "PMNT_NOT_PAID";
                     // Formatting and parsing back drops the milliseconds, so the stamp is whole

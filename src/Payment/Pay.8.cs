@@ -609,7 +609,7 @@ namespace payment
                             }
 
                         }
-                        if (!string.IsNullOrEmpty(maxMoney))
+                        if (CRMQUAN_PAY_money > 0)
                         {
                             double crmPaid = Convert.ToDouble(this.label_paid.Text);
                             double crmShouldAmount = Convert.ToDouble(this.label4.Text);
@@ -675,7 +675,7 @@ namespace payment
                             }
 
                         }
-                        if (!string.IsNullOrEmpty(maxMoney))
+                        if (CRMJIFEN_PAY_money > 0)
                         {
                             double crmPaid = Convert.ToDouble(this.label_paid.Text);
                             double crmShouldAmount = Convert.ToDouble(this.label4.Text);

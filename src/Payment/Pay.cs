@@ -420,7 +420,10 @@ namespace payment
                                     " ORDER BY PMT.DEFAULT_GL_ACCOUNT_ID,PMT.SEQNUM ;";
                 }
 
+                List<PayMethods> memberMethods = payMethodList.FindAll(m => m.paymentMethodTypeId == "PARTY_COUPON");
                 payMethodList = db.getModelList<PayMethods>(query, parmDictionary);
+                if (payMethodList != null && payMethodList.Count > 0)
+                    payMethodList.AddRange(memberMethods);
                 // The panel builds its buttons from the query result with 20 as the layout
                 // argument. btnList has to be re-read afterwards because the panel owns the new
                 // button list.
@@ -491,6 +494,19 @@ namespace payment
                         preferentPay.paymentMethodTypeId = "PREFERENT_PAY";
                         preferentPay.seqNum = "4";
                         payMethodList.Add(preferentPay);
+                        payMethodList.AddRange(memberMethods);
+
+                        proBtnPan1.InitLayout(payMethodList, 20);
+                        btnList = proBtnPan1.payBtnList;
+                        for (int i = 0; i < btnList.Count; i++)
+                        {
+                            btnList[i].Text = i < payMethodList.Count ? payMethodList[i].description : "";
+                            if (i < payMethodList.Count)
+                            {
+                                btnList[i].paymentMethodTypeId = payMethodList[i].paymentMethodTypeId;
+                                btnList[i].seqNum = payMethodList[i].seqNum;
+                            }
+                        }
                     }
                     else
                     {

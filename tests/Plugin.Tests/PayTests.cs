@@ -63,6 +63,15 @@ namespace Plugin.Tests
         }
 
         [Fact]
+        public void Payment1_InAStoreWithNoPaymentSettings_OffersTheDefaultMethods()
+        {
+            new PosCommons.Database.DataBase().update("DELETE FROM PRODUCT_STORE_PAYMENT_SETTING");
+            Till.Sell("{ \"mode\": \"payment1\", " + Till.Lines + " }", new Cashier(new[] { new[] { "现金", "40" }, new[] { "确 认" } }));
+
+            Assert.Equal(new[] { "CASH 40" }, Till.Pays(HostSale.LastOrderId));
+        }
+
+        [Fact]
         public void Confirm_IsRefusedWhileAmountIsDue_AndCashOf1000IsConfirmedAndGivesChange()
         {
             string change = null;
@@ -112,12 +121,13 @@ namespace Plugin.Tests
         [Fact]
         public void Payment_WithMember_CompletesTheSale()
         {
-            string member = null;
-            Cashier cashier = new Cashier(new string[0][]).Then(p => member = p.partyId);
+            string member = null, methods = null;
+            Cashier cashier = new Cashier(new string[0][]).Then(p => member = p.partyId).Then(p => methods = Methods(p));
             cashier.Then(p => Press(p, "现金", cashier, "40")).Then(p => Press(p, "确 认", cashier));
             Till.Sell("{ \"mode\": \"payment\", \"partyId\": \"M0001\", " + Till.Lines + " }", cashier);
 
             Assert.Equal("M0001", member);
+            Assert.Contains("会员优惠券", methods);
             Assert.Single(Till.Rows("SELECT * FROM ORDER_HEADER WHERE ORDER_ID=@id", HostSale.LastOrderId).Rows);
         }
 

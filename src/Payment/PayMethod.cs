@@ -332,7 +332,12 @@ namespace payment
                     }
                 }
 
-                DialogResult = DialogResult.OK;
+                // DYLK_PAY and ALIPAY_PAY lock the cancel key on Load, so their dialog still
+                // closes on every OK press; the others stay open on a refused entry.
+                if (!simpleButtonCanael.Enabled)
+                {
+                    DialogResult = DialogResult.OK;
+                }
 
                 #region 退款
 
@@ -515,14 +520,14 @@ namespace payment
                                 return;
                             }
 
-                            // Every PRE_CARD line takes the amount from textBox_payAmount, and all
+                            // Every PRE_CARD line takes the amount from textEdit_stillPay, and all
                             // lines are summed for the paid total.
                             double realmaxMoney = 0;
                             foreach (var entity in returnsPay.payList)
                             {
                                 if (entity.payMethodTypeId == "PRE_CARD")
                                 {
-                                    entity.maxAmount = Convert.ToDecimal(textBox_payAmount.Text);
+                                    entity.maxAmount = Convert.ToDecimal(textEdit_stillPay.Text);
                                 }
                                 realmaxMoney += Convert.ToDouble(entity.maxAmount);
                             }
@@ -2768,6 +2773,13 @@ namespace payment
                                 return;
                             }
                             JObject jsonResult = (JObject)JsonConvert.DeserializeObject(tnjKMsg);
+                            if (jsonResult == null)
+                            {
+                                TipsDialog.show("提示信息", "网络异常，请稍后再试！");
+                                TipsDialog.second = 3;
+                                TipsDialog.dialog.timer1.Enabled = true;
+                                return;
+                            }
                             if (jsonResult != null)
                             {
                                 string code = jsonResult["code"].ToString();
@@ -3232,8 +3244,9 @@ namespace payment
             catch (Exception ex)
             {
                 // Every exception in the branches, including Convert failures on non-numeric text,
-                // is only logged. No message reaches the cashier.
+                // is logged and reported to the cashier.
                 logger.Error("PayMethod simpleButtonOK_Click:" + ex.Message + "获取导致当前异常的示例："+ex.InnerException);
+                NewMessageDialog.showDialog("提示信息", NewMessageDialog.MessageDialogStyle.NO, "系统异常,请稍后再试!");
             }
         }
         #endregion

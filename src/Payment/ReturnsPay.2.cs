@@ -329,7 +329,8 @@ namespace payment
                             // Takeout supplementary payment must be the only payment on the order,
                             // and it can be added only once.
                             var methodOther = payList.Where(w => w.payMethodTypeId != waimaiTypeStr).ToList();
-                            var methodWm = payList.Where(w => w.payMethodTypeId == waimaiTypeStr).ToList();
+                            var editedItem = payList[gridView1.FocusedRowHandle];
+                            var methodWm = payList.Where(w => w.payMethodTypeId == waimaiTypeStr && w != editedItem).ToList();
                             if (methodOther != null && methodOther.Count > 0)
                             {
                                 NewMessageDialog.showDialog("提示信息", "存在支付方式不允许使用外卖补单!");

@@ -114,6 +114,7 @@ namespace payment
                             }
                             #endregion
 
+                            returnItemsOutTemp2.Clear();
                             foreach (ProductComponent productsc in Components)
                             {
 
@@ -843,8 +844,6 @@ namespace payment
                         item.LINE_NO = returnItemsOutTemp[i].orderLineNo;
                         item.PRODUCT_STORE_ID = storeId;
                         item.POSTING_DATE = postingTime;
-                        item.BOM_AMOUNT = itemList[i].BASE_PRICE;
-                        item.PRODUCT_PROMO_ID = itemList[i].PROMO_ID;
                         item.PRODUCT_ID = returnItemsOutTemp[i].productId;
                         item.PRODUCT_NAME = returnItemsOutTemp[i].productName;
                         item.BATCH_ID = "";
@@ -868,6 +867,8 @@ namespace payment
                             item.ATTR_NAME1 = Convert.ToDecimal(itemtt.Rows[0]["ATTR_NAME1"].ToString());
                             item.SALE_AMOUNT = Convert.ToDecimal(itemtt.Rows[0]["SALE_AMOUNT"].ToString());
                             item.IS_GIFT = itemtt.Rows[0]["IS_GIFT"].ToString();
+                            item.BOM_AMOUNT = Convert.ToDecimal(itemtt.Rows[0]["BASE_PRICE"].ToString());
+                            item.PRODUCT_PROMO_ID = itemtt.Rows[0]["PROMO_ID"].ToString();
                         }
                         returnItems.Add(item);
                         b = b + (decimal)(item.MEMBER_POINT);
@@ -992,6 +993,10 @@ namespace payment
                             if (Convert.ToDecimal(oitems.quantity) > oitems.returnQuantity || oitems.returnQuantity == null)
                             {
                                 updateReturnStatus(serialNum, 2);
+                                if (payList.Any(w => w.payMethodTypeId == "CASH"))
+                                {
+                                    OpenCashDrawerEx();
+                                }
                                 if (printPaperType.Equals("2"))
                                 {
                                     if (scPrintName.Contains("58mm Series Printer"))

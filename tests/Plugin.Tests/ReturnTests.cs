@@ -111,6 +111,30 @@ namespace Plugin.Tests
             Assert.Equal(2, File.ReadAllLines("devices.log").Count(l => l.Contains("OpenCashDrawerEx")));
             Assert.Contains("银行卡: 15", File.ReadAllText(Directory.GetFiles("receipts", "return-*.txt").Single()));
         }
+        [Fact]
+        public void Confirm_ReturnsEachComponentOfTwoBundlesOnce()
+        {
+            new DataBase().update(new List<string> { "INSERT INTO PRODUCT_ASSOC VALUES ('P001', 'C001', 'PRODUCT_COMPONENT', 1)",
+                "INSERT INTO PRODUCT_ASSOC VALUES ('P002', 'C002', 'PRODUCT_COMPONENT', 1)" },
+                new List<Dictionary<string, object>> { new Dictionary<string, object>(), new Dictionary<string, object>() });
+            HostReturn ret = Refund(order, "returns", new Cashier(new[] { new[] { "退款", "EFT_POS" }, new[] { "退款", "CASH", "17.50" }, new[] { "确 认" } }));
+
+            Assert.True(ret.saved);
+            Assert.Equal(new[] { "C001", "C002" }, new DataBase().GetDataTable("SELECT PRODUCT_ID FROM RECEIVE_ITEM ORDER BY PRODUCT_ID").Rows.Cast<DataRow>().Select(r => r[0].ToString()));
+        }
+
+        [Fact]
+        public void Confirm_APartReturnRefundedInCash_OpensTheDrawer()
+        {
+            Cashier cashier = new Cashier(new[] { new[] { "退款", "EFT_POS" }, new[] { "退款", "CASH", "17.50" } });
+            // the order holds one tea more than the return takes back
+            cashier.OnReturns(r => new DataBase().update("UPDATE ORDER_ITEM SET QUANTITY = QUANTITY + 1 WHERE ORDER_ID = '" + order + "' AND PRODUCT_ID = 'P001'"))
+                .OnReturns(r => cashier.Press(r, new[] { "确 认" }));
+            Refund(order, "returns", cashier);
+
+            Assert.Equal("2", Till.Rows("SELECT RETURN_APPLY_STATUS FROM ORDER_HEADER WHERE ORDER_ID=@id", order).Rows[0][0].ToString());
+            Assert.Equal(2, File.ReadAllLines("devices.log").Count(l => l.Contains("OpenCashDrawerEx")));
+        }
     }
 
     /// <summary>Returns of an order paid by mobile pay, refunded through PaymentDll.</summary>

@@ -256,7 +256,7 @@ namespace payment
                                 _sysTransactionId = memberCouponTable.Rows[i]["SYS_TRANSACTION_ID"].ToString();
                             }
                             //可退会员电子券方式不为null则存入已付款明细
-                            if (!string.IsNullOrEmpty(maxMoney))
+                            if (couponMaxPay > 0)
                             {
                                 double paid = Convert.ToDouble(label_paid.Text);
                                 double remain = Convert.ToDouble(label4.Text);
@@ -320,7 +320,7 @@ namespace payment
                                 orderId = integralPayTable.Rows[i]["ORDER_ID"].ToString();
                             }
                             //可退会员积分抵现方式不为null则存入已付款明细
-                            if (!string.IsNullOrEmpty(maxMoney))
+                            if (integralMaxPay > 0)
                             {
                                 double paid = Convert.ToDouble(label_paid.Text);
                                 double remain = Convert.ToDouble(label4.Text);

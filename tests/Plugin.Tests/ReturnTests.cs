@@ -292,6 +292,26 @@ namespace Plugin.Tests
             Assert.Equal("", lines);
         }
 
+        [Fact]
+        public void ACouponAndPointsRefundedEarlier_AreNotRestoredInReturnsPayOrPay()
+        {
+            string order = MemberSale();
+            // an earlier return gave the order's coupon and points back in full
+            new DataBase().update(new List<string> { "INSERT INTO PAYMENT (PAYMENT_ID, ORDER_ID, PAYMENT_METHOD_TYPE_ID, MAX_AMOUNT, RETURN_AMOUNT) VALUES ('PQ-DONE', @id, 'CRMQUAN_PAY', 5, 5)",
+                "INSERT INTO PAYMENT (PAYMENT_ID, ORDER_ID, PAYMENT_METHOD_TYPE_ID, MAX_AMOUNT, RETURN_AMOUNT) VALUES ('PJ-DONE', @id, 'CRMJIFEN_PAY', 10, 10)" },
+                new List<Dictionary<string, object>> { new Dictionary<string, object> { { "id", order } }, new Dictionary<string, object> { { "id", order } } });
+            string inReturnsPay = null, inPay = null;
+            Cashier returns = new Cashier(new string[0][]).OnReturns(r => inReturnsPay = ReturnTests.PayList(r));
+            returns.OnReturns(r => r.Close());
+            ReturnTests.Refund(order, "returns", returns);
+            Cashier pay = new Cashier(new string[0][]).Then(p => inPay = string.Join(", ", p.payList.Select(i => i.payMethodTypeId + " " + i.maxAmount.ToString("0.##"))));
+            pay.Then(p => p.Close());
+            ReturnTests.Refund(order, "return", pay);
+
+            Assert.Equal("CRMMEMBERPAYMENTS 32.5", inReturnsPay);
+            Assert.Equal("CRMMEMBERPAYMENTS 32.5", inPay);
+        }
+
         public void Dispose()
         {
             server.Kill();

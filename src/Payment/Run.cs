@@ -74,6 +74,11 @@ namespace Payment
             f.label_stillPay.Text = (Convert.ToDouble(payAmount) - Convert.ToDouble(paidAmount)).ToString("F2");
             f.orderPromoIntegral = orderPromoIntegral;
             f.partyId = partyId;
+            f.listPromoMoney = listPromoMoney;
+            decimal parsedSumMoney;
+            decimal.TryParse(sumMoney, out parsedSumMoney);
+            f.sumMoney = parsedSumMoney;
+            f.promoRebateStr = promoRebateStr;
             string goodsRequestFilePath = "D:\\BridaVik\\DLLS\\goodsRequest.txt";
             fileFullPath(goodsRequestFilePath);
             string filePathX = Application.StartupPath + "\\DLLS\\goodsRequest.txt";

@@ -3099,7 +3099,7 @@ namespace payment
                             ret.POSTING_DATE = postingDate;
                             // BOM_AMOUNT and PRODUCT_PROMO_ID come from the stored order line with
                             // the returned item's line number and product.
-                            OrderItemModel baseLine = lisItem.FirstOrDefault(l => Convert.ToString(l.ORDER_ITEM_SEQ_ID) == Convert.ToString(returnItemList[i].orderLineNo) && l.PRODUCT_ID == returnItemList[i].productId) ?? lisItem[i];
+                            OrderItemModel baseLine = lisItem.FirstOrDefault(l => l.ORDER_ITEM_SEQ_ID == returnItemList[i].orderLineNo && l.PRODUCT_ID == returnItemList[i].productId) ?? lisItem[i];
                             ret.BOM_AMOUNT = baseLine.BASE_PRICE;
                             ret.PRODUCT_PROMO_ID = baseLine.PROMO_ID;
                             ret.PRODUCT_ID = returnItemList[i].productId;

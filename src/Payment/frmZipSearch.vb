@@ -239,7 +239,7 @@ Public Class frmZipSearch
 
     End Sub
 
-    Private Sub cmdEnd_Click(ByVal sebder As System.Object, ByVal e As System.EventArgs) Handles cmdEnd.Click
+    Private Sub cmdEnd_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdEnd.Click
 
         Try
             Me.Close()

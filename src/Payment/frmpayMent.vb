@@ -289,7 +289,7 @@ Partial Public Class frmpayMent
 
     End Sub
 
-    Private Sub btnSearch_Click(sender As System.Object, byvale As EventArgs) Handles btnSearch.Click
+    Private Sub btnSearch_Click(sender As System.Object, e As EventArgs) Handles btnSearch.Click
 
         Try
             Call frmZipSearch.ShowDialog()
@@ -300,7 +300,7 @@ Partial Public Class frmpayMent
         End Try
 
     End Sub
-    Private Sub btnImp_Click(sender As System.Object, byvale As EventArgs) Handles btnImp.Click
+    Private Sub btnImp_Click(sender As System.Object, e As EventArgs) Handles btnImp.Click
 
         Try
             Call frmImportData.ShowDialog()

@@ -44,10 +44,10 @@ Partial Public Class frmpayMent
 		Dim ptValue As String
 		Dim ptEx As Exception
 
-		Dim mzen As String = vbNullString
+		Dim s苗字 As String = vbNullString
 		Dim namae As String = vbNullString
-		Dim KnatuD As String = vbNullString
-		Dim KnatuB As String = vbNullString
+		Dim s口座記号 As String = vbNullString
+		Dim s口座番号 As String = vbNullString
 
 		gyoCount = 9
 
@@ -55,10 +55,10 @@ Partial Public Class frmpayMent
 		Dim prtDoc As Drawing.Printing.PrintDocument = New Drawing.Printing.PrintDocument
 		Dim selPr As String = prtDoc.PrinterSettings.PrinterName
 		Try
-			mzen = IniFileRead("yubin", "myouji", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
+			s苗字 = IniFileRead("yubin", "myouji", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
 			namae = IniFileRead("yubin", "namae", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
-			KnatuD = IniFileRead("yubin", "kozakigou", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
-			KnatuB = IniFileRead("yubin", "kozano", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
+			s口座記号 = IniFileRead("yubin", "kozakigou", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
+			s口座番号 = IniFileRead("yubin", "kozano", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
 			ToolStripStatusLabelOp.Text = "プリンタ(" & selPr & ")にデータを送信中です"
 			Application.DoEvents()
 			Cursor.Current = System.Windows.Forms.Cursors.WaitCursor
@@ -74,15 +74,15 @@ Partial Public Class frmpayMent
 					xyV = New Integer() {80, 106, 130, 154, 180, 214}
 					' The account symbol is printed left to right, up to six characters. A longer
 					' setting runs past xyV and throws.
-					For i = 1 To KnatuD.Length
-						prtProc(yPos, xyV(i - 1), Mid(KnatuD, i, 1), False)
+					For i = 1 To s口座記号.Length
+						prtProc(yPos, xyV(i - 1), Mid(s口座記号, i, 1), False)
 					Next i
 					xyV = New Integer() {400, 373, 350, 326, 305, 278, 254}
 					' The account number is right-aligned. The i-th character from the end goes to
 					' the i-th X, which moves leftward. For "1234", 4 is at 400, 3 at 373, 2 at
 					' 350 and 1 at 326. It holds at most seven digits.
-					For i = 1 To KnatuB.Length
-						prtProc(yPos, xyV(i - 1), KnatuB.Substring(KnatuB.Length - i, 1), False)
+					For i = 1 To s口座番号.Length
+						prtProc(yPos, xyV(i - 1), s口座番号.Substring(s口座番号.Length - i, 1), False)
 					Next i
 					xyV = New Integer() {620, 600, 576, 550, 524, 500, 470, 450}
 					' The amount is right-aligned the same way and holds at most eight digits, so
@@ -91,19 +91,19 @@ Partial Public Class frmpayMent
 						prtProc(yPos, xyV(i - 1), CStr(依頼人Array(m).金額).Substring(CStr(依頼人Array(m).金額).Length - i, 1), False)
 					Next i
 					xyV = New Integer() {720, 744, 772, 798, 820, 860}
-					For i = 1 To KnatuD.Length
-						prtProc(yPos, xyV(i - 1), Mid(KnatuD, i, 1), False)
+					For i = 1 To s口座記号.Length
+						prtProc(yPos, xyV(i - 1), Mid(s口座記号, i, 1), False)
 					Next i
 
 					yPos = yPos + 3
-					prtProc(yPos, 110, mzen & namae, False)
+					prtProc(yPos, 110, s苗字 & namae, False)
 					xyV = New Integer() {898, 870, 848, 820, 798, 772, 740}
-					For i = 1 To KnatuB.Length
-						prtProc(yPos, xyV(i - 1), KnatuB.Substring(KnatuB.Length - i, 1), False)
+					For i = 1 To s口座番号.Length
+						prtProc(yPos, xyV(i - 1), s口座番号.Substring(s口座番号.Length - i, 1), False)
 					Next i
 
 					yPos = yPos + 2
-					prtProc(yPos, 730, mzen, False)
+					prtProc(yPos, 730, s苗字, False)
 					yPos = yPos + 1
 					prtProc(yPos, 730, namae, False)
 
@@ -393,21 +393,21 @@ Partial Public Class frmpayMent
 	Private Function inp加入者Check() As String
 		Dim myou As String
 		Dim namae As String
-		Dim KnatuD As String
-		Dim KnatuB As String
+		Dim s口座記号 As String
+		Dim s口座番号 As String
 		Dim checkSet As String = vbNullString
 
 		myou = IniFileRead("yubin", "myouji", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
 		namae = IniFileRead("yubin", "namae", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
-		KnatuD = IniFileRead("yubin", "kozakigou", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
-		KnatuB = IniFileRead("yubin", "kozano", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
+		s口座記号 = IniFileRead("yubin", "kozakigou", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
+		s口座番号 = IniFileRead("yubin", "kozano", "", filePathName(FETCHCLS.GetAppPath, "payment_sys.ini"))
 		Try
 			' Either the family or the given name alone is enough. Only both empty is rejected.
 			If myou = vbNullString And namae = vbNullString Then
 				checkSet = "加入者名が設定されていません"
-			ElseIf KnatuD = vbNullString Then
+			ElseIf s口座記号 = vbNullString Then
 				checkSet = "口座記号が設定されていません"
-			ElseIf KnatuB = vbNullString Then
+			ElseIf s口座番号 = vbNullString Then
 				checkSet = "口座番号が設定されていません"
 			End If
 			Return checkSet

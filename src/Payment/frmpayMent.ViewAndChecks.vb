@@ -36,7 +36,7 @@ Partial Public Class frmpayMent
 		Dim prcnt As Integer = 0
 		Dim prvIndex As Integer
 
-		Dim xyV As Integer()
+		Dim xPositions As Integer()
 
 		Dim calDate As String
 		Dim sendDate As String
@@ -71,35 +71,35 @@ Partial Public Class frmpayMent
 					yPos = yPos + 3
 
 					'印刷位置の変数
-					xyV = New Integer() {80, 106, 130, 154, 180, 214}
+					xPositions = New Integer() {80, 106, 130, 154, 180, 214}
 					' The account symbol is printed left to right, up to six characters. A longer
-					' setting runs past xyV and throws.
+					' setting runs past xPositions and throws.
 					For i = 1 To s口座記号.Length
-						prtProc(yPos, xyV(i - 1), Mid(s口座記号, i, 1), False)
+						prtProc(yPos, xPositions(i - 1), Mid(s口座記号, i, 1), False)
 					Next i
-					xyV = New Integer() {400, 373, 350, 326, 305, 278, 254}
+					xPositions = New Integer() {400, 373, 350, 326, 305, 278, 254}
 					' The account number is right-aligned. The i-th character from the end goes to
 					' the i-th X, which moves leftward. For "1234", 4 is at 400, 3 at 373, 2 at
 					' 350 and 1 at 326. It holds at most seven digits.
 					For i = 1 To s口座番号.Length
-						prtProc(yPos, xyV(i - 1), s口座番号.Substring(s口座番号.Length - i, 1), False)
+						prtProc(yPos, xPositions(i - 1), s口座番号.Substring(s口座番号.Length - i, 1), False)
 					Next i
-					xyV = New Integer() {620, 600, 576, 550, 524, 500, 470, 450}
+					xPositions = New Integer() {620, 600, 576, 550, 524, 500, 470, 450}
 					' The amount is right-aligned the same way and holds at most eight digits, so
-					' 100000000 or more overflows xyV.
+					' 100000000 or more overflows xPositions.
 					For i = 1 To CStr(依頼人Array(m).金額).Length
-						prtProc(yPos, xyV(i - 1), CStr(依頼人Array(m).金額).Substring(CStr(依頼人Array(m).金額).Length - i, 1), False)
+						prtProc(yPos, xPositions(i - 1), CStr(依頼人Array(m).金額).Substring(CStr(依頼人Array(m).金額).Length - i, 1), False)
 					Next i
-					xyV = New Integer() {720, 744, 772, 798, 820, 860}
+					xPositions = New Integer() {720, 744, 772, 798, 820, 860}
 					For i = 1 To s口座記号.Length
-						prtProc(yPos, xyV(i - 1), Mid(s口座記号, i, 1), False)
+						prtProc(yPos, xPositions(i - 1), Mid(s口座記号, i, 1), False)
 					Next i
 
 					yPos = yPos + 3
 					prtProc(yPos, 110, s苗字 & namae, False)
-					xyV = New Integer() {898, 870, 848, 820, 798, 772, 740}
+					xPositions = New Integer() {898, 870, 848, 820, 798, 772, 740}
 					For i = 1 To s口座番号.Length
-						prtProc(yPos, xyV(i - 1), s口座番号.Substring(s口座番号.Length - i, 1), False)
+						prtProc(yPos, xPositions(i - 1), s口座番号.Substring(s口座番号.Length - i, 1), False)
 					Next i
 
 					yPos = yPos + 2
@@ -116,9 +116,9 @@ Partial Public Class frmpayMent
 					End If
 
 					yPos = yPos + 4
-					xyV = New Integer() {898, 870, 848, 820, 798, 772, 750, 730}
+					xPositions = New Integer() {898, 870, 848, 820, 798, 772, 750, 730}
 					For i = 1 To CStr(依頼人Array(m).金額).Length
-						prtProc(yPos, xyV(i - 1), CStr(依頼人Array(m).金額).Substring(CStr(依頼人Array(m).金額).Length - i, 1), False)
+						prtProc(yPos, xPositions(i - 1), CStr(依頼人Array(m).金額).Substring(CStr(依頼人Array(m).金額).Length - i, 1), False)
 					Next i
 
 					yPos = yPos + 2

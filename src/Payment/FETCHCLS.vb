@@ -351,7 +351,7 @@ Public Class FETCHCLS
     ''** mdbOpt:最適化 (関数) ********************************************************************
     Public Shared Function mdbOpt(ByVal strPathName As String) As Boolean
         '--- default用
-        Dim ipathF As String = Nothing
+        Dim strNewDBPath As String = Nothing
         Dim wkDBstr As String = Nothing
         Try
             Cursor.Current = Cursors.WaitCursor
@@ -363,14 +363,14 @@ Public Class FETCHCLS
             If Dir(wkDBstr) <> Nothing Then
                 ' Example: "C:\Tools\pay.mdb" becomes "C:\Tools\newpay.mdb". CompactDatabase
                 ' throws if this destination file already exists.
-                ipathF = Replace(DBNAME(), "pay.mdb", "")
-                ipathF = ipathF & "newpay.mdb"
+                strNewDBPath = Replace(DBNAME(), "pay.mdb", "")
+                strNewDBPath = strNewDBPath & "newpay.mdb"
                 '--- データベースを最適化し、newpay.mdbという名前でコピー
-                DbEngine.CompactDatabase(DBNAME(), ipathF, Missing.Value, Missing.Value, ";pwd=YOUR_DB_PASSWORD")
+                DbEngine.CompactDatabase(DBNAME(), strNewDBPath, Missing.Value, Missing.Value, ";pwd=YOUR_DB_PASSWORD")
                 '--- 元のデータベースを削除
                 Kill(DBNAME())
                 '--- newpay.mdbの名前をpay.mdbに変更
-                System.IO.File.Move(ipathF, wkDBstr)
+                System.IO.File.Move(strNewDBPath, wkDBstr)
             End If
             frmpayMent.ToolStripStatusLabelOp.Text = Nothing
             mdbOpt = True

@@ -948,7 +948,7 @@ errLog_Write_Err:
 
         Dim byteData() As Byte
         Dim enc As System.Text.Encoding
-        Dim lngize As Integer
+        Dim lngSize As Integer
 
         Try
             If strChar = Nothing Then
@@ -958,12 +958,12 @@ errLog_Write_Err:
 
             'intLengthで0が指定された場合はリターン時に残りの文字を設定する
             '残文字数を計算
-            lngize = System.Text.Encoding.GetEncoding("Shift_JIS").GetByteCount(strChar) _
+            lngSize = System.Text.Encoding.GetEncoding("Shift_JIS").GetByteCount(strChar) _
               - intStart + 1
 
 
-            If intLength = 0 OrElse intLength > lngize Then
-                intLength = lngize
+            If intLength = 0 OrElse intLength > lngSize Then
+                intLength = lngSize
             End If
 
             Dim length As Integer = intLength
@@ -983,13 +983,13 @@ errLog_Write_Err:
             Dim idx As Integer = 1
 
             '変換後の文字列数を計算
-            lngize = System.Text.Encoding.GetEncoding("Shift_JIS").GetByteCount(retStr) _
+            lngSize = System.Text.Encoding.GetEncoding("Shift_JIS").GetByteCount(retStr) _
                     - intStart + 1
 
             '文字列の最後が Null 文字列の場合は取り除く
             If Microsoft.VisualBasic.Asc(Right(retStr, 1)) = 0 Then
                 cvCharByte = retStr.Substring(0, retStr.Length - 1)
-            ElseIf intLength = lngize - 1 Then
+            ElseIf intLength = lngSize - 1 Then
                 cvCharByte = retStr.Substring(0, retStr.Length - 1)
             Else
                 cvCharByte = retStr

@@ -1266,7 +1266,7 @@ errLog_Write_Err:
     ''' update 依頼人Array; higher tabs update 送付履歴Array.
     ''' </summary>
     Public Sub flagSet()
-        Dim lSender As New ListView
+        Dim tabList As New ListView
 
         Dim blnCheck As Boolean = False
         Dim lngIdx As Integer = 0
@@ -1275,17 +1275,17 @@ errLog_Write_Err:
             Cursor.Current = Cursors.WaitCursor
 
             If frmpayMent.yubinTab.SelectedIndex = 2 Then
-                lSender = frmpayMent.yubinView
+                tabList = frmpayMent.yubinView
             ElseIf frmpayMent.yubinTab.SelectedIndex = 3 Then
-                lSender = frmpayMent.kanriView
+                tabList = frmpayMent.kanriView
             Else
-                lSender = frmpayMent.rirekiView
+                tabList = frmpayMent.rirekiView
             End If
 
-            If lSender.SelectedItems.Count >= 0 Then
+            If tabList.SelectedItems.Count >= 0 Then
 
-                For lngIdx = 0 To lSender.Items.Count - 1
-                    If lSender.Items(lngIdx).Checked = True Then
+                For lngIdx = 0 To tabList.Items.Count - 1
+                    If tabList.Items(lngIdx).Checked = True Then
                         blnCheck = True
                         Exit For
                     End If
@@ -1307,7 +1307,7 @@ errLog_Write_Err:
                         For lngIdx = 0 To 依頼人Array.Count - 1
                             ' List item i is taken to be array element i. The list must hold at
                             ' least as many items as the array, or this index goes out of range.
-                            If lSender.Items(lngIdx).Checked = True Then
+                            If tabList.Items(lngIdx).Checked = True Then
                                 依頼人Array(lngIdx).printFlag = "*"
                             End If
                         Next
@@ -1325,7 +1325,7 @@ errLog_Write_Err:
                     Else
                         For lngIdx = 0 To 送付履歴Array.Count - 1
 
-                            If lSender.Items(lngIdx).Checked = True Then
+                            If tabList.Items(lngIdx).Checked = True Then
                                 送付履歴Array(lngIdx).printFlag = "*"
                             End If
 

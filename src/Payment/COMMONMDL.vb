@@ -1266,7 +1266,7 @@ errLog_Write_Err:
     ''' update 依頼人Array; higher tabs update 送付履歴Array.
     ''' </summary>
     Public Sub flagSet()
-        Dim tabList As New ListView
+        Dim tabList As ListView
 
         Dim blnCheck As Boolean = False
         Dim lngIdx As Integer = 0

@@ -39,7 +39,7 @@ Partial Public Class frmpayMent
           Sht.Cells(1, 1).Value = Date.Today & "作成"
           With Sht.Range(Sht.Cells(1, 3), Sht.Cells(1, 5))
             .MergeCells = True                                          'セルの結合
-            .HorizontalAlignment = -4108                                '中央に配置
+            .HorizontalAlignment = xlCenter                             '中央に配置
           End With
           '宛先一覧表のセット
           Sht.Cells(1, 3).Value = "宛先データ一覧表"
@@ -54,12 +54,11 @@ Partial Public Class frmpayMent
           Sht.Cells(2, 6).Value = "住所②"
           Sht.Cells(2, 7).Value = "電話番号"
 
-          Sht.Range(Sht.Cells(2, 1), Sht.Cells(2, 7)).HorizontalAlignment = -4108
+          Sht.Range(Sht.Cells(2, 1), Sht.Cells(2, 7)).HorizontalAlignment = xlCenter
           With Sht.Range(Sht.Cells(2, 1), Sht.Cells(2, 7))
-            .HorizontalAlignment = -4108                                '中央に配置
-            ' Borders 8 and 9 are the top and bottom edges, and LineStyle 1 is a continuous line.
-            .Borders(8).LineStyle = 1
-            .Borders(9).LineStyle = 1
+            .HorizontalAlignment = xlCenter                             '中央に配置
+            .Borders(xlEdgeTop).LineStyle = xlContinuous
+            .Borders(xlEdgeBottom).LineStyle = xlContinuous
           End With
 
           'ﾌﾟﾛｸﾞﾚｽﾊﾞｰの配置

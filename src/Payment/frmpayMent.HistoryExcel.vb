@@ -49,8 +49,7 @@ Partial Public Class frmpayMent
                         .Cells(1, 1).Value = Date.Now & "作成"
                         With .Cells(1, 4)
                             .Value = "払込票送付履歴"
-                            ' -4108 is Excel's xlCenter constant.
-                            .HorizontalAlignment = -4108
+                            .HorizontalAlignment = xlCenter
                         End With
                         .Cells(1, 6).Value = sortName()
                         .Cells(2, 1).Value = "作成日"
@@ -59,13 +58,11 @@ Partial Public Class frmpayMent
                         .Cells(2, 4).Value = "住所"
                         .Cells(2, 5).Value = "電話番号"
                         .Cells(2, 6).Value = "金額"
-                        .Range(.Cells(2, 1), .Cells(2, 6)).HorizontalAlignment = -4108
+                        .Range(.Cells(2, 1), .Cells(2, 6)).HorizontalAlignment = xlCenter
                         With .Range(.Cells(2, 1), .Cells(2, 6))
-                            .HorizontalAlignment = -4108
-                            ' Borders 8 and 9 are the top and bottom edges, and LineStyle 1 is a
-                            ' continuous line.
-                            .Borders(8).LineStyle = 1
-                            .Borders(9).LineStyle = 1
+                            .HorizontalAlignment = xlCenter
+                            .Borders(xlEdgeTop).LineStyle = xlContinuous
+                            .Borders(xlEdgeBottom).LineStyle = xlContinuous
                         End With
 
                         With ToolStripProgressBar

@@ -36,8 +36,7 @@ Partial Public Class frmpayMent
                     shTemp.Cells(1, 1).Value = Date.Today & "作成"
                     With shTemp.Range(shTemp.Cells(1, 3), shTemp.Cells(1, 5))
                         .MergeCells = True
-                        ' -4108 is Excel's xlCenter.
-                        .HorizontalAlignment = -4108
+                        .HorizontalAlignment = xlCenter
                     End With
                     shTemp.Cells(1, 3).Value = "払込取扱票"
 
@@ -55,13 +54,11 @@ Partial Public Class frmpayMent
                     shTemp.Cells(2, 8).Value = "金額"
 
 
-                    shTemp.Range(shTemp.Cells(2, 1), shTemp.Cells(2, 8)).HorizontalAlignment = -4108               '中央寄せ
+                    shTemp.Range(shTemp.Cells(2, 1), shTemp.Cells(2, 8)).HorizontalAlignment = xlCenter            '中央寄せ
                     With shTemp.Range(shTemp.Cells(2, 1), shTemp.Cells(2, 8))
-                        .HorizontalAlignment = -4108
-                        ' Borders 8 and 9 are the top and bottom edges, and line style 1 is a
-                        ' continuous line.
-                        .Borders(8).LineStyle = 1
-                        .Borders(9).LineStyle = 1
+                        .HorizontalAlignment = xlCenter
+                        .Borders(xlEdgeTop).LineStyle = xlContinuous
+                        .Borders(xlEdgeBottom).LineStyle = xlContinuous
                     End With
 
 

@@ -341,7 +341,6 @@ Public Class FETCHCLS
             Call Db.Close()
             COMMONMDL.UnSetClass(rs)
             COMMONMDL.UnSetClass(Db)
-            existCheck = existCheck
         Catch ex As Exception
             Throw
         End Try
@@ -422,7 +421,6 @@ Public Class FETCHCLS
                     If tdf.Name = tbName Then tbExist = True : Exit For
                 End If
             Next
-            tbExist = tbExist
         Catch ex As Exception
             Throw
         End Try

@@ -541,12 +541,10 @@ Public Class FETCHCLS
 
 
     Public Shared Function GetPassWord() As String
-        Dim wkPassW As String = Nothing
         Try
             ' Reads key PASS_WORD from section yubin of payment_sys.ini in the executable's
             ' folder.
-            wkPassW = IniFileRead("yubin", "PASS_WORD", "", filePathName(GetAppPath(), "payment_sys.ini"))
-            GetPassWord = wkPassW
+            Return IniFileRead("yubin", "PASS_WORD", "", filePathName(GetAppPath(), "payment_sys.ini"))
         Catch ex As Exception
             Throw
         End Try

@@ -15,7 +15,7 @@ Partial Public Class frmpayMent
     Dim j As Integer
     Dim lngExcel宛先行 As Long
 
-    Dim myExcel As New Object
+    Dim myExcel As Object
     Dim Sht As Object
 
     宛先Excel = False

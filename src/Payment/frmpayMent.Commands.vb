@@ -524,7 +524,7 @@ Partial Public Class frmpayMent
     Private Sub toolstripHelpShortCut_Click(ByVal sender As Object, ByVal e As System.EventArgs)
 
         Dim objShell As Object = CreateObject("WScript.Shell")
-        Dim objShortcut As New Object
+        Dim objShortcut As Object
         Dim stDestDir As String = Nothing
         Dim strResult As String = Nothing
         Dim stCaption As String

@@ -16,7 +16,7 @@ Partial Public Class frmpayMent
     '**********************************************************************************
     Private Function 履歴Excel() As Boolean
 
-        Dim xlAppExcel As Object = New Object
+        Dim xlAppExcel As Object
         Dim i As Integer
         Dim lngA As Long
 

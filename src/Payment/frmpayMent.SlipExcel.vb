@@ -12,7 +12,7 @@ Partial Public Class frmpayMent
 
         Dim i As Integer = 0
         Dim r As Long = 0
-        Dim xlsAppChuo As Object = New Object
+        Dim xlsAppChuo As Object
         Dim shTemp As Object
 
         Try

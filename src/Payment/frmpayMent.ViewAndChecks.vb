@@ -42,7 +42,6 @@ Partial Public Class frmpayMent
 		Dim sendDate As String
 
 		Dim ptValue As String
-		Dim ptEx As Exception
 
 		Dim s苗字 As String = vbNullString
 		Dim namae As String = vbNullString
@@ -182,7 +181,7 @@ Partial Public Class frmpayMent
 			ToolStripStatusLabelOp.Text = vbNullString
 			Cursor.Current = System.Windows.Forms.Cursors.Default
 			Return False
-		Catch ptEx
+		Catch ptEx As Exception
 			Throw
 		End Try
 	End Function

@@ -2633,12 +2633,12 @@ namespace payment
                             var detail = Convert.ToDouble(addPayItem.label4.Text); //本单应收金额
                             // The JSON is built by concatenation, with values inserted as they
                             // are. count is fixed at one coupon per call.
-                            string tnjKJson = "{\"couponCode\":\"" + couponCode + "\",\"ePoiId\":\"" + UserLoginModel.PRODUCT_STORE_ID + "\",\"count\":\"1\",\"eOrderId\":\"" + saleOrderId + "\"}";
+                            string consumeJson = "{\"couponCode\":\"" + couponCode + "\",\"ePoiId\":\"" + UserLoginModel.PRODUCT_STORE_ID + "\",\"count\":\"1\",\"eOrderId\":\"" + saleOrderId + "\"}";
                             string url = SystemCommon.getStringSystemParam("MTCOUPON_URL") + "mark/tuangou/coupon/couponConsume";
-                            string tnjKMsg = PosCommons.NetWork.RestClient.post(url, tnjKJson);
-                            logger.Info("MEITUAN_PAY 支付方式核销接口返回 "+tnjKMsg);
+                            string consumeReply = PosCommons.NetWork.RestClient.post(url, consumeJson);
+                            logger.Info("MEITUAN_PAY 支付方式核销接口返回 "+consumeReply);
                             Pay.CheckMeituanInfo ckMethod = new Pay.CheckMeituanInfo();
-                            ckMethod = PosCommons.NetWork.JsonTools.DeserializeObject<Pay.CheckMeituanInfo>(tnjKMsg);
+                            ckMethod = PosCommons.NetWork.JsonTools.DeserializeObject<Pay.CheckMeituanInfo>(consumeReply);
                             // A msg containing the network-error text counts as a failure before
                             // code is looked at. Nothing is recorded.
                             if (ckMethod.msg != null && ckMethod.msg.Contains("网络异常！"))
@@ -2756,23 +2756,23 @@ namespace payment
                             JObject jsonAll = new JObject();
                             jsonAll.Add("brandCode", SystemCommon.flCode);
                             jsonAll.Add("useModel", jsonObject);
-                            string tnjKJson = jsonAll.ToString(Newtonsoft.Json.Formatting.None);
+                            string consumeJson = jsonAll.ToString(Newtonsoft.Json.Formatting.None);
                             string url = SystemCommon.getStringSystemParam("MTCOUPON_URL") + "mark/alipayTG/certificationUses";
                             // Posted through AlipayPostRequest rather than the plain post used by
                             // the other branches.
-                            string tnjKMsg = PosCommons.NetWork.RestClient.AlipayPostRequest(url, tnjKJson);
-                            logger.Debug("ALIPAY_PAY 团购券核销接口返回 " + tnjKMsg);
+                            string consumeReply = PosCommons.NetWork.RestClient.AlipayPostRequest(url, consumeJson);
+                            logger.Debug("ALIPAY_PAY 团购券核销接口返回 " + consumeReply);
 
                             // Reply text containing the network-error marker is reported before
                             // any parsing, and nothing is recorded.
-                            if (tnjKMsg.Contains("网络异常"))
+                            if (consumeReply.Contains("网络异常"))
                             {
                                 TipsDialog.show("提示信息", "网络异常，请稍后再试！");
                                 TipsDialog.second = 3;
                                 TipsDialog.dialog.timer1.Enabled = true;
                                 return;
                             }
-                            JObject jsonResult = (JObject)JsonConvert.DeserializeObject(tnjKMsg);
+                            JObject jsonResult = (JObject)JsonConvert.DeserializeObject(consumeReply);
                             if (jsonResult == null)
                             {
                                 TipsDialog.show("提示信息", "网络异常，请稍后再试！");

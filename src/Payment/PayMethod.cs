@@ -165,7 +165,7 @@ namespace payment
         public ReturnsPay returnsPay = new ReturnsPay(); //退款页面
 
         /// <summary>
-        /// Filled by getPoscCrrency before a card's currency is compared.
+        /// Filled by loadStoreCurrency before a card's currency is compared.
         /// </summary>
         public string currency = "";
 
@@ -2253,7 +2253,7 @@ namespace payment
                             }
                             // Fills currency from the store row. This has to run before the card's
                             // currency is compared.
-                            getPoscCrrency();
+                            loadStoreCurrency();
                             CardsParam cp = new CardsParam();
                             cp.cardId = textEdit_cardId.Text;
                             //查卡接口
@@ -3272,14 +3272,14 @@ namespace payment
         /// Sets currency from the store row. An empty CURRENCY gives "CNY". No row gives "", which
         /// only a card with an empty currency can match.
         /// </summary>
-        public void getPoscCrrency()
+        public void loadStoreCurrency()
         {
             DataBase dataBase = new DataBase();
             string sql = "SELECT * from PRODUCT_STORE where PRODUCT_STORE_ID= '" + (UserLoginModel.PRODUCT_STORE_ID ?? string.Empty).Replace("'", "''") + "' ";
-            List<Dictionary<String, Object>> payTypeList = dataBase.getDictionaryList(sql);
-            if (payTypeList.Count > 0)
+            List<Dictionary<String, Object>> storeRows = dataBase.getDictionaryList(sql);
+            if (storeRows.Count > 0)
             {
-               currency= PosCommons.CommonMethod.UtilValidate.isNotEmpty(payTypeList[0]["CURRENCY"]) ? payTypeList[0]["CURRENCY"].ToString() : "CNY";
+               currency= PosCommons.CommonMethod.UtilValidate.isNotEmpty(storeRows[0]["CURRENCY"]) ? storeRows[0]["CURRENCY"].ToString() : "CNY";
             }
             else
                 currency = "";

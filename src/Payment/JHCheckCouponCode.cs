@@ -776,18 +776,18 @@ namespace payment
                                         string cardcode = this.textEdit_couponCode.Text.Trim();
                                         string appid = SystemCommon.getStringSystemParam("CRMPAY_APPID");
                                         string appsecret = SystemCommon.getStringSystemParam("CRMPAY_APPSECERET");
-                                        string[] resulttesst = StringUtil.OrderAscii(new string[] { appid, appsecret, clientTime });
-                                        string sign = StringUtil.Sha1(resulttesst[0] + resulttesst[1] + resulttesst[2], Encoding.UTF8);
+                                        string[] sortedSignParts = StringUtil.OrderAscii(new string[] { appid, appsecret, clientTime });
+                                        string sign = StringUtil.Sha1(sortedSignParts[0] + sortedSignParts[1] + sortedSignParts[2], Encoding.UTF8);
                                         // fee is couponInterests, formatted as a double.
-                                        string chajson = "{\"cardCode\":" + JsonConvert.ToString(cardcode) + ",\"fee\":\"" + Convert.ToDouble(resultJDataObject["couponInterests"]).ToString()
+                                        string useCouponJson = "{\"cardCode\":" + JsonConvert.ToString(cardcode) + ",\"fee\":\"" + Convert.ToDouble(resultJDataObject["couponInterests"]).ToString()
                                             + "\",\"orderNum\":\"" + this.pay.orderId + "\",\"type\":\"2\""
                                             + ",\"storeId\":\"" + UserLoginModel.PRODUCT_STORE_ID + "\"}";
 
 
                                         string adress1 = SystemCommon.getStringSystemParam("CRMPAY_URL");
-                                        string result = RestClient.postForCrm(adress + "coupontoziyan/useCoupon", chajson);
+                                        string result = RestClient.postForCrm(adress + "coupontoziyan/useCoupon", useCouponJson);
 
-                                        logger.Info("异业券核销  请求地址：" + adress + "===" + chajson);
+                                        logger.Info("异业券核销  请求地址：" + adress + "===" + useCouponJson);
                                         logger.Info("异业券核销  请求数据：" + adress + "======异业券核销  返回数据：" + result);
 
                                         JObject resultJObject1 = (JObject)JsonConvert.DeserializeObject(result);

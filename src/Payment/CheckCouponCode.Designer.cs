@@ -18,7 +18,7 @@ namespace payment
         private void InitializeComponent()
         {
             this.simpleButtonOK = new DevExpress.XtraEditors.SimpleButton();
-            this.simpleButtonCanael = new DevExpress.XtraEditors.SimpleButton();
+            this.simpleButtonCancel = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButtonPoint = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButton00 = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButton0 = new DevExpress.XtraEditors.SimpleButton();
@@ -55,18 +55,18 @@ namespace payment
             this.simpleButtonOK.Text = "立\r\n即\r\n验\r\n证";
             this.simpleButtonOK.Click += new System.EventHandler(this.simpleButtonOK_Click);
             // 
-            // simpleButtonCanael
+            // simpleButtonCancel
             // 
-            this.simpleButtonCanael.AllowFocus = false;
-            this.simpleButtonCanael.Appearance.Font = new System.Drawing.Font("微软雅黑", 16F, System.Drawing.FontStyle.Bold);
-            this.simpleButtonCanael.Appearance.Options.UseFont = true;
-            this.simpleButtonCanael.Location = new System.Drawing.Point(0, 375);
-            this.simpleButtonCanael.Margin = new System.Windows.Forms.Padding(0);
-            this.simpleButtonCanael.Name = "simpleButtonCanael";
-            this.simpleButtonCanael.Size = new System.Drawing.Size(264, 73);
-            this.simpleButtonCanael.TabIndex = 33;
-            this.simpleButtonCanael.Text = "返            回";
-            this.simpleButtonCanael.Click += new System.EventHandler(this.simpleButtonCanael_Click);
+            this.simpleButtonCancel.AllowFocus = false;
+            this.simpleButtonCancel.Appearance.Font = new System.Drawing.Font("微软雅黑", 16F, System.Drawing.FontStyle.Bold);
+            this.simpleButtonCancel.Appearance.Options.UseFont = true;
+            this.simpleButtonCancel.Location = new System.Drawing.Point(0, 375);
+            this.simpleButtonCancel.Margin = new System.Windows.Forms.Padding(0);
+            this.simpleButtonCancel.Name = "simpleButtonCancel";
+            this.simpleButtonCancel.Size = new System.Drawing.Size(264, 73);
+            this.simpleButtonCancel.TabIndex = 33;
+            this.simpleButtonCancel.Text = "返            回";
+            this.simpleButtonCancel.Click += new System.EventHandler(this.simpleButtonCancel_Click);
             // 
             // simpleButtonPoint
             // 
@@ -314,7 +314,7 @@ namespace payment
             this.ClientSize = new System.Drawing.Size(364, 448);
             this.Controls.Add(this.panel2);
             this.Controls.Add(this.simpleButtonOK);
-            this.Controls.Add(this.simpleButtonCanael);
+            this.Controls.Add(this.simpleButtonCancel);
             this.Controls.Add(this.simpleButtonPoint);
             this.Controls.Add(this.simpleButton00);
             this.Controls.Add(this.simpleButton0);
@@ -344,7 +344,7 @@ namespace payment
         #endregion
 
         private DevExpress.XtraEditors.SimpleButton simpleButtonOK;
-        private DevExpress.XtraEditors.SimpleButton simpleButtonCanael;
+        private DevExpress.XtraEditors.SimpleButton simpleButtonCancel;
         private DevExpress.XtraEditors.SimpleButton simpleButtonPoint;
         private DevExpress.XtraEditors.SimpleButton simpleButton00;
         private DevExpress.XtraEditors.SimpleButton simpleButton0;

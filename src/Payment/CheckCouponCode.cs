@@ -1259,7 +1259,7 @@ namespace payment
         }
         #endregion
 
-        private void simpleButtonCanael_Click(object sender, EventArgs e)
+        private void simpleButtonCancel_Click(object sender, EventArgs e)
         {
             Close();
         }

@@ -18,7 +18,7 @@ namespace payment
     public string isChange;
     public string payType = "";
     private SimpleButton simpleButtonOK;
-    private SimpleButton simpleButtonCanael;
+    private SimpleButton simpleButtonCancel;
     private SimpleButton simpleButtonPoint;
     private SimpleButton simpleButton00;
     private SimpleButton simpleButton0;
@@ -119,7 +119,7 @@ namespace payment
       this.textEdit_couponNum.Text = "";
     }
 
-    private void simpleButtonCanael_Click(object sender, EventArgs e)
+    private void simpleButtonCancel_Click(object sender, EventArgs e)
     {
       this.Close();
     }
@@ -134,7 +134,7 @@ namespace payment
     private void InitializeComponent()
     {
       this.simpleButtonOK = new SimpleButton();
-      this.simpleButtonCanael = new SimpleButton();
+      this.simpleButtonCancel = new SimpleButton();
       this.simpleButtonPoint = new SimpleButton();
       this.simpleButton00 = new SimpleButton();
       this.simpleButton0 = new SimpleButton();
@@ -165,16 +165,16 @@ namespace payment
       this.simpleButtonOK.TabIndex = 34;
       this.simpleButtonOK.Text = "确定";
       this.simpleButtonOK.Click += new EventHandler(this.simpleButtonOK_Click);
-      this.simpleButtonCanael.AllowFocus = false;
-      this.simpleButtonCanael.Appearance.Font = new Font("微软雅黑", 16f, FontStyle.Bold);
-      this.simpleButtonCanael.Appearance.Options.UseFont = true;
-      this.simpleButtonCanael.Location = new Point(0, 375);
-      this.simpleButtonCanael.Margin = new Padding(0);
-      this.simpleButtonCanael.Name = "simpleButtonCanael";
-      this.simpleButtonCanael.Size = new Size(246, 70);
-      this.simpleButtonCanael.TabIndex = 33;
-      this.simpleButtonCanael.Text = "返            回";
-      this.simpleButtonCanael.Click += new EventHandler(this.simpleButtonCanael_Click);
+      this.simpleButtonCancel.AllowFocus = false;
+      this.simpleButtonCancel.Appearance.Font = new Font("微软雅黑", 16f, FontStyle.Bold);
+      this.simpleButtonCancel.Appearance.Options.UseFont = true;
+      this.simpleButtonCancel.Location = new Point(0, 375);
+      this.simpleButtonCancel.Margin = new Padding(0);
+      this.simpleButtonCancel.Name = "simpleButtonCancel";
+      this.simpleButtonCancel.Size = new Size(246, 70);
+      this.simpleButtonCancel.TabIndex = 33;
+      this.simpleButtonCancel.Text = "返            回";
+      this.simpleButtonCancel.Click += new EventHandler(this.simpleButtonCancel_Click);
       this.simpleButtonPoint.AllowFocus = false;
       this.simpleButtonPoint.Appearance.Font = new Font("微软雅黑", 16f, FontStyle.Bold);
       this.simpleButtonPoint.Appearance.Options.UseFont = true;
@@ -347,7 +347,7 @@ namespace payment
       this.ClientSize = new Size(339, 445);
       this.Controls.Add((Control) this.panel2);
       this.Controls.Add((Control) this.simpleButtonOK);
-      this.Controls.Add((Control) this.simpleButtonCanael);
+      this.Controls.Add((Control) this.simpleButtonCancel);
       this.Controls.Add((Control) this.simpleButtonPoint);
       this.Controls.Add((Control) this.simpleButton00);
       this.Controls.Add((Control) this.simpleButton0);

@@ -50,7 +50,7 @@ namespace payment
         private SimpleButton simpleButtonPoint;
         private SimpleButton simpleButton00;
         private SimpleButton simpleButton0;
-        private SimpleButton simpleButtonCanael;
+        private SimpleButton simpleButtonCancel;
         private SimpleButton simpleButtonOK;
         private Label label3;
         private Label label_payMethod;
@@ -292,7 +292,7 @@ namespace payment
         /// <summary>
         /// Returns Cancel to the caller without recording anything.
         /// </summary>
-        private void simpleButtonCanael_Click(object sender, System.EventArgs e)
+        private void simpleButtonCancel_Click(object sender, System.EventArgs e)
         {
             try
             {
@@ -334,7 +334,7 @@ namespace payment
 
                 // DYLK_PAY and ALIPAY_PAY lock the cancel key on Load, so their dialog still
                 // closes on every OK press; the others stay open on a refused entry.
-                if (!simpleButtonCanael.Enabled)
+                if (!simpleButtonCancel.Enabled)
                 {
                     DialogResult = DialogResult.OK;
                 }
@@ -3425,14 +3425,14 @@ namespace payment
                     // For DYLK_PAY the cancel, backspace and clear keys are disabled, so the
                     // amount set by the caller cannot be edited or the dialog cancelled from its
                     // keypad.
-                    simpleButtonCanael.Enabled = false;
+                    simpleButtonCancel.Enabled = false;
                     simpleButtonBackSpace.Enabled = false;
                     simpleButtonClear.Enabled = false;
                 }
                 // ALIPAY_PAY locks the same keys.
                 if (!string.IsNullOrEmpty(payMethodTypeId) && payMethodTypeId.Equals("ALIPAY_PAY"))
                 {
-                    simpleButtonCanael.Enabled = false;
+                    simpleButtonCancel.Enabled = false;
                     simpleButtonBackSpace.Enabled = false;
                     simpleButtonClear.Enabled = false;
                 }
@@ -3603,7 +3603,7 @@ namespace payment
             this.simpleButtonPoint = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButton00 = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButton0 = new DevExpress.XtraEditors.SimpleButton();
-            this.simpleButtonCanael = new DevExpress.XtraEditors.SimpleButton();
+            this.simpleButtonCancel = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButtonOK = new DevExpress.XtraEditors.SimpleButton();
             this.timer1 = new System.Windows.Forms.Timer(this.components);
             this.panel1.SuspendLayout();
@@ -4007,18 +4007,18 @@ namespace payment
             this.simpleButton0.Text = "0";
             this.simpleButton0.Click += new System.EventHandler(this.keyboardNumClick);
             // 
-            // simpleButtonCanael
+            // simpleButtonCancel
             // 
-            this.simpleButtonCanael.AllowFocus = false;
-            this.simpleButtonCanael.Appearance.Font = new System.Drawing.Font("微软雅黑", 16F, System.Drawing.FontStyle.Bold);
-            this.simpleButtonCanael.Appearance.Options.UseFont = true;
-            this.simpleButtonCanael.Location = new System.Drawing.Point(0, 403);
-            this.simpleButtonCanael.Margin = new System.Windows.Forms.Padding(0);
-            this.simpleButtonCanael.Name = "simpleButtonCanael";
-            this.simpleButtonCanael.Size = new System.Drawing.Size(246, 70);
-            this.simpleButtonCanael.TabIndex = 17;
-            this.simpleButtonCanael.Text = "返            回";
-            this.simpleButtonCanael.Click += new System.EventHandler(this.simpleButtonCanael_Click);
+            this.simpleButtonCancel.AllowFocus = false;
+            this.simpleButtonCancel.Appearance.Font = new System.Drawing.Font("微软雅黑", 16F, System.Drawing.FontStyle.Bold);
+            this.simpleButtonCancel.Appearance.Options.UseFont = true;
+            this.simpleButtonCancel.Location = new System.Drawing.Point(0, 403);
+            this.simpleButtonCancel.Margin = new System.Windows.Forms.Padding(0);
+            this.simpleButtonCancel.Name = "simpleButtonCancel";
+            this.simpleButtonCancel.Size = new System.Drawing.Size(246, 70);
+            this.simpleButtonCancel.TabIndex = 17;
+            this.simpleButtonCancel.Text = "返            回";
+            this.simpleButtonCancel.Click += new System.EventHandler(this.simpleButtonCancel_Click);
             // 
             // simpleButtonOK
             // 
@@ -4045,7 +4045,7 @@ namespace payment
             this.ClientSize = new System.Drawing.Size(339, 474);
             this.Controls.Add(this.label9);
             this.Controls.Add(this.panel2);
-            this.Controls.Add(this.simpleButtonCanael);
+            this.Controls.Add(this.simpleButtonCancel);
             this.Controls.Add(this.simpleButtonOK);
             this.Controls.Add(this.simpleButtonPoint);
             this.Controls.Add(this.simpleButton00);

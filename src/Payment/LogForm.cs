@@ -20,10 +20,10 @@ namespace payment
     public string temporary = "";
     private IContainer components = (IContainer) null;
 
-    public LogForm(string temporaryList)
+    public LogForm(string logText)
     {
       this.InitializeComponent();
-      this.temporary = temporaryList;
+      this.temporary = logText;
       // Baseline size that LogForm_Resize divides by, so ratios are relative to the size at
       // construction.
       this.x = this.Width;

@@ -18,7 +18,7 @@ namespace payment
     private SoundButton soundButton12;
     private Logger logger = LogManager.GetCurrentClassLogger();
     public string temporary = "";
-    private IContainer components = (IContainer) null;
+    private IContainer components = null;
 
     public LogForm(string logText)
     {
@@ -28,7 +28,7 @@ namespace payment
       // construction.
       this.x = this.Width;
       this.y = this.Height;
-      this.setTag((Control) this);
+      this.setTag(this);
     }
 
     public LogForm()
@@ -36,7 +36,7 @@ namespace payment
       this.InitializeComponent();
       this.x = this.Width;
       this.y = this.Height;
-      this.setTag((Control) this);
+      this.setTag(this);
     }
 
     private void setTag(Control cons)
@@ -45,7 +45,7 @@ namespace payment
       {
         // Stores the design-time width;height;left;top;font size, in the order setControls parses
         // them back. Any other use of Tag on these controls breaks scaling.
-        control.Tag = (object) (control.Width.ToString() + ";" + (object) control.Height + ";" + (object) control.Left + ";" + (object) control.Top + ";" + (object) control.Font.Size);
+        control.Tag = control.Width.ToString() + ";" + control.Height + ";" + control.Left + ";" + control.Top + ";" + control.Font.Size;
         if (control.Controls.Count > 0)
           this.setTag(control);
       }
@@ -89,12 +89,12 @@ namespace payment
     {
       float newx = this.Width / this.x;
       float newy = this.Height / this.y;
-      this.setControls(newx, newy, (Control) this);
+      this.setControls(newx, newy, this);
     }
 
     public void getReason()
     {
-      StreamReader streamReader = (StreamReader) null;
+      StreamReader streamReader = null;
       try
       {
         string path = Environment.CurrentDirectory + "\\DLLS\\log.txt";
@@ -104,7 +104,7 @@ namespace payment
           // larger ones are deleted.
           string str = (LogForm.GetDirectoryLength(path) / 1024L).ToString() + "K";
           string s = str.Replace("K", "");
-          if (Convert.ToDecimal(s) < new Decimal(3072))
+          if (Convert.ToDecimal(s) < 3072m)
           {
             // Encoding.Default is the system ANSI code page.
             streamReader = new StreamReader(path, Encoding.Default);
@@ -235,8 +235,8 @@ namespace payment
       this.AutoScaleMode = AutoScaleMode.Font;
       this.AutoSize = true;
       this.ClientSize = new Size(800, 600);
-      this.Controls.Add((Control) this.soundButton12);
-      this.Controls.Add((Control) this.textBox1);
+      this.Controls.Add(this.soundButton12);
+      this.Controls.Add(this.textBox1);
       this.FormBorderStyle = FormBorderStyle.None;
       this.Location = new Point(200, 150);
       this.Name = nameof (LogForm);

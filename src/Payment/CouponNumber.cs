@@ -36,7 +36,7 @@ namespace payment
     public Panel panel2;
     public TextEdit textEdit_couponNum;
     private Label label1;
-    private IContainer components = (IContainer) null;
+    private IContainer components = null;
 
     public CouponNumber()
     {
@@ -68,11 +68,11 @@ namespace payment
       {
         if (string.IsNullOrEmpty(this.textEdit_couponNum.Text))
         {
-          int num1 = (int) NewMessageDialog.showDialog("提示信息", "请输入赠券数量!");
+          NewMessageDialog.showDialog("提示信息", "请输入赠券数量!");
         }
         else if (this.textEdit_couponNum.Text.Length > 6)
         {
-          int num2 = (int) NewMessageDialog.showDialog("提示", NewMessageDialog.MessageDialogStyle.WARNING, "最大数量不能超过999999！");
+          NewMessageDialog.showDialog("提示", NewMessageDialog.MessageDialogStyle.WARNING, "最大数量不能超过999999！");
         }
         else
         {
@@ -88,9 +88,9 @@ namespace payment
           this.payMethod.textBox_payAmount.Text = this.payMethod.minAmount;
           // Only the ReturnsPay constructor sets this marker, so it picks the owner window.
           if (this.payType == "退 货")
-            this.payMethod.ShowDialog((IWin32Window) this.returnsPay);
+            this.payMethod.ShowDialog(this.returnsPay);
           else
-            this.payMethod.ShowDialog((IWin32Window) this.pay);
+            this.payMethod.ShowDialog(this.pay);
           // ShowDialog blocks, so this dialog closes only after the payment window closes.
           this.Close();
         }
@@ -98,7 +98,7 @@ namespace payment
       catch (Exception ex)
       {
         // Errors are only logged; the dialog stays open.
-        this.logger.Error("CouponNumber simpleButtonOK_Click:" + ex.Message + "获取导致当前异常的示例：" + (object) ex.InnerException);
+        this.logger.Error("CouponNumber simpleButtonOK_Click:" + ex.Message + "获取导致当前异常的示例：" + ex.InnerException);
       }
     }
 
@@ -316,14 +316,14 @@ namespace payment
       this.simpleButton7.TabIndex = 19;
       this.simpleButton7.Text = "7";
       this.simpleButton7.Click += new EventHandler(this.simpleButton9_Click);
-      this.panel2.Controls.Add((Control) this.textEdit_couponNum);
-      this.panel2.Controls.Add((Control) this.label1);
+      this.panel2.Controls.Add(this.textEdit_couponNum);
+      this.panel2.Controls.Add(this.label1);
       this.panel2.Location = new Point(0, 0);
       this.panel2.Margin = new Padding(0);
       this.panel2.Name = "panel2";
       this.panel2.Size = new Size(339, 135);
       this.panel2.TabIndex = 35;
-      this.textEdit_couponNum.EditValue = (object) "1";
+      this.textEdit_couponNum.EditValue = "1";
       this.textEdit_couponNum.Location = new Point(164, 55);
       this.textEdit_couponNum.Margin = new Padding(0);
       this.textEdit_couponNum.Name = "textEdit_couponNum";
@@ -345,23 +345,23 @@ namespace payment
       this.label1.TextAlign = ContentAlignment.MiddleCenter;
       this.AutoScaleMode = AutoScaleMode.None;
       this.ClientSize = new Size(339, 445);
-      this.Controls.Add((Control) this.panel2);
-      this.Controls.Add((Control) this.simpleButtonOK);
-      this.Controls.Add((Control) this.simpleButtonCancel);
-      this.Controls.Add((Control) this.simpleButtonPoint);
-      this.Controls.Add((Control) this.simpleButton00);
-      this.Controls.Add((Control) this.simpleButton0);
-      this.Controls.Add((Control) this.simpleButton3);
-      this.Controls.Add((Control) this.simpleButton2);
-      this.Controls.Add((Control) this.simpleButton1);
-      this.Controls.Add((Control) this.simpleButtonClear);
-      this.Controls.Add((Control) this.simpleButton6);
-      this.Controls.Add((Control) this.simpleButton5);
-      this.Controls.Add((Control) this.simpleButton4);
-      this.Controls.Add((Control) this.simpleButtonBackSpace);
-      this.Controls.Add((Control) this.simpleButton9);
-      this.Controls.Add((Control) this.simpleButton8);
-      this.Controls.Add((Control) this.simpleButton7);
+      this.Controls.Add(this.panel2);
+      this.Controls.Add(this.simpleButtonOK);
+      this.Controls.Add(this.simpleButtonCancel);
+      this.Controls.Add(this.simpleButtonPoint);
+      this.Controls.Add(this.simpleButton00);
+      this.Controls.Add(this.simpleButton0);
+      this.Controls.Add(this.simpleButton3);
+      this.Controls.Add(this.simpleButton2);
+      this.Controls.Add(this.simpleButton1);
+      this.Controls.Add(this.simpleButtonClear);
+      this.Controls.Add(this.simpleButton6);
+      this.Controls.Add(this.simpleButton5);
+      this.Controls.Add(this.simpleButton4);
+      this.Controls.Add(this.simpleButtonBackSpace);
+      this.Controls.Add(this.simpleButton9);
+      this.Controls.Add(this.simpleButton8);
+      this.Controls.Add(this.simpleButton7);
       this.FormBorderStyle = FormBorderStyle.None;
       this.Name = nameof (CouponNumber);
       this.StartPosition = FormStartPosition.CenterScreen;

@@ -732,9 +732,9 @@ namespace payment
                             // must parse as a decimal. When the voucher is worth more than that
                             // total, only a Cancel answer stops here; any other answer carries on
                             // to payment.
-                            if (Convert.ToDecimal(couponInfo.dealValue) > Convert.ToDecimal(pay.label4.Text.ToString()))
+                            if (Convert.ToDecimal(couponInfo.dealValue) > Convert.ToDecimal(pay.label4.Text))
                             {
-                                if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.YesNo, "菜金额为：" + pay.label4.Text.ToString() + "\n券金额为：" + couponInfo.dealValue + "\n券金额大于已购买菜品金额\n是否继续结账！") == DialogResult.Cancel)
+                                if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.YesNo, "菜金额为：" + pay.label4.Text + "\n券金额为：" + couponInfo.dealValue + "\n券金额大于已购买菜品金额\n是否继续结账！") == DialogResult.Cancel)
                                 {
                                     return;
                                 }
@@ -859,9 +859,9 @@ namespace payment
                     {
                         // Same over-value check as the ALIPAY_PAY path: only Cancel stops the
                         // redemption.
-                        if (Convert.ToDecimal(couponInfo.dealValue) > Convert.ToDecimal(pay.label4.Text.ToString()))
+                        if (Convert.ToDecimal(couponInfo.dealValue) > Convert.ToDecimal(pay.label4.Text))
                         {
-                            if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.YesNo, "菜金额为：" + pay.label4.Text.ToString() + "\n券金额为：" + couponInfo.dealValue + "\n券金额大于已购买菜品金额\n是否继续结账！") == DialogResult.Cancel)
+                            if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.YesNo, "菜金额为：" + pay.label4.Text + "\n券金额为：" + couponInfo.dealValue + "\n券金额大于已购买菜品金额\n是否继续结账！") == DialogResult.Cancel)
                             {
                                 return;
                             }

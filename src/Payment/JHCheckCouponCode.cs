@@ -989,9 +989,9 @@ namespace payment
                             // A voucher worth more than the food total needs confirmation. For
                             // example, a 50 voucher on a 38 bill asks first, and Cancel returns
                             // with this dialog still open.
-                            if (Convert.ToDecimal(info.dealValue) > Convert.ToDecimal(pay.label4.Text.ToString()))
+                            if (Convert.ToDecimal(info.dealValue) > Convert.ToDecimal(pay.label4.Text))
                             {
-                                if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.OKCancel, "菜金额为：" + pay.label4.Text.ToString() +
+                                if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.OKCancel, "菜金额为：" + pay.label4.Text +
                                     "\n" + "券金额为：" + info.dealValue + "\n" + "券金额大于已购买菜品金额" + "\n" + "是否继续结账！") == DialogResult.Cancel)
                                 {
                                     return;
@@ -1115,9 +1115,9 @@ namespace payment
                 {
                     if (info.code == "0")
                     {
-                        if (Convert.ToDecimal(info.dealValue) > Convert.ToDecimal(pay.label4.Text.ToString()))
+                        if (Convert.ToDecimal(info.dealValue) > Convert.ToDecimal(pay.label4.Text))
                         {
-                            if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.OKCancel, "菜金额为：" + pay.label4.Text.ToString() +
+                            if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.OKCancel, "菜金额为：" + pay.label4.Text +
                                 "\n" + "券金额为：" + info.dealValue + "\n" + "券金额大于已购买菜品金额" + "\n" + "是否继续结账！") == DialogResult.Cancel)
                             {
                                 return;

@@ -2423,7 +2423,7 @@ namespace payment
                             // Splits the owner's still-to-pay text at the decimal point. The text
                             // must contain a '.', otherwise result[1] throws and the outer catch
                             // only logs it. Example: "12.37" splits into "12" and "37".
-                            String[] result = addPayItem.label_stillPay.Text.ToString().Split('.');
+                            String[] result = addPayItem.label_stillPay.Text.Split('.');
                             // The fraction part on its own as a decimal, so "37" becomes 0.37 and
                             // "00" becomes 0.00.
                             Decimal discountAmount = Convert.ToDecimal("0." + result[1]);

@@ -134,14 +134,14 @@ namespace payment.DAL
             strSql.Append("UPDATE QRCODE_INFO SET STATUS = @status , IS_SYNC = '0', SALE_STAMP = @saleStamp WHERE QRCODE_CODE = @qrcodeCode ");
             try
 			{
-				List<string> sql1 = new List<string>();
-				List<Dictionary<string, object>> teststr = new List<Dictionary<string, object>>();
-				sql1.Add(strSql.ToString());
-				teststr.Add(dic);
+				List<string> statements = new List<string>();
+				List<Dictionary<string, object>> parameterSets = new List<Dictionary<string, object>>();
+				statements.Add(strSql.ToString());
+				parameterSets.Add(dic);
 				// The update helper takes parallel lists of statements and parameter sets, so the
 				// single statement and its dictionary must stay at the same index.
-				bool flag5 = database.update(sql1, teststr);
-				if(flag5 == true)
+				bool updated = database.update(statements, parameterSets);
+				if(updated == true)
 				{
 					returnBaseModel.flag = "S";
 					return returnBaseModel;

@@ -39,10 +39,10 @@ namespace Payment
             // until the payment window closes.
             string goodsRequestFilePath = "D:\\BridaVik\\DLLS\\goodsRequest.txt";
             fileFullPath(goodsRequestFilePath);
-            string filePathX = Application.StartupPath + "\\DLLS\\goodsRequest.txt";
+            string goodsFilePath = Application.StartupPath + "\\DLLS\\goodsRequest.txt";
             // The sold goods are written under the program's startup folder, so this path depends
             // on where the application runs from.
-            OperateTxtFile.WriteTxtData(saleItems, filePathX);
+            OperateTxtFile.WriteTxtData(saleItems, goodsFilePath);
             f.TopLevel = true;
             f.TopMost = false;
             // Modal, so the caller resumes only after payment is finished or cancelled.
@@ -81,8 +81,8 @@ namespace Payment
             f.promoRebateStr = promoRebateStr;
             string goodsRequestFilePath = "D:\\BridaVik\\DLLS\\goodsRequest.txt";
             fileFullPath(goodsRequestFilePath);
-            string filePathX = Application.StartupPath + "\\DLLS\\goodsRequest.txt";
-            OperateTxtFile.WriteTxtData(saleItems,filePathX);
+            string goodsFilePath = Application.StartupPath + "\\DLLS\\goodsRequest.txt";
+            OperateTxtFile.WriteTxtData(saleItems,goodsFilePath);
             f.TopLevel = true;
             f.TopMost = false;
             f.ShowDialog();

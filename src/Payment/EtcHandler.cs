@@ -24,10 +24,10 @@ public static class EtcHandler<T> where T : class
         StringEnumConverter converter = new ();
 
         // Get path to current executable directory
-        var assemblyPath = ACL.Sys.Tools.ExeDirectory;
+        var exeDirectory = ACL.Sys.Tools.ExeDirectory;
 
         // Construct and validate etc directory path
-        var fileDirectory = Path.GetFullPath(Path.Combine(assemblyPath, "..", "etc"));
+        var fileDirectory = Path.GetFullPath(Path.Combine(exeDirectory, "..", "etc"));
         // The folder is a sibling of the executable's folder, so an executable in /opt/app/bin
         // uses /opt/app/etc.
         if (!Directory.Exists (fileDirectory))

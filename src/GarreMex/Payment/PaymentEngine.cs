@@ -254,10 +254,10 @@ namespace GarreMex.Payment
 
 
             HttpResponse response = null;
-            var sa = request.FullRequestLine.Split('?');
-            var cmd = sa[0];
-            var sa2 = cmd.Split('/');
-            var providerCode = sa2.Last();
+            var pathAndQuery = request.FullRequestLine.Split('?');
+            var cmd = pathAndQuery[0];
+            var segments = cmd.Split('/');
+            var providerCode = segments.Last();
             var gateway = Gateways.FirstOrDefault(g => g.ProviderCode == providerCode);
             if (gateway != null)
             {

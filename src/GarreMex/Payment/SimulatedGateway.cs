@@ -9,7 +9,7 @@ namespace GarreMex.Payment
     /// </summary>
     public class SimulatedGateway : IGateway, IRefundGateway
     {
-        PaymentMethod[] m;
+        PaymentMethod[] paymentMethods;
 
         override public string ToString() => Name;
 
@@ -18,7 +18,7 @@ namespace GarreMex.Payment
         /// <summary>
         /// Built once on first use and then cached.
         /// </summary>
-        public PaymentMethod[] PaymentMethods => m ??= Enum.GetValues<PaymentMethod>().ToArray();
+        public PaymentMethod[] PaymentMethods => paymentMethods ??= Enum.GetValues<PaymentMethod>().ToArray();
 
         public string Name => "Simulation";
 

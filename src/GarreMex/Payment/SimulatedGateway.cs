@@ -18,7 +18,7 @@ namespace GarreMex.Payment
         /// <summary>
         /// Built once on first use and then cached.
         /// </summary>
-        public PaymentMethod[] PaymentMethods => paymentMethods ??= Enum.GetValues<PaymentMethod>().ToArray();
+        public PaymentMethod[] PaymentMethods => paymentMethods ??= Enum.GetValues<PaymentMethod>();
 
         public string Name => "Simulation";
 

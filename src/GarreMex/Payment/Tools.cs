@@ -80,8 +80,7 @@ public static class Tools
         var sb = new StringBuilder(bytes.Length * 2);
         foreach (byte b in bytes)
         {
-            var hex = b.ToString("X2");
-            sb.AppendFormat(hex);
+            sb.Append(b.ToString("X2"));
         }
         return sb.ToString();
     }

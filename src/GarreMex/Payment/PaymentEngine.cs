@@ -198,7 +198,7 @@ namespace GarreMex.Payment
 
             if (command == ReturnCommand)
             {
-                args.Response = WaitForPaymentCallback(request["idpayment"]);
+                args.Response = WaitForPaymentCallback(request[IdPaymentParameterName]);
                 return;
             }
 
@@ -331,7 +331,7 @@ namespace GarreMex.Payment
             ctx =>
             {
                 System.Diagnostics.Trace.WriteLine($"payment started with id {ctx.ID}");
-                return prefix + realHost + "/" + ReturnCommand + "?idpayment=" + ctx.ID;
+                return prefix + realHost + "/" + ReturnCommand + "?" + IdPaymentParameterName + "=" + ctx.ID;
             },
             url =>
             {

@@ -77,7 +77,7 @@ namespace GarreMex.Payment
         {
             if (Enum.TryParse<TransactionState>(request.HeaderAction["State".ToLower()], out var state))
             {
-                var id = request.HeaderAction["idpayment"];
+                var id = request.HeaderAction[PaymentEngine.IdPaymentParameterName];
                 var amount = request.HeaderAction["amount"];
                 System.Diagnostics.Trace.WriteLine($"incoming simulated callback idpayment:{id} amount:{amount} {state} {request.FullRequestLine}");
 

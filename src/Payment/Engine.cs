@@ -166,19 +166,19 @@ namespace Payment
     private static void TestHandler(HttpHandlerArgs args)
     {
       var request = args.Request;
-      var c = request.CommandName;
-      var l = request.FullRequestLine;
+      var command = request.CommandName;
+      var requestLine = request.FullRequestLine;
 
-      Trace.WriteLine($"incoming direct request {l} via {request.HostName}");
+      Trace.WriteLine($"incoming direct request {requestLine} via {request.HostName}");
       // The "pay" and "refund" commands are checked before the callback prefix. Any request that
       // matches nothing gets the sample form.
-      if (c == "pay")
+      if (command == "pay")
         TestStartPayment(args);
-      else if (c == "refund")
+      else if (command == "refund")
         TestStartRefund(args);
-      else if (l.StartsWith(HandlerPrefix))
+      else if (requestLine.StartsWith(HandlerPrefix))
         Handler(args);
-      else if (c == ReturnCommand)
+      else if (command == ReturnCommand)
         args.Response = WaitForPaymentCallback(request[IdPaymentParameterName]);
       else
         args.Response = PayForm();

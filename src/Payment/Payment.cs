@@ -314,7 +314,7 @@ namespace Payment
                 var amount = request.HeaderAction["amount"];
                 Trace.WriteLine($"incoming simulated callback idpayment:{tid} amount:{amount} {paymentState} {request.FullRequestLine}");
                 var forward = new TransactionInfo { ID = tid, TransactionID = Guid.NewGuid().ToString(), State = paymentState };
-                if (Enum.TryParse<PaymentMethod>(request.HeaderAction["paymentmethod"], out var enumez) && enumez == PaymentMethod.CreditCard)
+                if (Enum.TryParse<PaymentMethod>(request.HeaderAction["paymentmethod"], out var method) && method == PaymentMethod.CreditCard)
                 {
                     forward.Details = new CreditCardDetails("XXXX-XXXX-XXXX-1234", "Donald Duck", "Visa", "06/2030");
                 }

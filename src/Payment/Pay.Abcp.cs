@@ -31,14 +31,14 @@ namespace payment
         public void ABCPNFCPayResult()
         {
             string reqSerial = "";
-            List<PayItem> o4o = payList.Where(w => w.payMethodTypeId == "CRMMEMBERPAYMENTS").ToList();
-            if (o4o != null)
+            List<PayItem> memberBalanceItems = payList.Where(w => w.payMethodTypeId == "CRMMEMBERPAYMENTS").ToList();
+            if (memberBalanceItems != null)
             {
-                if (o4o.Count > 0)
+                if (memberBalanceItems.Count > 0)
                 {
                     // This amount is sent in yuan as a decimal string, unlike the cent integers
                     // used by ABCPPayResultUpload.
-                    decimal bal = o4o[0].maxAmount;
+                    decimal bal = memberBalanceItems[0].maxAmount;
 
                     //构造请求数据
                     JArray amtarray = new JArray();
@@ -99,28 +99,28 @@ namespace payment
         public void ABCPPayResultUpload()
         {
             string reqSerial = "";
-            List<PayItem> o4o = payList.Where(w => w.payMethodTypeId == "CRMMEMBERPAYMENTS").ToList();
+            List<PayItem> memberBalanceItems = payList.Where(w => w.payMethodTypeId == "CRMMEMBERPAYMENTS").ToList();
             // Amounts in this upload are integer cents: the first member-balance item's maxAmount
             // times 100, e.g. 12.34 becomes 1234. With no member-balance item the value is 0.
-            int bal = o4o.Count > 0 ? Convert.ToInt32(o4o[0].maxAmount * 100) : 0;
+            int bal = memberBalanceItems.Count > 0 ? Convert.ToInt32(memberBalanceItems[0].maxAmount * 100) : 0;
             // All non-member payment items are summed before scaling to cents, e.g. 5.00 plus 3.50
             // gives 850. Convert.ToInt32 rounds half to even, so a fraction of a cent can shift by
             // one.
             int amt = Convert.ToInt32(payList.Where(w => w.payMethodTypeId != "CRMMEMBERPAYMENTS").Sum(p => p.maxAmount) * 100);
-            List<PayItem> o4o1 = payList.Where(w => w.payMethodTypeId == "MOBILEPAYMENTS").ToList();
+            List<PayItem> mobilePayItems = payList.Where(w => w.payMethodTypeId == "MOBILEPAYMENTS").ToList();
 
-            if (o4o != null)
+            if (memberBalanceItems != null)
             {
-                if (o4o.Count > 0)
+                if (memberBalanceItems.Count > 0)
                 {
                     string pay_channel = "others";
                     string pay_channeltitle = "其它支付";
 
-                    if (o4o1 != null)
+                    if (mobilePayItems != null)
                     {
                         // Two or more mobile payments cannot be named as one channel, so they stay
                         // reported as "others".
-                        if (o4o1.Count >= 2)
+                        if (mobilePayItems.Count >= 2)
                         {
                             pay_channel = "others";
                             pay_channeltitle = "其它支付";
@@ -130,9 +130,9 @@ namespace payment
                             // With zero mobile payments the loop does not run and the channel
                             // stays "others". With one, platformType "3" marks it as alipay and
                             // any other value as wechat.
-                            for (int i = 0; i < o4o1.Count; i++)
+                            for (int i = 0; i < mobilePayItems.Count; i++)
                             {
-                                if (o4o1[i].platformType == "3")
+                                if (mobilePayItems[i].platformType == "3")
                                 {
                                     pay_channel = "alipay";
                                     pay_channeltitle = "支付宝支付";

@@ -187,25 +187,25 @@ namespace payment
                             {
                                 try
                                 {
-                                    Dictionary<string, string> duamap = new Dictionary<string, string>();
-                                    duamap.Add("memberCard", mpi.memberCard);
-                                    duamap.Add("payMent", mpi.maxAmount.ToString());
-                                    duamap.Add("shopCode", UserLoginModel.PRODUCT_STORE_ID);
-                                    duamap.Add("tradeId", "");
+                                    Dictionary<string, string> signFields = new Dictionary<string, string>();
+                                    signFields.Add("memberCard", mpi.memberCard);
+                                    signFields.Add("payMent", mpi.maxAmount.ToString());
+                                    signFields.Add("shopCode", UserLoginModel.PRODUCT_STORE_ID);
+                                    signFields.Add("tradeId", "");
                                     // The sign covers the same four fields that are sent in the
                                     // body, tradeId included even though it is empty.
-                                    string duaData = "memberCard=" + mpi.memberCard + "&payMent=" + mpi.maxAmount + "&shopCode=" + UserLoginModel.PRODUCT_STORE_ID + "&tradeId=" + "&sign=" + StringUtil.Sign(duamap);
+                                    string writeOffData = "memberCard=" + mpi.memberCard + "&payMent=" + mpi.maxAmount + "&shopCode=" + UserLoginModel.PRODUCT_STORE_ID + "&tradeId=" + "&sign=" + StringUtil.Sign(signFields);
 
-                                    logger.Info("支付码核销  请求数据：" + duaData);
+                                    logger.Info("支付码核销  请求数据：" + writeOffData);
                                     string crmUrl = SystemCommon.getStringSystemParam("CRM_PAYCODE_HX_RESTFUL_URL");
-                                    string duaRes = RestClient.post(crmUrl + "svvs/dalmedexApi/writeOffByEleCodeForDalmeDex", duaData);
-                                    logger.Info("支付码核销  返回数据：" + duaRes);
+                                    string writeOffReply = RestClient.post(crmUrl + "svvs/dalmedexApi/writeOffByEleCodeForDalmeDex", writeOffData);
+                                    logger.Info("支付码核销  返回数据：" + writeOffReply);
 
-                                    JObject json_OBJDua = (JObject)JsonConvert.DeserializeObject(duaRes);
+                                    JObject writeOffJson = (JObject)JsonConvert.DeserializeObject(writeOffReply);
 
                                     // A status of "1" means failure. Success needs code 200 and a
                                     // tradeId in result, which is stored as extPaymentId.
-                                    if (json_OBJDua["status"] != null && "1".Equals(json_OBJDua["status"].ToString()))
+                                    if (writeOffJson["status"] != null && "1".Equals(writeOffJson["status"].ToString()))
                                     {
                                         if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.AffirmCancel, "会员支付码 支付失败，请检查余额是否充足或核查网络状态！") == DialogResult.OK)
                                         {
@@ -214,17 +214,17 @@ namespace payment
                                         gridControl1.RefreshDataSource();
                                         return;
                                     }
-                                    else if (json_OBJDua["code"] != null && "200".Equals(json_OBJDua["code"].ToString()))
+                                    else if (writeOffJson["code"] != null && "200".Equals(writeOffJson["code"].ToString()))
                                     {
                                         mpi.statusId = "PMNT_RECEIVED";
-                                        JObject json_OBJDua_result = (JObject)JsonConvert.DeserializeObject(json_OBJDua["result"].ToString());
-                                        mpi.extPaymentId = json_OBJDua_result["tradeId"].ToString();
+                                        JObject writeOffResult = (JObject)JsonConvert.DeserializeObject(writeOffJson["result"].ToString());
+                                        mpi.extPaymentId = writeOffResult["tradeId"].ToString();
                                         mpi.isSuccess = true;
                                     }
                                     else
                                     {
-                                        logger.Info("支付码核销  restful exception:" + json_OBJDua["msg"].ToString());
-                                        if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.AffirmCancel, "会员支付码 支付失败，" + json_OBJDua["msg"].ToString()) == DialogResult.OK)
+                                        logger.Info("支付码核销  restful exception:" + writeOffJson["msg"].ToString());
+                                        if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.AffirmCancel, "会员支付码 支付失败，" + writeOffJson["msg"].ToString()) == DialogResult.OK)
                                         {
                                             mpi.isSuccess = false;
                                         }

@@ -272,7 +272,7 @@ namespace payment
 
                                     String QMBalanceReversalUrl = SystemCommon.getStringSystemParam("QM_BALANCE_REVERSAL_URL");
                                     var QMOpenId = SystemCommon.getStringSystemParam("QM_OPEN_ID");
-                                    var QMGrantrCode = SystemCommon.getStringSystemParam("QM_GRANTRCODE");
+                                    var QMGrantCode = SystemCommon.getStringSystemParam("QM_GRANTRCODE");
                                     var QMOpenKey = SystemCommon.getStringSystemParam("QM_OPEN_KEY");
                                     var QMBalanceReversal = SystemCommon.getStringSystemParam("QM_BALANCE_REVERSAL");
 
@@ -286,18 +286,18 @@ namespace payment
                                     var tVStr = StringUtil.SortStr(new System.Collections.Generic.Dictionary<string, string>
                                     {
                                         {"OpenId", QMOpenId},
-                                        {"GrantCode", QMGrantrCode},
+                                        {"GrantCode", QMGrantCode},
                                         {"Timestamp", tTimestamp},
                                         {"Nonce", tNonce}
                                     });
                                     //二次签名加密
-                                    var tToke = StringUtil.HMACSHA1Text(tVStr, QMOpenKey);
+                                    var token = StringUtil.HMACSHA1Text(tVStr, QMOpenKey);
                                     //将参数encode
-                                    var entiryToken = PosCommons.CommonMethod.StringUtil.HttpUrlEncode(tToke);
+                                    var encodedToken = PosCommons.CommonMethod.StringUtil.HttpUrlEncode(token);
                                     //业务参数
                                     var ParamsInfo = "{\"bizId\":\"" + pItem.sysTransactionId + "\"}";
 
-                                    var requestData = "{\"OpenId\":\"" + QMOpenId + "\",\"GrantCode\":\"" + QMGrantrCode + "\",\"Timestamp\":\"" + tTimestamp + "\",\"Nonce\":\"" + tNonce + "\",\"Token\":\"" + entiryToken + "\",\"Action\": \"" + QMBalanceReversal + "\",\"Params\":" + ParamsInfo + "}";
+                                    var requestData = "{\"OpenId\":\"" + QMOpenId + "\",\"GrantCode\":\"" + QMGrantCode + "\",\"Timestamp\":\"" + tTimestamp + "\",\"Nonce\":\"" + tNonce + "\",\"Token\":\"" + encodedToken + "\",\"Action\": \"" + QMBalanceReversal + "\",\"Params\":" + ParamsInfo + "}";
                                     logger.Info("企迈余额冲正接口  请求数据：" + ParamsInfo);
                                     var qmLQReversalResult = PosCommons.NetWork.RestClient.postForCrm(QMBalanceReversalUrl, requestData);
                                     logger.Info("企迈余额冲正接口  返回数据：" + qmLQReversalResult);
@@ -334,7 +334,7 @@ namespace payment
 
                                         String QMBalanceReversalUrl = SystemCommon.getStringSystemParam("QM_BALANCE_REVERSAL_URL");
                                         var QMOpenId = SystemCommon.getStringSystemParam("QM_OPEN_ID");
-                                        var QMGrantrCode = SystemCommon.getStringSystemParam("QM_GRANTRCODE");
+                                        var QMGrantCode = SystemCommon.getStringSystemParam("QM_GRANTRCODE");
                                         var QMOpenKey = SystemCommon.getStringSystemParam("QM_OPEN_KEY");
                                         var QMBalanceReversal = SystemCommon.getStringSystemParam("QM_BALANCE_REVERSAL");
 
@@ -348,18 +348,18 @@ namespace payment
                                         var tVStr = StringUtil.SortStr(new System.Collections.Generic.Dictionary<string, string>
                                     {
                                         {"OpenId", QMOpenId},
-                                        {"GrantCode", QMGrantrCode},
+                                        {"GrantCode", QMGrantCode},
                                         {"Timestamp", tTimestamp},
                                         {"Nonce", tNonce}
                                     });
                                         //二次签名加密
-                                        var tToke = StringUtil.HMACSHA1Text(tVStr, QMOpenKey);
+                                        var token = StringUtil.HMACSHA1Text(tVStr, QMOpenKey);
                                         //将参数encode
-                                        var entiryToken = PosCommons.CommonMethod.StringUtil.HttpUrlEncode(tToke);
+                                        var encodedToken = PosCommons.CommonMethod.StringUtil.HttpUrlEncode(token);
                                         //业务参数
                                         var ParamsInfo = "{\"bizId\":\"" + pItem.sysTransactionId + "\"}";
 
-                                        var requestData = "{\"OpenId\":\"" + QMOpenId + "\",\"GrantCode\":\"" + QMGrantrCode + "\",\"Timestamp\":\"" + tTimestamp + "\",\"Nonce\":\"" + tNonce + "\",\"Token\":\"" + entiryToken + "\",\"Action\": \"" + QMBalanceReversal + "\",\"Params\":" + ParamsInfo + "}";
+                                        var requestData = "{\"OpenId\":\"" + QMOpenId + "\",\"GrantCode\":\"" + QMGrantCode + "\",\"Timestamp\":\"" + tTimestamp + "\",\"Nonce\":\"" + tNonce + "\",\"Token\":\"" + encodedToken + "\",\"Action\": \"" + QMBalanceReversal + "\",\"Params\":" + ParamsInfo + "}";
                                         logger.Info("企迈余额冲正接口  请求数据：" + ParamsInfo);
                                         var qmLQReversalResult = PosCommons.NetWork.RestClient.postForCrm(QMBalanceReversalUrl, requestData);
                                         logger.Info("企迈余额冲正接口  返回数据：" + qmLQReversalResult);
@@ -398,11 +398,11 @@ namespace payment
 
                                     String QMCouponRedemptionUrl = SystemCommon.getStringSystemParam("QM_COUPON_REDEMPTION_URL");
                                     var QMOpenId = SystemCommon.getStringSystemParam("QM_OPEN_ID");
-                                    var QMGrantrCode = SystemCommon.getStringSystemParam("QM_GRANTRCODE");
+                                    var QMGrantCode = SystemCommon.getStringSystemParam("QM_GRANTRCODE");
                                     var QMOpenKey = SystemCommon.getStringSystemParam("QM_OPEN_KEY");
                                     var QMCouponRedemption = SystemCommon.getStringSystemParam("QM_COUPON_REDEMPTION");
 
-                                    var QMCouponRedemptionChangTpye = SystemCommon.getStringSystemParam("QM_COUPON_REDEMPTION_CHANGTYPE");
+                                    var QMCouponRedemptionChangeType = SystemCommon.getStringSystemParam("QM_COUPON_REDEMPTION_CHANGTYPE");
 
                                     //时间戳
                                     var tTimestamp = StringUtil.CreateTimeStamp();
@@ -414,18 +414,18 @@ namespace payment
                                     var tVStr = StringUtil.SortStr(new System.Collections.Generic.Dictionary<string, string>
                                     {
                                         {"OpenId", QMOpenId},
-                                        {"GrantCode", QMGrantrCode},
+                                        {"GrantCode", QMGrantCode},
                                         {"Timestamp", tTimestamp},
                                         {"Nonce", tNonce}
                                     });
                                     //二次签名加密
-                                    var tToke = StringUtil.HMACSHA1Text(tVStr, QMOpenKey);
+                                    var token = StringUtil.HMACSHA1Text(tVStr, QMOpenKey);
                                     //将参数encode
-                                    var entiryToken = PosCommons.CommonMethod.StringUtil.HttpUrlEncode(tToke);
+                                    var encodedToken = PosCommons.CommonMethod.StringUtil.HttpUrlEncode(token);
                                     //业务参数
-                                    var ParamsInfo = "{\"changeType\":\"" + QMCouponRedemptionChangTpye + "\",\"bizId\":\"" + pItem.sysTransactionId + "\"}";
+                                    var ParamsInfo = "{\"changeType\":\"" + QMCouponRedemptionChangeType + "\",\"bizId\":\"" + pItem.sysTransactionId + "\"}";
 
-                                    var requestData = "{\"OpenId\":\"" + QMOpenId + "\",\"GrantCode\":\"" + QMGrantrCode + "\",\"Timestamp\":\"" + tTimestamp + "\",\"Nonce\":\"" + tNonce + "\",\"Token\":\"" + entiryToken + "\",\"Action\": \"" + QMCouponRedemption + "\",\"Params\":" + ParamsInfo + "}";
+                                    var requestData = "{\"OpenId\":\"" + QMOpenId + "\",\"GrantCode\":\"" + QMGrantCode + "\",\"Timestamp\":\"" + tTimestamp + "\",\"Nonce\":\"" + tNonce + "\",\"Token\":\"" + encodedToken + "\",\"Action\": \"" + QMCouponRedemption + "\",\"Params\":" + ParamsInfo + "}";
                                     logger.Info("企迈优惠券冲正接口  请求数据：" + ParamsInfo);
                                     var qmLQReversalResult = PosCommons.NetWork.RestClient.postForCrm(QMCouponRedemptionUrl, requestData);
                                     logger.Info("企迈优惠券冲正接口  返回数据：" + qmLQReversalResult);
@@ -462,11 +462,11 @@ namespace payment
 
                                         String QMCouponRedemptionUrl = SystemCommon.getStringSystemParam("QM_COUPON_REDEMPTION_URL");
                                         var QMOpenId = SystemCommon.getStringSystemParam("QM_OPEN_ID");
-                                        var QMGrantrCode = SystemCommon.getStringSystemParam("QM_GRANTRCODE");
+                                        var QMGrantCode = SystemCommon.getStringSystemParam("QM_GRANTRCODE");
                                         var QMOpenKey = SystemCommon.getStringSystemParam("QM_OPEN_KEY");
                                         var QMCouponRedemption = SystemCommon.getStringSystemParam("QM_COUPON_REDEMPTION");
 
-                                        var QMCouponRedemptionChangTpye = SystemCommon.getStringSystemParam("QM_COUPON_REDEMPTION_CHANGTYPE");
+                                        var QMCouponRedemptionChangeType = SystemCommon.getStringSystemParam("QM_COUPON_REDEMPTION_CHANGTYPE");
                                         //时间戳
                                         var tTimestamp = StringUtil.CreateTimeStamp();
                                         //随机数
@@ -477,18 +477,18 @@ namespace payment
                                         var tVStr = StringUtil.SortStr(new System.Collections.Generic.Dictionary<string, string>
                                     {
                                         {"OpenId", QMOpenId},
-                                        {"GrantCode", QMGrantrCode},
+                                        {"GrantCode", QMGrantCode},
                                         {"Timestamp", tTimestamp},
                                         {"Nonce", tNonce}
                                     });
                                         //二次签名加密
-                                        var tToke = StringUtil.HMACSHA1Text(tVStr, QMOpenKey);
+                                        var token = StringUtil.HMACSHA1Text(tVStr, QMOpenKey);
                                         //将参数encode
-                                        var entiryToken = PosCommons.CommonMethod.StringUtil.HttpUrlEncode(tToke);
+                                        var encodedToken = PosCommons.CommonMethod.StringUtil.HttpUrlEncode(token);
                                         //业务参数
-                                        var ParamsInfo = "{\"changeType\":\"" + QMCouponRedemptionChangTpye + "\",\"bizId\":\"" + pItem.sysTransactionId + "\"}";
+                                        var ParamsInfo = "{\"changeType\":\"" + QMCouponRedemptionChangeType + "\",\"bizId\":\"" + pItem.sysTransactionId + "\"}";
 
-                                        var requestData = "{\"OpenId\":\"" + QMOpenId + "\",\"GrantCode\":\"" + QMGrantrCode + "\",\"Timestamp\":\"" + tTimestamp + "\",\"Nonce\":\"" + tNonce + "\",\"Token\":\"" + entiryToken + "\",\"Action\": \"" + QMCouponRedemption + "\",\"Params\":" + ParamsInfo + "}";
+                                        var requestData = "{\"OpenId\":\"" + QMOpenId + "\",\"GrantCode\":\"" + QMGrantCode + "\",\"Timestamp\":\"" + tTimestamp + "\",\"Nonce\":\"" + tNonce + "\",\"Token\":\"" + encodedToken + "\",\"Action\": \"" + QMCouponRedemption + "\",\"Params\":" + ParamsInfo + "}";
                                         logger.Info("企迈优惠券冲正接口  请求数据：" + ParamsInfo);
                                         var qmLQReversalResult = PosCommons.NetWork.RestClient.postForCrm(QMCouponRedemptionUrl, requestData);
                                         logger.Info("企迈优惠券冲正接口  返回数据：" + qmLQReversalResult);
@@ -525,7 +525,7 @@ namespace payment
                             var url = SystemCommon.getStringSystemParam("QM_POINTS_URL") + "reversePoints";
 
                             var OpenId = SystemCommon.getStringSystemParam("QM_OPEN_ID");
-                            var GrantrCode = SystemCommon.getStringSystemParam("QM_GRANTRCODE");
+                            var GrantCode = SystemCommon.getStringSystemParam("QM_GRANTRCODE");
                             var OpenKey = SystemCommon.getStringSystemParam("QM_OPEN_KEY");
                             //时间戳
                             var timestamp = StringUtil.CreateTimeStamp();
@@ -537,15 +537,15 @@ namespace payment
                             var vStr = StringUtil.SortStr(new Dictionary<string, string>
                             {
                                 {"OpenId", OpenId},
-                                {"GrantCode", GrantrCode},
+                                {"GrantCode", GrantCode},
                                 {"Timestamp", timestamp},
                                 {"Nonce", nonce}
                             });
                             //二次签名加密
                             var token = StringUtil.HMACSHA1Text(vStr, OpenKey);
                             //将参数encode
-                            var entiryToken = PosCommons.CommonMethod.StringUtil.HttpUrlEncode(token);
-                            var data = "{\"OpenId\":\"" + OpenId + "\",\"GrantCode\":\"" + GrantrCode + "\",\"Timestamp\":\"" + timestamp + "\",\"Nonce\":\"" + nonce + "\",\"Token\":\"" + entiryToken + "\",\"params\":" + paramStr + "}}";
+                            var encodedToken = PosCommons.CommonMethod.StringUtil.HttpUrlEncode(token);
+                            var data = "{\"OpenId\":\"" + OpenId + "\",\"GrantCode\":\"" + GrantCode + "\",\"Timestamp\":\"" + timestamp + "\",\"Nonce\":\"" + nonce + "\",\"Token\":\"" + encodedToken + "\",\"params\":" + paramStr + "}}";
                             var reverseResult = PosCommons.NetWork.RestClient.postForCrm(url, data);
                             logger.Info("企迈积分冲正请求数据：" + paramStr + "，返回数据" + reverseResult);
                             JObject json = (JObject)JsonConvert.DeserializeObject(reverseResult);

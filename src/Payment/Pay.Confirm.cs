@@ -3210,8 +3210,8 @@ namespace payment
                         if (flag != null && flag.flag == "S")
                         {
 
-                            string wedurl = "";
-                            string weddate = "";
+                            string reserveFlag = "";
+                            string planDate = "";
                             // ATTR_NAME1 "3" was written by the sale path for a reservation. The
                             // reservation is set to DOC_STATUS 2, and its planned pickup date goes
                             // on the slip. The return is already saved, so a failed update stops
@@ -3229,7 +3229,7 @@ namespace payment
                                     return;
                                 }
 
-                                wedurl = "yes";
+                                reserveFlag = "yes";
                                 string sqlDate = "SELECT * FROM RESERVE_ORDER_HEADER WHERE DOC_ID=@orderId ";
 
                                 List<ReserveOrderHeaderModel> listRec = new List<ReserveOrderHeaderModel>();
@@ -3241,7 +3241,7 @@ namespace payment
                                     NewMessageDialog.showDialog("提示信息", NewMessageDialog.MessageDialogStyle.Affirm, "该预定订单未查询到！");
                                     return;
                                 }
-                                weddate = listRec.FirstOrDefault<ReserveOrderHeaderModel>().PLAN_PICKUP_DATE.Value.ToString("yyyy-MM-dd");
+                                planDate = listRec.FirstOrDefault<ReserveOrderHeaderModel>().PLAN_PICKUP_DATE.Value.ToString("yyyy-MM-dd");
 
                             }
                             //扣除二维码兑换资格
@@ -3294,13 +3294,13 @@ namespace payment
                                         {
                                             // The printed amount is shouldPay negated, e.g. 23.5
                                             // becomes "-23.50".
-                                            PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                                weddate, serialNum);
+                                            PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                                planDate, serialNum);
                                         }
                                         else
                                         {
-                                            bodyStr2 = PrintTicket.returnPrintTemp(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                               weddate);
+                                            bodyStr2 = PrintTicket.returnPrintTemp(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                               planDate);
                                             if (!string.IsNullOrEmpty(bodyStr2))
                                             {
                                                 object obj;
@@ -3311,13 +3311,13 @@ namespace payment
                                     }
                                     else if (printPapearType.Equals("1"))
                                     {
-                                        PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                           weddate, serialNum);
+                                        PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                           planDate, serialNum);
                                     }
                                     else if (printPapearType.Equals("3"))
                                     {
-                                        PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                          weddate, serialNum);
+                                        PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                          planDate, serialNum);
                                     }
                                     //返回主页面
                                     object oo;
@@ -3341,13 +3341,13 @@ namespace payment
                             {
                                 if (scPrintName.Contains("58mm Series Printer"))
                                 {
-                                    PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                           weddate, serialNum);
+                                    PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                           planDate, serialNum);
                                 }
                                 else
                                 {
-                                    bodyStr2 = PrintTicket.returnPrintTemp(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                       weddate);
+                                    bodyStr2 = PrintTicket.returnPrintTemp(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                       planDate);
                                     if (!string.IsNullOrEmpty(bodyStr2))
                                     {
                                         object obj;
@@ -3358,13 +3358,13 @@ namespace payment
                             }
                             else if (printPapearType.Equals("1"))
                             {
-                                PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                           weddate, serialNum);
+                                PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                           planDate, serialNum);
                             }
                             else if (printPapearType.Equals("3"))
                             {
-                                PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                           weddate, serialNum);
+                                PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                           planDate, serialNum);
                             }
                             //返回主页面
                             object homeObj;

@@ -2465,7 +2465,7 @@ namespace payment
                                 else
                                 {
                                     getLog();
-                                    if (LookMessageDialogs.showDialog("提示消息", LookMessageDialogs.LookMessageDialogsStyle.Affirm, tempTxt3 + "！") == DialogResult.OK)
+                                    if (LookMessageDialogs.showDialog("提示消息", LookMessageDialogs.LookMessageDialogsStyle.Affirm, failMessage + "！") == DialogResult.OK)
                                     {
                                         if (temporaryList.Count > 0)
                                         {

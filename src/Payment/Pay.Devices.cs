@@ -105,9 +105,9 @@ namespace payment
                         for (int m = 0; m < temporaryList.Count(); m++)
                         {
                             //判断DataText是成功还是失败的文本
-                            if (temporaryList[m].ToString().Contains(tempTxt2))
+                            if (temporaryList[m].ToString().Contains(failLineTag))
                             {
-                                // Each matching line overwrites tempTxt3, so the last match in
+                                // Each matching line overwrites failMessage, so the last match in
                                 // list order is the one shown.
                                 string[] item = temporaryList[m].ToString().Split('|');
                                 string datetime = "";
@@ -124,7 +124,7 @@ namespace payment
                                 {
                                     Fail = tempFail[1].Trim();
                                 }
-                                tempTxt3 = "支付失败时间：" + datetime + " " + time + "支付原因：" + Fail;
+                                failMessage = "支付失败时间：" + datetime + " " + time + "支付原因：" + Fail;
                             }
                         }
                     }
@@ -132,7 +132,7 @@ namespace payment
                     {
                         // When nothing falls in the 10-second window, a fixed generic failure text
                         // is shown instead.
-                        tempTxt3 = "   移动支付失败   ";
+                        failMessage = "   移动支付失败   ";
                     }
                 }
                 catch (Exception ex)

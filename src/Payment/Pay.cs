@@ -187,8 +187,8 @@ namespace payment
         string networkStr = "";
 
         public string tempTxt1 = @"|233|TAG[12]";
-        public string tempTxt2 = @"|228|TAG[3C]";
-        public string tempTxt3 = "";
+        public string failLineTag = @"|228|TAG[3C]";
+        public string failMessage = "";
         public List<string> temporaryList = new List<string>();
 
 

@@ -231,7 +231,7 @@ namespace payment
                             else
                             {
                                 getLog();
-                                if (LookMessageDialogs.showDialog("提示消息", LookMessageDialogs.LookMessageDialogsStyle.LookMessage, tempTxt3 + "！") == DialogResult.OK)
+                                if (LookMessageDialogs.showDialog("提示消息", LookMessageDialogs.LookMessageDialogsStyle.LookMessage, failMessage + "！") == DialogResult.OK)
                                 {
                                     if (temporaryList.Count > 0)
                                     {

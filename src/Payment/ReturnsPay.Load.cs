@@ -597,7 +597,7 @@ namespace payment
         public void getLog()
         {
             // Reads the payment component's log under DLLS in the working directory. Nothing
-            // happens when the file is absent, and tempTxt3 keeps its previous value.
+            // happens when the file is absent, and failMessage keeps its previous value.
             string path = Environment.CurrentDirectory + "\\DLLS\\log.txt";
             if (System.IO.File.Exists(path))
             {
@@ -655,9 +655,9 @@ namespace payment
                     {
                         for (int i = 0; i < temporaryList.Count(); i++)
                         {
-                            // Only lines that contain tempTxt2 are used, and the last such line
-                            // sets tempTxt3.
-                            if (temporaryList[i].ToString().Contains(tempTxt2))
+                            // Only lines that contain failLineTag are used, and the last such line
+                            // sets failMessage.
+                            if (temporaryList[i].ToString().Contains(failLineTag))
                             {
                                 string[] kLog = temporaryList[i].ToString().Split('|');
                                 string a = "";
@@ -674,14 +674,14 @@ namespace payment
                                 {
                                     e = dStr[1].Trim();
                                 }
-                                tempTxt3 = "支付失败时间：" + a + " " + b + "支付原因：" + e;
+                                failMessage = "支付失败时间：" + a + " " + b + "支付原因：" + e;
                             }
                         }
                     }
                     else
                     {
                         // Generic failure text, used when no log line fell inside the time window.
-                        tempTxt3 = "   移动支付退款失败   ";
+                        failMessage = "   移动支付退款失败   ";
                     }
                 }
                 catch (Exception ex)

@@ -152,8 +152,8 @@ namespace payment
         private int orderSum = 0;//根据是否有退掉的订单给出不同的单号，-1作pass，0则正常生成，1作为后缀
         //新建订单
         public string tempTxt1 = "|233|TAG[12]";
-        public string tempTxt2 = "|228|TAG[3C]";
-        public string tempTxt3 = "";
+        public string failLineTag = "|228|TAG[3C]";
+        public string failMessage = "";
         #endregion
         //暂存临时单号，判断是否挂单
         public List<String> temporaryList = new List<string>();

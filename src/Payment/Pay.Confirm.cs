@@ -900,7 +900,7 @@ namespace payment
                                     {
                                         if (listPromoMoney.Count > 0)
                                         {
-                                            if (itemList[i].singerRemarks != null && itemList[i].singerRemarks.Contains("YHCD") && lisert > 0)
+                                            if (itemList[i].singerRemarks != null && itemList[i].singerRemarks.Contains("YHCD") && promoLineCount > 0)
                                             {
                                                 if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y"))
                                                 {

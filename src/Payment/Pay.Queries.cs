@@ -811,8 +811,8 @@ namespace payment
         #region
 
         /// <summary>
-        /// Adds the size of every non-empty collection in listPromoMoney onto lisert. lisert is not
-        /// reset here, so repeated calls keep adding.
+        /// Adds the size of every non-empty collection in listPromoMoney onto promoLineCount.
+        /// promoLineCount is not reset here, so repeated calls keep adding.
         /// </summary>
         public void changeList()
         {
@@ -831,7 +831,7 @@ namespace payment
                     if (list.Count > 0)
                     {
                         count = list.Count;
-                        lisert += count;
+                        promoLineCount += count;
                     }
                 }
 

@@ -174,7 +174,7 @@ namespace payment
         public List<PosCommons.Model.ProductModel.SaleItem> winSaleItemList = new List<PosCommons.Model.ProductModel.SaleItem>();
         //初始化的时候加载ip
         string strEvaluatorIP = PosCommons.OperateIniFile.OperateIniFile.ReadIniData("Evaluator", "evaluatorIP", "", @".\pos.ini");
-        public int lisert = 0;
+        public int promoLineCount = 0;
 
         ModbusTcpNet busTcpClient = null;
 

@@ -138,7 +138,7 @@ namespace payment
         public string takeType = ""; //外卖
         public string pingJiaStatua = ""; //判断是否写好评，0：未打印，1：已打印
         string strEvaluatorIP = OperateIniFile.ReadIniData("Evaluator", "evaluatorIP", "", ".\\pos.ini");
-        public int lisert = 0;
+        public int promoLineCount = 0;
 
         #region 读写鸡维通串口相关
         HslCommunication.ModBus.ModbusTcpNet busTcpClient = null;

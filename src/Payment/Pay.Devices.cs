@@ -192,20 +192,20 @@ namespace payment
         {
             // The argument is expected as "number-portName", for example "3-COM4". That example
             // opens COM4 and sends MSG "080203".
-            string stteTemp = (string)obj;
-            string attr4 = "";
+            string portSpec = (string)obj;
+            string portName = "";
             string comNumber = "";
             // Fewer than two parts makes str[1] throw before the try block, so the exception
             // reaches the caller.
-            string[] str = stteTemp.Split(new string[] { "-" }, StringSplitOptions.RemoveEmptyEntries);
+            string[] str = portSpec.Split(new string[] { "-" }, StringSplitOptions.RemoveEmptyEntries);
             foreach (string s in str)
             {
                 comNumber = str[0];
-                attr4 = str[1];
+                portName = str[1];
             }
             // The port is fixed at 9600 baud, 8 data bits, no parity and one stop bit. The device
             // must use the same settings.
-            SerialPort serialPort = new SerialPort(attr4, 9600);
+            SerialPort serialPort = new SerialPort(portName, 9600);
             serialPort.Parity = Parity.None;
             serialPort.DataBits = 8;
             serialPort.StopBits = StopBits.One;

@@ -659,22 +659,22 @@ namespace payment
                             // sets failMessage.
                             if (temporaryList[i].ToString().Contains(failLineTag))
                             {
-                                string[] kLog = temporaryList[i].ToString().Split('|');
-                                string a = "";
-                                string b = "";
-                                string c = "";
-                                string e = "";
-                                a = kLog[0];
-                                b = kLog[1];
-                                c = kLog[2];
+                                string[] item = temporaryList[i].ToString().Split('|');
+                                string datetime = "";
+                                string time = "";
+                                string retrieval = "";
+                                string fail = "";
+                                datetime = item[0];
+                                time = item[1];
+                                retrieval = item[2];
                                 // The reason is whatever follows "STR_IN :"; it is empty when the
                                 // marker is missing.
-                                string[] dStr = temporaryList[i].Split(new string[] { "STR_IN :" }, StringSplitOptions.None);
-                                if (dStr.Length > 1)
+                                string[] failParts = temporaryList[i].Split(new string[] { "STR_IN :" }, StringSplitOptions.None);
+                                if (failParts.Length > 1)
                                 {
-                                    e = dStr[1].Trim();
+                                    fail = failParts[1].Trim();
                                 }
-                                failMessage = "支付失败时间：" + a + " " + b + "支付原因：" + e;
+                                failMessage = "支付失败时间：" + datetime + " " + time + "支付原因：" + fail;
                             }
                         }
                     }

@@ -905,14 +905,14 @@ namespace payment
                                                 if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y"))
                                                 {
                                                     List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                    int Pcounts = 0;
+                                                    int sharingCount = 0;
                                                     if (listSize != null && listSize.Count() > 0)
                                                     {
-                                                        Pcounts = listSize.Count();
+                                                        sharingCount = listSize.Count();
                                                     }
-                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                     {
-                                                        int num = Pcounts;
+                                                        int num = sharingCount;
                                                         if (num == 1)
                                                         {
                                                             // A line marked for sharing takes a share of the
@@ -935,20 +935,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         else if (num > 1 && (num - pIndex > 0))
@@ -959,20 +959,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         else if (num > 1 && (num - pIndex == 0))
@@ -1002,20 +1002,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         // pIndex is shared by the three copies of this
@@ -1042,14 +1042,14 @@ namespace payment
                                                 else if ((itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y")) && (itemList[i].isGift != null && !itemList[i].isGift.ToString().Contains("Y")))
                                                 {
                                                     List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                    int Pcounts = 0;
+                                                    int sharingCount = 0;
                                                     if (listSize != null && listSize.Count() > 0)
                                                     {
-                                                        Pcounts = listSize.Count();
+                                                        sharingCount = listSize.Count();
                                                     }
-                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                     {
-                                                        int num = Pcounts;
+                                                        int num = sharingCount;
                                                         if (num == 1)
                                                         {
                                                             item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
@@ -1058,20 +1058,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         else if (num > 1 && (num - pIndex > 0))
@@ -1082,20 +1082,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         else if (num > 1 && (num - pIndex == 0))
@@ -1114,20 +1114,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         pIndex++;
@@ -1152,14 +1152,14 @@ namespace payment
                                             else if ((itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y")) && (itemList[i].isGift != null && !itemList[i].isGift.ToString().Contains("Y")))
                                             {
                                                 List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                int Pcounts = 0;
+                                                int sharingCount = 0;
                                                 if (listSize != null && listSize.Count() > 0)
                                                 {
-                                                    Pcounts = listSize.Count();
+                                                    sharingCount = listSize.Count();
                                                 }
-                                                if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                 {
-                                                    int num = Pcounts;
+                                                    int num = sharingCount;
                                                     if (num == 1)
                                                     {
                                                         item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
@@ -1168,20 +1168,20 @@ namespace payment
                                                         {
                                                             item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                         }
-                                                        string startP = "";
-                                                        string endP = "";
+                                                        string wholePart = "";
+                                                        string fractionPart = "";
                                                         unitPrice = item.UNIT_PRICE;
-                                                        startP = unitPrice.ToString().Split('.')[0];
+                                                        wholePart = unitPrice.ToString().Split('.')[0];
                                                         unitPrice = item.UNIT_PRICE;
-                                                        endP = unitPrice.ToString().Split('.')[1];
-                                                        if (endP.Length < 2)
+                                                        fractionPart = unitPrice.ToString().Split('.')[1];
+                                                        if (fractionPart.Length < 2)
                                                         {
-                                                            endP = endP + "0";
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                            fractionPart = fractionPart + "0";
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                         }
                                                         else
                                                         {
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                         }
                                                     }
                                                     else if (num > 1 && (num - pIndex > 0))
@@ -1192,20 +1192,20 @@ namespace payment
                                                         {
                                                             item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                         }
-                                                        string startP = "";
-                                                        string endP = "";
+                                                        string wholePart = "";
+                                                        string fractionPart = "";
                                                         unitPrice = item.UNIT_PRICE;
-                                                        startP = unitPrice.ToString().Split('.')[0];
+                                                        wholePart = unitPrice.ToString().Split('.')[0];
                                                         unitPrice = item.UNIT_PRICE;
-                                                        endP = unitPrice.ToString().Split('.')[1];
-                                                        if (endP.Length < 2)
+                                                        fractionPart = unitPrice.ToString().Split('.')[1];
+                                                        if (fractionPart.Length < 2)
                                                         {
-                                                            endP = endP + "0";
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                            fractionPart = fractionPart + "0";
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                         }
                                                         else
                                                         {
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                         }
                                                     }
                                                     else if (num > 1 && (num - pIndex == 0))
@@ -1224,20 +1224,20 @@ namespace payment
                                                         {
                                                             item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                         }
-                                                        string startP = "";
-                                                        string endP = "";
+                                                        string wholePart = "";
+                                                        string fractionPart = "";
                                                         unitPrice = item.UNIT_PRICE;
-                                                        startP = unitPrice.ToString().Split('.')[0];
+                                                        wholePart = unitPrice.ToString().Split('.')[0];
                                                         unitPrice = item.UNIT_PRICE;
-                                                        endP = unitPrice.ToString().Split('.')[1];
-                                                        if (endP.Length < 2)
+                                                        fractionPart = unitPrice.ToString().Split('.')[1];
+                                                        if (fractionPart.Length < 2)
                                                         {
-                                                            endP = endP + "0";
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                            fractionPart = fractionPart + "0";
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                         }
                                                         else
                                                         {
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                         }
                                                     }
                                                     pIndex++;
@@ -1290,20 +1290,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         else if (productCntMoreZero > 1 && (productCntMoreZero - ordIdx) == 0)
@@ -1315,20 +1315,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
 
@@ -1443,14 +1443,14 @@ namespace payment
                                                             // shared line, found through pFIdx, takes the
                                                             // remainder of the discount instead.
                                                             List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                            int Pcounts = 0;
+                                                            int sharingCount = 0;
                                                             if (listSize != null && listSize.Count() > 0)
                                                             {
-                                                                Pcounts = listSize.Count();
+                                                                sharingCount = listSize.Count();
                                                             }
-                                                            if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                            if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                             {
-                                                                int num = Pcounts;
+                                                                int num = sharingCount;
                                                                 if (num == 1)
                                                                 {
                                                                     //unitprice 为促销后的价格 实收金额  如果有单券需要处理
@@ -1497,14 +1497,14 @@ namespace payment
                                                         else
                                                         {
                                                             List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                            int Pcounts = 0;
+                                                            int sharingCount = 0;
                                                             if (listSize != null && listSize.Count() > 0)
                                                             {
-                                                                Pcounts = listSize.Count();
+                                                                sharingCount = listSize.Count();
                                                             }
-                                                            if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                            if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                             {
-                                                                int num = Pcounts;
+                                                                int num = sharingCount;
                                                                 if (num == 1)
                                                                 {
                                                                     item.ATTR_NAME1 = singlePay - item.UNIT_PRICE;//分摊的优惠金额 实收金额-促销后的金额
@@ -1564,14 +1564,14 @@ namespace payment
                                                 else
                                                 {
                                                     List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                    int Pcounts = 0;
+                                                    int sharingCount = 0;
                                                     if (listSize != null && listSize.Count() > 0)
                                                     {
-                                                        Pcounts = listSize.Count();
+                                                        sharingCount = listSize.Count();
                                                     }
-                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                     {
-                                                        int num = Pcounts;
+                                                        int num = sharingCount;
                                                         if (num == 1)
                                                         {
                                                             item.ATTR_NAME1 = singlePay - item.UNIT_PRICE;//分摊的优惠金额 实收金额-促销后的金额

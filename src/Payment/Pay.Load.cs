@@ -151,11 +151,11 @@ namespace payment
                         {
                             if (giftAmout.ToString().Length < 5)
                             {
-                                promoList.Add(Convert.ToDecimal(giftAmout).ToString("F2") + "            " + orderPromoName);
+                                promoList.Add(giftAmout.ToString("F2") + "            " + orderPromoName);
                             }
                             else
                             {
-                                promoList.Add(Convert.ToDecimal(giftAmout).ToString("F2") + "          " + orderPromoName);
+                                promoList.Add(giftAmout.ToString("F2") + "          " + orderPromoName);
                             }
                         }
                         // discountAmount is held as a string and must parse as a decimal, or the
@@ -173,7 +173,7 @@ namespace payment
                         }
 
                  //客户端使用大数类进行处理
-                        promoAmount = Convert.ToDecimal(Convert.ToDecimal(promoAmount)+Convert.ToDecimal(giftAmout)).ToString("F2");
+                        promoAmount = (Convert.ToDecimal(promoAmount)+giftAmout).ToString("F2");
                     }
 
                     // The shown total is promoAmount plus the rounding-off sum. Because of the
@@ -183,7 +183,7 @@ namespace payment
                         panel3_promoInfo.Visible = true;
                         foreach (var item in promoList)
                             listBox_promoInfo.Items.Add(item);
-                        label8.Text = Convert.ToDecimal(Convert.ToDecimal(promoAmount) + Convert.ToDecimal(decreasePrice)).ToString();
+                        label8.Text = (Convert.ToDecimal(promoAmount) + decreasePrice).ToString();
                     }
                 }
                 catch (Exception ex)

@@ -167,9 +167,9 @@ namespace payment
                     int cs = 0;
                     // label8 is parsed as the discount total. Zero or negative values leave cs at
                     // 0, which also keeps the discounts block out of the request.
-                    if (Convert.ToDecimal(this.label8.Text.ToString()) > 0)
+                    if (Convert.ToDecimal(this.label8.Text) > 0)
                     {
-                        cs =  Convert.ToInt32(Convert.ToDecimal(this.label8.Text.ToString()) * 100);
+                        cs =  Convert.ToInt32(Convert.ToDecimal(this.label8.Text) * 100);
                     }
                     //构造请求数据
                     JObject invoceReq = new JObject();
@@ -181,7 +181,7 @@ namespace payment
                     invoceReq.Add("trade_no", orderId);
                     // origin_amount is the order total from label4 in cents. Parsing throws if the
                     // label text is not a valid decimal.
-                    invoceReq.Add("origin_amount", Convert.ToInt32(Convert.ToDecimal(this.label4.Text.ToString()) * 100));
+                    invoceReq.Add("origin_amount", Convert.ToInt32(Convert.ToDecimal(this.label4.Text) * 100));
                     invoceReq.Add("actual_pay_time", DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss"));
                     JArray payArray = new JArray();
                     JObject payHY = new JObject();

@@ -286,7 +286,7 @@ namespace payment
                             // index 1 throw, which the catch at the bottom turns into the error
                             // tip. For example, "12.67" gives a fraction of "67", so overStillPay
                             // is 0.67.
-                            string[] tempStillPays = label_stillPay.Text.ToString().Split('.');
+                            string[] tempStillPays = label_stillPay.Text.Split('.');
                             decimal overStillPay = Convert.ToDecimal("0." + tempStillPays[1]);
                             // The comparison is on the printed string, so it matches only when the
                             // label was written with two zero decimals, as in "12.00".

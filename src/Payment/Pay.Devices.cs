@@ -83,16 +83,16 @@ namespace payment
                         // A line is kept only if its time field is between now and now plus 10
                         // seconds, both ends included. For example, at 14:05:00 a line stamped
                         // 14:05:08 is kept and one stamped 14:04:59 is not.
-                        string dtime = dt.ToLongTimeString().ToString();//现在的时间
-                        TimeSpan ts = TimeSpan.Parse(dtime.ToString());
-                        ts = ts.Add(TimeSpan.FromSeconds(Convert.ToDouble(10)));
+                        string dtime = dt.ToLongTimeString();//现在的时间
+                        TimeSpan ts = TimeSpan.Parse(dtime);
+                        ts = ts.Add(TimeSpan.FromSeconds(10));
                         // Lines are expected as "date|time|..." with the time in the second field.
                         // A line with no '|' or an unparsable time throws and ends in the catch
                         // below.
-                        string[] item = temporaryList2[l].ToString().Split('|');
-                        if (TimeSpan.Parse(dtime) <= TimeSpan.Parse(item[1].ToString()))//过滤大于或等于当前时间的记录
+                        string[] item = temporaryList2[l].Split('|');
+                        if (TimeSpan.Parse(dtime) <= TimeSpan.Parse(item[1]))//过滤大于或等于当前时间的记录
                         {
-                            if (TimeSpan.Parse(item[1].ToString()) <= TimeSpan.Parse(ts.ToString()))//过滤小于10秒的记录
+                            if (TimeSpan.Parse(item[1]) <= ts)//过滤小于10秒的记录
                             {
                                 temporaryList.Add(temporaryList2[l]);
                             }
@@ -105,11 +105,11 @@ namespace payment
                         for (int m = 0; m < temporaryList.Count(); m++)
                         {
                             //判断DataText是成功还是失败的文本
-                            if (temporaryList[m].ToString().Contains(failLineTag))
+                            if (temporaryList[m].Contains(failLineTag))
                             {
                                 // Each matching line overwrites failMessage, so the last match in
                                 // list order is the one shown.
-                                string[] item = temporaryList[m].ToString().Split('|');
+                                string[] item = temporaryList[m].Split('|');
                                 string datetime = "";
                                 string time = "";
                                 string Retrieval = "";

@@ -635,15 +635,15 @@ namespace payment
                         // Keeps lines whose second '|' field, parsed as a time of day, falls
                         // between now and now plus 10 seconds. For example, at 14:05:00 it keeps
                         // 14:05:00 through 14:05:10.
-                        string currentTime = timeNow.ToLongTimeString().ToString();
-                        TimeSpan tsNew = TimeSpan.Parse(currentTime.ToString());//字符串转时间
+                        string currentTime = timeNow.ToLongTimeString();
+                        TimeSpan tsNew = TimeSpan.Parse(currentTime);//字符串转时间
                         tsNew = tsNew.Add(TimeSpan.FromSeconds(10));
-                        string[] lastTime = logsList[i].ToString().Split('|');
+                        string[] lastTime = logsList[i].Split('|');
                         // A line without a '|' or with an unparsable time field throws, and the
                         // error is shown through the catch below.
-                        if (TimeSpan.Parse(currentTime) <= TimeSpan.Parse(lastTime[1].ToString()))
+                        if (TimeSpan.Parse(currentTime) <= TimeSpan.Parse(lastTime[1]))
                         {
-                            if (TimeSpan.Parse(lastTime[1].ToString()) <= TimeSpan.Parse(tsNew.ToString()))
+                            if (TimeSpan.Parse(lastTime[1]) <= tsNew)
                             {
                                 // temporaryList is a field and is not cleared here, so matches
                                 // from earlier calls are kept.
@@ -657,9 +657,9 @@ namespace payment
                         {
                             // Only lines that contain failLineTag are used, and the last such line
                             // sets failMessage.
-                            if (temporaryList[i].ToString().Contains(failLineTag))
+                            if (temporaryList[i].Contains(failLineTag))
                             {
-                                string[] item = temporaryList[i].ToString().Split('|');
+                                string[] item = temporaryList[i].Split('|');
                                 string datetime = "";
                                 string time = "";
                                 string retrieval = "";

@@ -366,14 +366,12 @@ namespace payment
                 if (this.payType == null)//销售
                 {
                     promoList.Clear();
-                    object xs;
-                    DllInvoke.Invoke("Sale.dll", "Sale.Run", "returnSale", new object[] { obj }, out xs);
+                    DllInvoke.Invoke("Sale.dll", "Sale.Run", "returnSale", new object[] { obj }, out _);
                     this.Close();
                 }
                 else//退货
                 {
-                    object th;
-                    DllInvoke.Invoke("Return.dll", "Return.Run", "payToReturn", new object[] { obj }, out th);
+                    DllInvoke.Invoke("Return.dll", "Return.Run", "payToReturn", new object[] { obj }, out _);
                     this.Close();
                 }
             }

@@ -3320,8 +3320,7 @@ namespace payment
                                           planDate, serialNum);
                                     }
                                     //返回主页面
-                                    object oo;
-                                    DllInvoke.Invoke("Return.dll", "Return.Run", "paymentToReturn", new object[] { ((OutResReturn)reRes).home }, out oo);
+                                    DllInvoke.Invoke("Return.dll", "Return.Run", "paymentToReturn", new object[] { ((OutResReturn)reRes).home }, out _);
                                     this.Close();
                                     FlushMemory();
                                     return;

@@ -1008,8 +1008,7 @@ namespace payment
                                         tem = PosCommons.Print.PrintTicket.returnPrintTemp(partId, returnItemsOutTemp, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, returnId, "13800000000", null, reserveFlag, planDate);
                                         if (!string.IsNullOrEmpty(tem))
                                         {
-                                            object oo;//返回的object无用
-                                            DllInvoke.Invoke("PosPrintTemplate.dll", "PosPrintTemplate.Run", "ReturnOrderPrint", new object[] { tem }, out oo);
+                                            DllInvoke.Invoke("PosPrintTemplate.dll", "PosPrintTemplate.Run", "ReturnOrderPrint", new object[] { tem }, out _);
                                         }
                                     }
                                 }
@@ -1054,8 +1053,7 @@ namespace payment
                                 tem = PosCommons.Print.PrintTicket.returnPrintTemp(partId, returnItemsOutTemp, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, returnId, "13800000000", null, reserveFlag, planDate);
                                 if (!string.IsNullOrEmpty(tem))
                                 {
-                                    object oo;//返回的object无用
-                                    DllInvoke.Invoke("PosPrintTemplate.dll", "PosPrintTemplate.Run", "ReturnOrderPrint", new object[] { tem }, out oo);
+                                    DllInvoke.Invoke("PosPrintTemplate.dll", "PosPrintTemplate.Run", "ReturnOrderPrint", new object[] { tem }, out _);
                                 }
                             }
                         }

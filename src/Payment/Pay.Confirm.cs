@@ -94,12 +94,11 @@ namespace payment
                         #region 数据接收
                         itemList = ((OutRes)res).saleItemsOut;
                         List<SaleItem> itemsLis = new List<SaleItem>();
-                        List<PayItem> payJx = payList;
-                        // payJx is the same list object as payList, so this loop reorders payList
-                        // in place. Taking the item at i out and inserting it at 0 shifts the
-                        // earlier items up by one, so i + 1 still reaches an unseen item and each
-                        // entry is visited once. The listed methods end up at the front in reverse
-                        // of their first order: [CASH, CRMQUAN_PAY, INTEGRAL_PAY] becomes
+                        // This loop reorders payList in place. Taking the item at i out and
+                        // inserting it at 0 shifts the earlier items up by one, so i + 1 still
+                        // reaches an unseen item and each entry is visited once. The listed
+                        // methods end up at the front in reverse of their first order:
+                        // [CASH, CRMQUAN_PAY, INTEGRAL_PAY] becomes
                         // [INTEGRAL_PAY, CRMQUAN_PAY, CASH].
                         for (int i = 0; i < payList.Count; i++)
                         {
@@ -111,29 +110,26 @@ namespace payment
                                 payList[i].payMethodTypeId == "CRMYYQ")
                             {
                                 PayItem item = payList[i];
-                                payJx.Remove(item);
-                                payJx.Insert(0, item);
+                                payList.Remove(item);
+                                payList.Insert(0, item);
                             }
                         }
 
-                        List<PayItem> payJxs = payJx;
                         // This is the same in-place move for MOBILEPAYMENTS alone, so a mobile
                         // payment ends up first. The order matters twice below. The settlement
                         // loop works front to back and stops at the first failure, and the order
                         // flag is read from the first successful entry.
-                        for (int i = 0; i < payJx.Count; i++)
+                        for (int i = 0; i < payList.Count; i++)
                         {
-                            if (payJx[i].payMethodTypeId == "MOBILEPAYMENTS")
+                            if (payList[i].payMethodTypeId == "MOBILEPAYMENTS")
                             {
-                                PayItem item = payJx[i];
-                                payJxs.Remove(item);
-                                payJxs.Insert(0, item);
+                                PayItem item = payList[i];
+                                payList.Remove(item);
+                                payList.Insert(0, item);
                             }
                         }
 
-                        // payJxs is still payList, so this assignment keeps the same object. The
-                        // refresh makes the grid show the new order.
-                        payList = payJxs;
+                        // The refresh makes the grid show the new order.
                         gridControl1.RefreshDataSource();
 
                         // Only entries not yet marked successful are settled. Each failure below

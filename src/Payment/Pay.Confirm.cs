@@ -917,7 +917,7 @@ namespace payment
                                                             // realPay / (sum of realPay over shared lines).
                                                             // Example: shared lines 30 and 20 with a discount of
                                                             // 5 give the first line 30 − 5 × 30 / 50 = 27.
-                                                            item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                            item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                             decimal? unitPrice = item.UNIT_PRICE;
                                                             // The next steps reduce the price to exactly two
                                                             // decimals by string handling. A whole number gets
@@ -949,7 +949,7 @@ namespace payment
                                                         }
                                                         else if (num > 1 && (num - pIndex > 0))
                                                         {
-                                                            item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                            item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                             decimal? unitPrice = item.UNIT_PRICE;
                                                             if (!unitPrice.ToString().Contains("."))
                                                             {
@@ -1048,7 +1048,7 @@ namespace payment
                                                         int num = sharingCount;
                                                         if (num == 1)
                                                         {
-                                                            item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                            item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                             decimal? unitPrice = item.UNIT_PRICE;
                                                             if (!unitPrice.ToString().Contains("."))
                                                             {
@@ -1072,7 +1072,7 @@ namespace payment
                                                         }
                                                         else if (num > 1 && (num - pIndex > 0))
                                                         {
-                                                            item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                            item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                             decimal? unitPrice = item.UNIT_PRICE;
                                                             if (!unitPrice.ToString().Contains("."))
                                                             {
@@ -1158,7 +1158,7 @@ namespace payment
                                                     int num = sharingCount;
                                                     if (num == 1)
                                                     {
-                                                        item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                        item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                         decimal? unitPrice = item.UNIT_PRICE;
                                                         if (!unitPrice.ToString().Contains("."))
                                                         {
@@ -1182,7 +1182,7 @@ namespace payment
                                                     }
                                                     else if (num > 1 && (num - pIndex > 0))
                                                     {
-                                                        item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                        item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                         decimal? unitPrice = item.UNIT_PRICE;
                                                         if (!unitPrice.ToString().Contains("."))
                                                         {

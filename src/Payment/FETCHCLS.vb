@@ -341,7 +341,6 @@ Public Class FETCHCLS
             Call Db.Close()
             COMMONMDL.UnSetClass(rs)
             COMMONMDL.UnSetClass(Db)
-            existCheck = existCheck
         Catch ex As Exception
             Throw
         End Try
@@ -351,7 +350,7 @@ Public Class FETCHCLS
     ''** mdbOpt:最適化 (関数) ********************************************************************
     Public Shared Function mdbOpt(ByVal strPathName As String) As Boolean
         '--- default用
-        Dim ipathF As String = Nothing
+        Dim strNewDBPath As String = Nothing
         Dim wkDBstr As String = Nothing
         Try
             Cursor.Current = Cursors.WaitCursor
@@ -363,14 +362,14 @@ Public Class FETCHCLS
             If Dir(wkDBstr) <> Nothing Then
                 ' Example: "C:\Tools\pay.mdb" becomes "C:\Tools\newpay.mdb". CompactDatabase
                 ' throws if this destination file already exists.
-                ipathF = Replace(DBNAME(), "pay.mdb", "")
-                ipathF = ipathF & "newpay.mdb"
+                strNewDBPath = Replace(DBNAME(), "pay.mdb", "")
+                strNewDBPath = strNewDBPath & "newpay.mdb"
                 '--- データベースを最適化し、newpay.mdbという名前でコピー
-                DbEngine.CompactDatabase(DBNAME(), ipathF, Missing.Value, Missing.Value, ";pwd=YOUR_DB_PASSWORD")
+                DbEngine.CompactDatabase(DBNAME(), strNewDBPath, Missing.Value, Missing.Value, ";pwd=YOUR_DB_PASSWORD")
                 '--- 元のデータベースを削除
                 Kill(DBNAME())
                 '--- newpay.mdbの名前をpay.mdbに変更
-                System.IO.File.Move(ipathF, wkDBstr)
+                System.IO.File.Move(strNewDBPath, wkDBstr)
             End If
             frmpayMent.ToolStripStatusLabelOp.Text = Nothing
             mdbOpt = True
@@ -422,7 +421,6 @@ Public Class FETCHCLS
                     If tdf.Name = tbName Then tbExist = True : Exit For
                 End If
             Next
-            tbExist = tbExist
         Catch ex As Exception
             Throw
         End Try
@@ -543,12 +541,10 @@ Public Class FETCHCLS
 
 
     Public Shared Function GetPassWord() As String
-        Dim wkPassW As String = Nothing
         Try
             ' Reads key PASS_WORD from section yubin of payment_sys.ini in the executable's
             ' folder.
-            wkPassW = IniFileRead("yubin", "PASS_WORD", "", filePathName(GetAppPath(), "payment_sys.ini"))
-            GetPassWord = wkPassW
+            Return IniFileRead("yubin", "PASS_WORD", "", filePathName(GetAppPath(), "payment_sys.ini"))
         Catch ex As Exception
             Throw
         End Try

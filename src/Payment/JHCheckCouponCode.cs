@@ -57,7 +57,7 @@ namespace payment
         private System.ComponentModel.IContainer components = null;
 
         private SimpleButton simpleButtonOK;
-        private SimpleButton simpleButtonCanael;
+        private SimpleButton simpleButtonCancel;
         private SimpleButton simpleButtonPoint;
         private SimpleButton simpleButton00;
         private SimpleButton simpleButton0;
@@ -776,18 +776,18 @@ namespace payment
                                         string cardcode = this.textEdit_couponCode.Text.Trim();
                                         string appid = SystemCommon.getStringSystemParam("CRMPAY_APPID");
                                         string appsecret = SystemCommon.getStringSystemParam("CRMPAY_APPSECERET");
-                                        string[] resulttesst = StringUtil.OrderAscii(new string[] { appid, appsecret, clientTime });
-                                        string sign = StringUtil.Sha1(resulttesst[0] + resulttesst[1] + resulttesst[2], Encoding.UTF8);
+                                        string[] sortedSignParts = StringUtil.OrderAscii(new string[] { appid, appsecret, clientTime });
+                                        string sign = StringUtil.Sha1(sortedSignParts[0] + sortedSignParts[1] + sortedSignParts[2], Encoding.UTF8);
                                         // fee is couponInterests, formatted as a double.
-                                        string chajson = "{\"cardCode\":" + JsonConvert.ToString(cardcode) + ",\"fee\":\"" + Convert.ToDouble(resultJDataObject["couponInterests"]).ToString()
+                                        string useCouponJson = "{\"cardCode\":" + JsonConvert.ToString(cardcode) + ",\"fee\":\"" + Convert.ToDouble(resultJDataObject["couponInterests"]).ToString()
                                             + "\",\"orderNum\":\"" + this.pay.orderId + "\",\"type\":\"2\""
                                             + ",\"storeId\":\"" + UserLoginModel.PRODUCT_STORE_ID + "\"}";
 
 
                                         string adress1 = SystemCommon.getStringSystemParam("CRMPAY_URL");
-                                        string result = RestClient.postForCrm(adress + "coupontoziyan/useCoupon", chajson);
+                                        string result = RestClient.postForCrm(adress + "coupontoziyan/useCoupon", useCouponJson);
 
-                                        logger.Info("异业券核销  请求地址：" + adress + "===" + chajson);
+                                        logger.Info("异业券核销  请求地址：" + adress + "===" + useCouponJson);
                                         logger.Info("异业券核销  请求数据：" + adress + "======异业券核销  返回数据：" + result);
 
                                         JObject resultJObject1 = (JObject)JsonConvert.DeserializeObject(result);
@@ -989,9 +989,9 @@ namespace payment
                             // A voucher worth more than the food total needs confirmation. For
                             // example, a 50 voucher on a 38 bill asks first, and Cancel returns
                             // with this dialog still open.
-                            if (Convert.ToDecimal(info.dealValue) > Convert.ToDecimal(pay.label4.Text.ToString()))
+                            if (Convert.ToDecimal(info.dealValue) > Convert.ToDecimal(pay.label4.Text))
                             {
-                                if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.OKCancel, "菜金额为：" + pay.label4.Text.ToString() +
+                                if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.OKCancel, "菜金额为：" + pay.label4.Text +
                                     "\n" + "券金额为：" + info.dealValue + "\n" + "券金额大于已购买菜品金额" + "\n" + "是否继续结账！") == DialogResult.Cancel)
                                 {
                                     return;
@@ -1115,9 +1115,9 @@ namespace payment
                 {
                     if (info.code == "0")
                     {
-                        if (Convert.ToDecimal(info.dealValue) > Convert.ToDecimal(pay.label4.Text.ToString()))
+                        if (Convert.ToDecimal(info.dealValue) > Convert.ToDecimal(pay.label4.Text))
                         {
-                            if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.OKCancel, "菜金额为：" + pay.label4.Text.ToString() +
+                            if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.OKCancel, "菜金额为：" + pay.label4.Text +
                                 "\n" + "券金额为：" + info.dealValue + "\n" + "券金额大于已购买菜品金额" + "\n" + "是否继续结账！") == DialogResult.Cancel)
                             {
                                 return;
@@ -1457,7 +1457,7 @@ namespace payment
             this.textEdit_couponCode.Text = "";
         }
 
-        private void simpleButtonCanael_Click(object sender, EventArgs e)
+        private void simpleButtonCancel_Click(object sender, EventArgs e)
         {
             this.Close();
         }
@@ -1536,7 +1536,7 @@ namespace payment
         private void InitializeComponent()
         {
             this.simpleButtonOK = new DevExpress.XtraEditors.SimpleButton();
-            this.simpleButtonCanael = new DevExpress.XtraEditors.SimpleButton();
+            this.simpleButtonCancel = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButtonPoint = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButton00 = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButton0 = new DevExpress.XtraEditors.SimpleButton();
@@ -1573,18 +1573,18 @@ namespace payment
             this.simpleButtonOK.Text = "立\r\n即\r\n验\r\n证";
             this.simpleButtonOK.Click += new System.EventHandler(this.simpleButtonOK_Click);
             // 
-            // simpleButtonCanael
+            // simpleButtonCancel
             // 
-            this.simpleButtonCanael.AllowFocus = false;
-            this.simpleButtonCanael.Appearance.Font = new System.Drawing.Font("微软雅黑", 16F, System.Drawing.FontStyle.Bold);
-            this.simpleButtonCanael.Appearance.Options.UseFont = true;
-            this.simpleButtonCanael.Location = new System.Drawing.Point(0, 375);
-            this.simpleButtonCanael.Margin = new System.Windows.Forms.Padding(0);
-            this.simpleButtonCanael.Name = "simpleButtonCanael";
-            this.simpleButtonCanael.Size = new System.Drawing.Size(264, 73);
-            this.simpleButtonCanael.TabIndex = 33;
-            this.simpleButtonCanael.Text = "返            回";
-            this.simpleButtonCanael.Click += new System.EventHandler(this.simpleButtonCanael_Click);
+            this.simpleButtonCancel.AllowFocus = false;
+            this.simpleButtonCancel.Appearance.Font = new System.Drawing.Font("微软雅黑", 16F, System.Drawing.FontStyle.Bold);
+            this.simpleButtonCancel.Appearance.Options.UseFont = true;
+            this.simpleButtonCancel.Location = new System.Drawing.Point(0, 375);
+            this.simpleButtonCancel.Margin = new System.Windows.Forms.Padding(0);
+            this.simpleButtonCancel.Name = "simpleButtonCancel";
+            this.simpleButtonCancel.Size = new System.Drawing.Size(264, 73);
+            this.simpleButtonCancel.TabIndex = 33;
+            this.simpleButtonCancel.Text = "返            回";
+            this.simpleButtonCancel.Click += new System.EventHandler(this.simpleButtonCancel_Click);
             // 
             // simpleButtonPoint
             // 
@@ -1833,7 +1833,7 @@ namespace payment
             this.ClientSize = new System.Drawing.Size(364, 448);
             this.Controls.Add(this.panel2);
             this.Controls.Add(this.simpleButtonOK);
-            this.Controls.Add(this.simpleButtonCanael);
+            this.Controls.Add(this.simpleButtonCancel);
             this.Controls.Add(this.simpleButtonPoint);
             this.Controls.Add(this.simpleButton00);
             this.Controls.Add(this.simpleButton0);

@@ -174,7 +174,7 @@ namespace payment
         public List<PosCommons.Model.ProductModel.SaleItem> winSaleItemList = new List<PosCommons.Model.ProductModel.SaleItem>();
         //初始化的时候加载ip
         string strEvaluatorIP = PosCommons.OperateIniFile.OperateIniFile.ReadIniData("Evaluator", "evaluatorIP", "", @".\pos.ini");
-        public int lisert = 0;
+        public int promoLineCount = 0;
 
         ModbusTcpNet busTcpClient = null;
 
@@ -187,8 +187,8 @@ namespace payment
         string networkStr = "";
 
         public string tempTxt1 = @"|233|TAG[12]";
-        public string tempTxt2 = @"|228|TAG[3C]";
-        public string tempTxt3 = "";
+        public string failLineTag = @"|228|TAG[3C]";
+        public string failMessage = "";
         public List<string> temporaryList = new List<string>();
 
 

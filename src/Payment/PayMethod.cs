@@ -50,7 +50,7 @@ namespace payment
         private SimpleButton simpleButtonPoint;
         private SimpleButton simpleButton00;
         private SimpleButton simpleButton0;
-        private SimpleButton simpleButtonCanael;
+        private SimpleButton simpleButtonCancel;
         private SimpleButton simpleButtonOK;
         private Label label3;
         private Label label_payMethod;
@@ -165,7 +165,7 @@ namespace payment
         public ReturnsPay returnsPay = new ReturnsPay(); //退款页面
 
         /// <summary>
-        /// Filled by getPoscCrrency before a card's currency is compared.
+        /// Filled by loadStoreCurrency before a card's currency is compared.
         /// </summary>
         public string currency = "";
 
@@ -292,7 +292,7 @@ namespace payment
         /// <summary>
         /// Returns Cancel to the caller without recording anything.
         /// </summary>
-        private void simpleButtonCanael_Click(object sender, System.EventArgs e)
+        private void simpleButtonCancel_Click(object sender, System.EventArgs e)
         {
             try
             {
@@ -334,7 +334,7 @@ namespace payment
 
                 // DYLK_PAY and ALIPAY_PAY lock the cancel key on Load, so their dialog still
                 // closes on every OK press; the others stay open on a refused entry.
-                if (!simpleButtonCanael.Enabled)
+                if (!simpleButtonCancel.Enabled)
                 {
                     DialogResult = DialogResult.OK;
                 }
@@ -2253,7 +2253,7 @@ namespace payment
                             }
                             // Fills currency from the store row. This has to run before the card's
                             // currency is compared.
-                            getPoscCrrency();
+                            loadStoreCurrency();
                             CardsParam cp = new CardsParam();
                             cp.cardId = textEdit_cardId.Text;
                             //查卡接口
@@ -2423,7 +2423,7 @@ namespace payment
                             // Splits the owner's still-to-pay text at the decimal point. The text
                             // must contain a '.', otherwise result[1] throws and the outer catch
                             // only logs it. Example: "12.37" splits into "12" and "37".
-                            String[] result = addPayItem.label_stillPay.Text.ToString().Split('.');
+                            String[] result = addPayItem.label_stillPay.Text.Split('.');
                             // The fraction part on its own as a decimal, so "37" becomes 0.37 and
                             // "00" becomes 0.00.
                             Decimal discountAmount = Convert.ToDecimal("0." + result[1]);
@@ -2633,12 +2633,12 @@ namespace payment
                             var detail = Convert.ToDouble(addPayItem.label4.Text); //本单应收金额
                             // The JSON is built by concatenation, with values inserted as they
                             // are. count is fixed at one coupon per call.
-                            string tnjKJson = "{\"couponCode\":\"" + couponCode + "\",\"ePoiId\":\"" + UserLoginModel.PRODUCT_STORE_ID + "\",\"count\":\"1\",\"eOrderId\":\"" + saleOrderId + "\"}";
+                            string consumeJson = "{\"couponCode\":\"" + couponCode + "\",\"ePoiId\":\"" + UserLoginModel.PRODUCT_STORE_ID + "\",\"count\":\"1\",\"eOrderId\":\"" + saleOrderId + "\"}";
                             string url = SystemCommon.getStringSystemParam("MTCOUPON_URL") + "mark/tuangou/coupon/couponConsume";
-                            string tnjKMsg = PosCommons.NetWork.RestClient.post(url, tnjKJson);
-                            logger.Info("MEITUAN_PAY 支付方式核销接口返回 "+tnjKMsg);
+                            string consumeReply = PosCommons.NetWork.RestClient.post(url, consumeJson);
+                            logger.Info("MEITUAN_PAY 支付方式核销接口返回 "+consumeReply);
                             Pay.CheckMeituanInfo ckMethod = new Pay.CheckMeituanInfo();
-                            ckMethod = PosCommons.NetWork.JsonTools.DeserializeObject<Pay.CheckMeituanInfo>(tnjKMsg);
+                            ckMethod = PosCommons.NetWork.JsonTools.DeserializeObject<Pay.CheckMeituanInfo>(consumeReply);
                             // A msg containing the network-error text counts as a failure before
                             // code is looked at. Nothing is recorded.
                             if (ckMethod.msg != null && ckMethod.msg.Contains("网络异常！"))
@@ -2756,23 +2756,23 @@ namespace payment
                             JObject jsonAll = new JObject();
                             jsonAll.Add("brandCode", SystemCommon.flCode);
                             jsonAll.Add("useModel", jsonObject);
-                            string tnjKJson = jsonAll.ToString(Newtonsoft.Json.Formatting.None);
+                            string consumeJson = jsonAll.ToString(Newtonsoft.Json.Formatting.None);
                             string url = SystemCommon.getStringSystemParam("MTCOUPON_URL") + "mark/alipayTG/certificationUses";
                             // Posted through AlipayPostRequest rather than the plain post used by
                             // the other branches.
-                            string tnjKMsg = PosCommons.NetWork.RestClient.AlipayPostRequest(url, tnjKJson);
-                            logger.Debug("ALIPAY_PAY 团购券核销接口返回 " + tnjKMsg);
+                            string consumeReply = PosCommons.NetWork.RestClient.AlipayPostRequest(url, consumeJson);
+                            logger.Debug("ALIPAY_PAY 团购券核销接口返回 " + consumeReply);
 
                             // Reply text containing the network-error marker is reported before
                             // any parsing, and nothing is recorded.
-                            if (tnjKMsg.Contains("网络异常"))
+                            if (consumeReply.Contains("网络异常"))
                             {
                                 TipsDialog.show("提示信息", "网络异常，请稍后再试！");
                                 TipsDialog.second = 3;
                                 TipsDialog.dialog.timer1.Enabled = true;
                                 return;
                             }
-                            JObject jsonResult = (JObject)JsonConvert.DeserializeObject(tnjKMsg);
+                            JObject jsonResult = (JObject)JsonConvert.DeserializeObject(consumeReply);
                             if (jsonResult == null)
                             {
                                 TipsDialog.show("提示信息", "网络异常，请稍后再试！");
@@ -3272,14 +3272,14 @@ namespace payment
         /// Sets currency from the store row. An empty CURRENCY gives "CNY". No row gives "", which
         /// only a card with an empty currency can match.
         /// </summary>
-        public void getPoscCrrency()
+        public void loadStoreCurrency()
         {
             DataBase dataBase = new DataBase();
             string sql = "SELECT * from PRODUCT_STORE where PRODUCT_STORE_ID= '" + (UserLoginModel.PRODUCT_STORE_ID ?? string.Empty).Replace("'", "''") + "' ";
-            List<Dictionary<String, Object>> payTypeList = dataBase.getDictionaryList(sql);
-            if (payTypeList.Count > 0)
+            List<Dictionary<String, Object>> storeRows = dataBase.getDictionaryList(sql);
+            if (storeRows.Count > 0)
             {
-               currency= PosCommons.CommonMethod.UtilValidate.isNotEmpty(payTypeList[0]["CURRENCY"]) ? payTypeList[0]["CURRENCY"].ToString() : "CNY";
+               currency= PosCommons.CommonMethod.UtilValidate.isNotEmpty(storeRows[0]["CURRENCY"]) ? storeRows[0]["CURRENCY"].ToString() : "CNY";
             }
             else
                 currency = "";
@@ -3425,14 +3425,14 @@ namespace payment
                     // For DYLK_PAY the cancel, backspace and clear keys are disabled, so the
                     // amount set by the caller cannot be edited or the dialog cancelled from its
                     // keypad.
-                    simpleButtonCanael.Enabled = false;
+                    simpleButtonCancel.Enabled = false;
                     simpleButtonBackSpace.Enabled = false;
                     simpleButtonClear.Enabled = false;
                 }
                 // ALIPAY_PAY locks the same keys.
                 if (!string.IsNullOrEmpty(payMethodTypeId) && payMethodTypeId.Equals("ALIPAY_PAY"))
                 {
-                    simpleButtonCanael.Enabled = false;
+                    simpleButtonCancel.Enabled = false;
                     simpleButtonBackSpace.Enabled = false;
                     simpleButtonClear.Enabled = false;
                 }
@@ -3603,7 +3603,7 @@ namespace payment
             this.simpleButtonPoint = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButton00 = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButton0 = new DevExpress.XtraEditors.SimpleButton();
-            this.simpleButtonCanael = new DevExpress.XtraEditors.SimpleButton();
+            this.simpleButtonCancel = new DevExpress.XtraEditors.SimpleButton();
             this.simpleButtonOK = new DevExpress.XtraEditors.SimpleButton();
             this.timer1 = new System.Windows.Forms.Timer(this.components);
             this.panel1.SuspendLayout();
@@ -4007,18 +4007,18 @@ namespace payment
             this.simpleButton0.Text = "0";
             this.simpleButton0.Click += new System.EventHandler(this.keyboardNumClick);
             // 
-            // simpleButtonCanael
+            // simpleButtonCancel
             // 
-            this.simpleButtonCanael.AllowFocus = false;
-            this.simpleButtonCanael.Appearance.Font = new System.Drawing.Font("微软雅黑", 16F, System.Drawing.FontStyle.Bold);
-            this.simpleButtonCanael.Appearance.Options.UseFont = true;
-            this.simpleButtonCanael.Location = new System.Drawing.Point(0, 403);
-            this.simpleButtonCanael.Margin = new System.Windows.Forms.Padding(0);
-            this.simpleButtonCanael.Name = "simpleButtonCanael";
-            this.simpleButtonCanael.Size = new System.Drawing.Size(246, 70);
-            this.simpleButtonCanael.TabIndex = 17;
-            this.simpleButtonCanael.Text = "返            回";
-            this.simpleButtonCanael.Click += new System.EventHandler(this.simpleButtonCanael_Click);
+            this.simpleButtonCancel.AllowFocus = false;
+            this.simpleButtonCancel.Appearance.Font = new System.Drawing.Font("微软雅黑", 16F, System.Drawing.FontStyle.Bold);
+            this.simpleButtonCancel.Appearance.Options.UseFont = true;
+            this.simpleButtonCancel.Location = new System.Drawing.Point(0, 403);
+            this.simpleButtonCancel.Margin = new System.Windows.Forms.Padding(0);
+            this.simpleButtonCancel.Name = "simpleButtonCancel";
+            this.simpleButtonCancel.Size = new System.Drawing.Size(246, 70);
+            this.simpleButtonCancel.TabIndex = 17;
+            this.simpleButtonCancel.Text = "返            回";
+            this.simpleButtonCancel.Click += new System.EventHandler(this.simpleButtonCancel_Click);
             // 
             // simpleButtonOK
             // 
@@ -4045,7 +4045,7 @@ namespace payment
             this.ClientSize = new System.Drawing.Size(339, 474);
             this.Controls.Add(this.label9);
             this.Controls.Add(this.panel2);
-            this.Controls.Add(this.simpleButtonCanael);
+            this.Controls.Add(this.simpleButtonCancel);
             this.Controls.Add(this.simpleButtonOK);
             this.Controls.Add(this.simpleButtonPoint);
             this.Controls.Add(this.simpleButton00);

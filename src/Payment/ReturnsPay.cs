@@ -138,7 +138,7 @@ namespace payment
         public string takeType = ""; //外卖
         public string pingJiaStatua = ""; //判断是否写好评，0：未打印，1：已打印
         string strEvaluatorIP = OperateIniFile.ReadIniData("Evaluator", "evaluatorIP", "", ".\\pos.ini");
-        public int lisert = 0;
+        public int promoLineCount = 0;
 
         #region 读写鸡维通串口相关
         HslCommunication.ModBus.ModbusTcpNet busTcpClient = null;
@@ -152,8 +152,8 @@ namespace payment
         private int orderSum = 0;//根据是否有退掉的订单给出不同的单号，-1作pass，0则正常生成，1作为后缀
         //新建订单
         public string tempTxt1 = "|233|TAG[12]";
-        public string tempTxt2 = "|228|TAG[3C]";
-        public string tempTxt3 = "";
+        public string failLineTag = "|228|TAG[3C]";
+        public string failMessage = "";
         #endregion
         //暂存临时单号，判断是否挂单
         public List<String> temporaryList = new List<string>();

@@ -198,7 +198,7 @@ namespace GarreMex.Payment
 
             if (command == ReturnCommand)
             {
-                args.Response = WaitForPaymentCallback(request["idpayment"]);
+                args.Response = WaitForPaymentCallback(request[IdPaymentParameterName]);
                 return;
             }
 
@@ -254,10 +254,10 @@ namespace GarreMex.Payment
 
 
             HttpResponse response = null;
-            var sa = request.FullRequestLine.Split('?');
-            var cmd = sa[0];
-            var sa2 = cmd.Split('/');
-            var providerCode = sa2.Last();
+            var pathAndQuery = request.FullRequestLine.Split('?');
+            var cmd = pathAndQuery[0];
+            var segments = cmd.Split('/');
+            var providerCode = segments.Last();
             var gateway = Gateways.FirstOrDefault(g => g.ProviderCode == providerCode);
             if (gateway != null)
             {
@@ -331,7 +331,7 @@ namespace GarreMex.Payment
             ctx =>
             {
                 System.Diagnostics.Trace.WriteLine($"payment started with id {ctx.ID}");
-                return prefix + realHost + "/" + ReturnCommand + "?idpayment=" + ctx.ID;
+                return prefix + realHost + "/" + ReturnCommand + "?" + IdPaymentParameterName + "=" + ctx.ID;
             },
             url =>
             {

@@ -9,7 +9,7 @@ namespace GarreMex.Payment
     /// </summary>
     public class SimulatedGateway : IGateway, IRefundGateway
     {
-        PaymentMethod[] m;
+        PaymentMethod[] paymentMethods;
 
         override public string ToString() => Name;
 
@@ -18,7 +18,7 @@ namespace GarreMex.Payment
         /// <summary>
         /// Built once on first use and then cached.
         /// </summary>
-        public PaymentMethod[] PaymentMethods => m ??= Enum.GetValues<PaymentMethod>().ToArray();
+        public PaymentMethod[] PaymentMethods => paymentMethods ??= Enum.GetValues<PaymentMethod>();
 
         public string Name => "Simulation";
 
@@ -77,7 +77,7 @@ namespace GarreMex.Payment
         {
             if (Enum.TryParse<TransactionState>(request.HeaderAction["State".ToLower()], out var state))
             {
-                var id = request.HeaderAction["idpayment"];
+                var id = request.HeaderAction[PaymentEngine.IdPaymentParameterName];
                 var amount = request.HeaderAction["amount"];
                 System.Diagnostics.Trace.WriteLine($"incoming simulated callback idpayment:{id} amount:{amount} {state} {request.FullRequestLine}");
 

@@ -94,12 +94,11 @@ namespace payment
                         #region 数据接收
                         itemList = ((OutRes)res).saleItemsOut;
                         List<SaleItem> itemsLis = new List<SaleItem>();
-                        List<PayItem> payJx = payList;
-                        // payJx is the same list object as payList, so this loop reorders payList
-                        // in place. Taking the item at i out and inserting it at 0 shifts the
-                        // earlier items up by one, so i + 1 still reaches an unseen item and each
-                        // entry is visited once. The listed methods end up at the front in reverse
-                        // of their first order: [CASH, CRMQUAN_PAY, INTEGRAL_PAY] becomes
+                        // This loop reorders payList in place. Taking the item at i out and
+                        // inserting it at 0 shifts the earlier items up by one, so i + 1 still
+                        // reaches an unseen item and each entry is visited once. The listed
+                        // methods end up at the front in reverse of their first order:
+                        // [CASH, CRMQUAN_PAY, INTEGRAL_PAY] becomes
                         // [INTEGRAL_PAY, CRMQUAN_PAY, CASH].
                         for (int i = 0; i < payList.Count; i++)
                         {
@@ -111,29 +110,26 @@ namespace payment
                                 payList[i].payMethodTypeId == "CRMYYQ")
                             {
                                 PayItem item = payList[i];
-                                payJx.Remove(item);
-                                payJx.Insert(0, item);
+                                payList.Remove(item);
+                                payList.Insert(0, item);
                             }
                         }
 
-                        List<PayItem> payJxs = payJx;
                         // This is the same in-place move for MOBILEPAYMENTS alone, so a mobile
                         // payment ends up first. The order matters twice below. The settlement
                         // loop works front to back and stops at the first failure, and the order
                         // flag is read from the first successful entry.
-                        for (int i = 0; i < payJx.Count; i++)
+                        for (int i = 0; i < payList.Count; i++)
                         {
-                            if (payJx[i].payMethodTypeId == "MOBILEPAYMENTS")
+                            if (payList[i].payMethodTypeId == "MOBILEPAYMENTS")
                             {
-                                PayItem item = payJx[i];
-                                payJxs.Remove(item);
-                                payJxs.Insert(0, item);
+                                PayItem item = payList[i];
+                                payList.Remove(item);
+                                payList.Insert(0, item);
                             }
                         }
 
-                        // payJxs is still payList, so this assignment keeps the same object. The
-                        // refresh makes the grid show the new order.
-                        payList = payJxs;
+                        // The refresh makes the grid show the new order.
                         gridControl1.RefreshDataSource();
 
                         // Only entries not yet marked successful are settled. Each failure below
@@ -187,25 +183,25 @@ namespace payment
                             {
                                 try
                                 {
-                                    Dictionary<string, string> duamap = new Dictionary<string, string>();
-                                    duamap.Add("memberCard", mpi.memberCard);
-                                    duamap.Add("payMent", mpi.maxAmount.ToString());
-                                    duamap.Add("shopCode", UserLoginModel.PRODUCT_STORE_ID);
-                                    duamap.Add("tradeId", "");
+                                    Dictionary<string, string> signFields = new Dictionary<string, string>();
+                                    signFields.Add("memberCard", mpi.memberCard);
+                                    signFields.Add("payMent", mpi.maxAmount.ToString());
+                                    signFields.Add("shopCode", UserLoginModel.PRODUCT_STORE_ID);
+                                    signFields.Add("tradeId", "");
                                     // The sign covers the same four fields that are sent in the
                                     // body, tradeId included even though it is empty.
-                                    string duaData = "memberCard=" + mpi.memberCard + "&payMent=" + mpi.maxAmount + "&shopCode=" + UserLoginModel.PRODUCT_STORE_ID + "&tradeId=" + "&sign=" + StringUtil.Sign(duamap);
+                                    string writeOffData = "memberCard=" + mpi.memberCard + "&payMent=" + mpi.maxAmount + "&shopCode=" + UserLoginModel.PRODUCT_STORE_ID + "&tradeId=" + "&sign=" + StringUtil.Sign(signFields);
 
-                                    logger.Info("支付码核销  请求数据：" + duaData);
+                                    logger.Info("支付码核销  请求数据：" + writeOffData);
                                     string crmUrl = SystemCommon.getStringSystemParam("CRM_PAYCODE_HX_RESTFUL_URL");
-                                    string duaRes = RestClient.post(crmUrl + "svvs/dalmedexApi/writeOffByEleCodeForDalmeDex", duaData);
-                                    logger.Info("支付码核销  返回数据：" + duaRes);
+                                    string writeOffReply = RestClient.post(crmUrl + "svvs/dalmedexApi/writeOffByEleCodeForDalmeDex", writeOffData);
+                                    logger.Info("支付码核销  返回数据：" + writeOffReply);
 
-                                    JObject json_OBJDua = (JObject)JsonConvert.DeserializeObject(duaRes);
+                                    JObject writeOffJson = (JObject)JsonConvert.DeserializeObject(writeOffReply);
 
                                     // A status of "1" means failure. Success needs code 200 and a
                                     // tradeId in result, which is stored as extPaymentId.
-                                    if (json_OBJDua["status"] != null && "1".Equals(json_OBJDua["status"].ToString()))
+                                    if (writeOffJson["status"] != null && "1".Equals(writeOffJson["status"].ToString()))
                                     {
                                         if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.AffirmCancel, "会员支付码 支付失败，请检查余额是否充足或核查网络状态！") == DialogResult.OK)
                                         {
@@ -214,17 +210,17 @@ namespace payment
                                         gridControl1.RefreshDataSource();
                                         return;
                                     }
-                                    else if (json_OBJDua["code"] != null && "200".Equals(json_OBJDua["code"].ToString()))
+                                    else if (writeOffJson["code"] != null && "200".Equals(writeOffJson["code"].ToString()))
                                     {
                                         mpi.statusId = "PMNT_RECEIVED";
-                                        JObject json_OBJDua_result = (JObject)JsonConvert.DeserializeObject(json_OBJDua["result"].ToString());
-                                        mpi.extPaymentId = json_OBJDua_result["tradeId"].ToString();
+                                        JObject writeOffResult = (JObject)JsonConvert.DeserializeObject(writeOffJson["result"].ToString());
+                                        mpi.extPaymentId = writeOffResult["tradeId"].ToString();
                                         mpi.isSuccess = true;
                                     }
                                     else
                                     {
-                                        logger.Info("支付码核销  restful exception:" + json_OBJDua["msg"].ToString());
-                                        if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.AffirmCancel, "会员支付码 支付失败，" + json_OBJDua["msg"].ToString()) == DialogResult.OK)
+                                        logger.Info("支付码核销  restful exception:" + writeOffJson["msg"].ToString());
+                                        if (NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.AffirmCancel, "会员支付码 支付失败，" + writeOffJson["msg"].ToString()) == DialogResult.OK)
                                         {
                                             mpi.isSuccess = false;
                                         }
@@ -900,19 +896,19 @@ namespace payment
                                     {
                                         if (listPromoMoney.Count > 0)
                                         {
-                                            if (itemList[i].singerRemarks != null && itemList[i].singerRemarks.Contains("YHCD") && lisert > 0)
+                                            if (itemList[i].singerRemarks != null && itemList[i].singerRemarks.Contains("YHCD") && promoLineCount > 0)
                                             {
                                                 if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y"))
                                                 {
                                                     List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                    int Pcounts = 0;
+                                                    int sharingCount = 0;
                                                     if (listSize != null && listSize.Count() > 0)
                                                     {
-                                                        Pcounts = listSize.Count();
+                                                        sharingCount = listSize.Count();
                                                     }
-                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                     {
-                                                        int num = Pcounts;
+                                                        int num = sharingCount;
                                                         if (num == 1)
                                                         {
                                                             // A line marked for sharing takes a share of the
@@ -921,7 +917,7 @@ namespace payment
                                                             // realPay / (sum of realPay over shared lines).
                                                             // Example: shared lines 30 and 20 with a discount of
                                                             // 5 give the first line 30 − 5 × 30 / 50 = 27.
-                                                            item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                            item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                             decimal? unitPrice = item.UNIT_PRICE;
                                                             // The next steps reduce the price to exactly two
                                                             // decimals by string handling. A whole number gets
@@ -935,44 +931,44 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         else if (num > 1 && (num - pIndex > 0))
                                                         {
-                                                            item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                            item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                             decimal? unitPrice = item.UNIT_PRICE;
                                                             if (!unitPrice.ToString().Contains("."))
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         else if (num > 1 && (num - pIndex == 0))
@@ -1002,20 +998,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         // pIndex is shared by the three copies of this
@@ -1042,60 +1038,60 @@ namespace payment
                                                 else if ((itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y")) && (itemList[i].isGift != null && !itemList[i].isGift.ToString().Contains("Y")))
                                                 {
                                                     List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                    int Pcounts = 0;
+                                                    int sharingCount = 0;
                                                     if (listSize != null && listSize.Count() > 0)
                                                     {
-                                                        Pcounts = listSize.Count();
+                                                        sharingCount = listSize.Count();
                                                     }
-                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                     {
-                                                        int num = Pcounts;
+                                                        int num = sharingCount;
                                                         if (num == 1)
                                                         {
-                                                            item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                            item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                             decimal? unitPrice = item.UNIT_PRICE;
                                                             if (!unitPrice.ToString().Contains("."))
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         else if (num > 1 && (num - pIndex > 0))
                                                         {
-                                                            item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                            item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                             decimal? unitPrice = item.UNIT_PRICE;
                                                             if (!unitPrice.ToString().Contains("."))
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         else if (num > 1 && (num - pIndex == 0))
@@ -1114,20 +1110,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         pIndex++;
@@ -1152,60 +1148,60 @@ namespace payment
                                             else if ((itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y")) && (itemList[i].isGift != null && !itemList[i].isGift.ToString().Contains("Y")))
                                             {
                                                 List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                int Pcounts = 0;
+                                                int sharingCount = 0;
                                                 if (listSize != null && listSize.Count() > 0)
                                                 {
-                                                    Pcounts = listSize.Count();
+                                                    sharingCount = listSize.Count();
                                                 }
-                                                if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                 {
-                                                    int num = Pcounts;
+                                                    int num = sharingCount;
                                                     if (num == 1)
                                                     {
-                                                        item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                        item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                         decimal? unitPrice = item.UNIT_PRICE;
                                                         if (!unitPrice.ToString().Contains("."))
                                                         {
                                                             item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                         }
-                                                        string startP = "";
-                                                        string endP = "";
+                                                        string wholePart = "";
+                                                        string fractionPart = "";
                                                         unitPrice = item.UNIT_PRICE;
-                                                        startP = unitPrice.ToString().Split('.')[0];
+                                                        wholePart = unitPrice.ToString().Split('.')[0];
                                                         unitPrice = item.UNIT_PRICE;
-                                                        endP = unitPrice.ToString().Split('.')[1];
-                                                        if (endP.Length < 2)
+                                                        fractionPart = unitPrice.ToString().Split('.')[1];
+                                                        if (fractionPart.Length < 2)
                                                         {
-                                                            endP = endP + "0";
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                            fractionPart = fractionPart + "0";
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                         }
                                                         else
                                                         {
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                         }
                                                     }
                                                     else if (num > 1 && (num - pIndex > 0))
                                                     {
-                                                        item.UNIT_PRICE = itemList[i].realPay - ((pFlag ? (orderPromoAmount) : orderPromoAmount) * itemList[i].realPay) / listSize.Sum(w => w.realPay);
+                                                        item.UNIT_PRICE = itemList[i].realPay - (orderPromoAmount * itemList[i].realPay) / listSize.Sum(w => w.realPay);
                                                         decimal? unitPrice = item.UNIT_PRICE;
                                                         if (!unitPrice.ToString().Contains("."))
                                                         {
                                                             item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                         }
-                                                        string startP = "";
-                                                        string endP = "";
+                                                        string wholePart = "";
+                                                        string fractionPart = "";
                                                         unitPrice = item.UNIT_PRICE;
-                                                        startP = unitPrice.ToString().Split('.')[0];
+                                                        wholePart = unitPrice.ToString().Split('.')[0];
                                                         unitPrice = item.UNIT_PRICE;
-                                                        endP = unitPrice.ToString().Split('.')[1];
-                                                        if (endP.Length < 2)
+                                                        fractionPart = unitPrice.ToString().Split('.')[1];
+                                                        if (fractionPart.Length < 2)
                                                         {
-                                                            endP = endP + "0";
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                            fractionPart = fractionPart + "0";
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                         }
                                                         else
                                                         {
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                         }
                                                     }
                                                     else if (num > 1 && (num - pIndex == 0))
@@ -1224,20 +1220,20 @@ namespace payment
                                                         {
                                                             item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                         }
-                                                        string startP = "";
-                                                        string endP = "";
+                                                        string wholePart = "";
+                                                        string fractionPart = "";
                                                         unitPrice = item.UNIT_PRICE;
-                                                        startP = unitPrice.ToString().Split('.')[0];
+                                                        wholePart = unitPrice.ToString().Split('.')[0];
                                                         unitPrice = item.UNIT_PRICE;
-                                                        endP = unitPrice.ToString().Split('.')[1];
-                                                        if (endP.Length < 2)
+                                                        fractionPart = unitPrice.ToString().Split('.')[1];
+                                                        if (fractionPart.Length < 2)
                                                         {
-                                                            endP = endP + "0";
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                            fractionPart = fractionPart + "0";
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                         }
                                                         else
                                                         {
-                                                            item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                            item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                         }
                                                     }
                                                     pIndex++;
@@ -1290,20 +1286,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
                                                         else if (productCntMoreZero > 1 && (productCntMoreZero - ordIdx) == 0)
@@ -1315,20 +1311,20 @@ namespace payment
                                                             {
                                                                 item.UNIT_PRICE = Convert.ToDecimal(unitPrice.ToString() + ".00");
                                                             }
-                                                            string startP = "";
-                                                            string endP = "";
+                                                            string wholePart = "";
+                                                            string fractionPart = "";
                                                             unitPrice = item.UNIT_PRICE;
-                                                            startP = unitPrice.ToString().Split('.')[0];
+                                                            wholePart = unitPrice.ToString().Split('.')[0];
                                                             unitPrice = item.UNIT_PRICE;
-                                                            endP = unitPrice.ToString().Split('.')[1];
-                                                            if (endP.Length < 2)
+                                                            fractionPart = unitPrice.ToString().Split('.')[1];
+                                                            if (fractionPart.Length < 2)
                                                             {
-                                                                endP = endP + "0";
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP);
+                                                                fractionPart = fractionPart + "0";
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart);
                                                             }
                                                             else
                                                             {
-                                                                item.UNIT_PRICE = decimal.Parse(startP + "." + endP.Substring(0, 2));
+                                                                item.UNIT_PRICE = decimal.Parse(wholePart + "." + fractionPart.Substring(0, 2));
                                                             }
                                                         }
 
@@ -1443,14 +1439,14 @@ namespace payment
                                                             // shared line, found through pFIdx, takes the
                                                             // remainder of the discount instead.
                                                             List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                            int Pcounts = 0;
+                                                            int sharingCount = 0;
                                                             if (listSize != null && listSize.Count() > 0)
                                                             {
-                                                                Pcounts = listSize.Count();
+                                                                sharingCount = listSize.Count();
                                                             }
-                                                            if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                            if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                             {
-                                                                int num = Pcounts;
+                                                                int num = sharingCount;
                                                                 if (num == 1)
                                                                 {
                                                                     //unitprice 为促销后的价格 实收金额  如果有单券需要处理
@@ -1497,14 +1493,14 @@ namespace payment
                                                         else
                                                         {
                                                             List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                            int Pcounts = 0;
+                                                            int sharingCount = 0;
                                                             if (listSize != null && listSize.Count() > 0)
                                                             {
-                                                                Pcounts = listSize.Count();
+                                                                sharingCount = listSize.Count();
                                                             }
-                                                            if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                            if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                             {
-                                                                int num = Pcounts;
+                                                                int num = sharingCount;
                                                                 if (num == 1)
                                                                 {
                                                                     item.ATTR_NAME1 = singlePay - item.UNIT_PRICE;//分摊的优惠金额 实收金额-促销后的金额
@@ -1564,14 +1560,14 @@ namespace payment
                                                 else
                                                 {
                                                     List<SaleItem> listSize = itemList.Where(p => p.promoSharing != null && p.promoSharing.Contains("Y")).ToList();
-                                                    int Pcounts = 0;
+                                                    int sharingCount = 0;
                                                     if (listSize != null && listSize.Count() > 0)
                                                     {
-                                                        Pcounts = listSize.Count();
+                                                        sharingCount = listSize.Count();
                                                     }
-                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && Pcounts > 0)
+                                                    if (itemList[i].promoSharing != null && itemList[i].promoSharing.Contains("Y") && sharingCount > 0)
                                                     {
-                                                        int num = Pcounts;
+                                                        int num = sharingCount;
                                                         if (num == 1)
                                                         {
                                                             item.ATTR_NAME1 = singlePay - item.UNIT_PRICE;//分摊的优惠金额 实收金额-促销后的金额
@@ -2465,7 +2461,7 @@ namespace payment
                                 else
                                 {
                                     getLog();
-                                    if (LookMessageDialogs.showDialog("提示消息", LookMessageDialogs.LookMessageDialogsStyle.Affirm, tempTxt3 + "！") == DialogResult.OK)
+                                    if (LookMessageDialogs.showDialog("提示消息", LookMessageDialogs.LookMessageDialogsStyle.Affirm, failMessage + "！") == DialogResult.OK)
                                     {
                                         if (temporaryList.Count > 0)
                                         {
@@ -3099,7 +3095,7 @@ namespace payment
                             ret.POSTING_DATE = postingDate;
                             // BOM_AMOUNT and PRODUCT_PROMO_ID come from the stored order line with
                             // the returned item's line number and product.
-                            OrderItemModel baseLine = lisItem.FirstOrDefault(l => Convert.ToString(l.ORDER_ITEM_SEQ_ID) == Convert.ToString(returnItemList[i].orderLineNo) && l.PRODUCT_ID == returnItemList[i].productId) ?? lisItem[i];
+                            OrderItemModel baseLine = lisItem.FirstOrDefault(l => l.ORDER_ITEM_SEQ_ID == returnItemList[i].orderLineNo && l.PRODUCT_ID == returnItemList[i].productId) ?? lisItem[i];
                             ret.BOM_AMOUNT = baseLine.BASE_PRICE;
                             ret.PRODUCT_PROMO_ID = baseLine.PROMO_ID;
                             ret.PRODUCT_ID = returnItemList[i].productId;
@@ -3210,8 +3206,8 @@ namespace payment
                         if (flag != null && flag.flag == "S")
                         {
 
-                            string wedurl = "";
-                            string weddate = "";
+                            string reserveFlag = "";
+                            string planDate = "";
                             // ATTR_NAME1 "3" was written by the sale path for a reservation. The
                             // reservation is set to DOC_STATUS 2, and its planned pickup date goes
                             // on the slip. The return is already saved, so a failed update stops
@@ -3229,7 +3225,7 @@ namespace payment
                                     return;
                                 }
 
-                                wedurl = "yes";
+                                reserveFlag = "yes";
                                 string sqlDate = "SELECT * FROM RESERVE_ORDER_HEADER WHERE DOC_ID=@orderId ";
 
                                 List<ReserveOrderHeaderModel> listRec = new List<ReserveOrderHeaderModel>();
@@ -3241,7 +3237,7 @@ namespace payment
                                     NewMessageDialog.showDialog("提示信息", NewMessageDialog.MessageDialogStyle.Affirm, "该预定订单未查询到！");
                                     return;
                                 }
-                                weddate = listRec.FirstOrDefault<ReserveOrderHeaderModel>().PLAN_PICKUP_DATE.Value.ToString("yyyy-MM-dd");
+                                planDate = listRec.FirstOrDefault<ReserveOrderHeaderModel>().PLAN_PICKUP_DATE.Value.ToString("yyyy-MM-dd");
 
                             }
                             //扣除二维码兑换资格
@@ -3294,13 +3290,13 @@ namespace payment
                                         {
                                             // The printed amount is shouldPay negated, e.g. 23.5
                                             // becomes "-23.50".
-                                            PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                                weddate, serialNum);
+                                            PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                                planDate, serialNum);
                                         }
                                         else
                                         {
-                                            bodyStr2 = PrintTicket.returnPrintTemp(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                               weddate);
+                                            bodyStr2 = PrintTicket.returnPrintTemp(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                               planDate);
                                             if (!string.IsNullOrEmpty(bodyStr2))
                                             {
                                                 object obj;
@@ -3311,17 +3307,16 @@ namespace payment
                                     }
                                     else if (printPapearType.Equals("1"))
                                     {
-                                        PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                           weddate, serialNum);
+                                        PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                           planDate, serialNum);
                                     }
                                     else if (printPapearType.Equals("3"))
                                     {
-                                        PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                          weddate, serialNum);
+                                        PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                          planDate, serialNum);
                                     }
                                     //返回主页面
-                                    object oo;
-                                    DllInvoke.Invoke("Return.dll", "Return.Run", "paymentToReturn", new object[] { ((OutResReturn)reRes).home }, out oo);
+                                    DllInvoke.Invoke("Return.dll", "Return.Run", "paymentToReturn", new object[] { ((OutResReturn)reRes).home }, out _);
                                     this.Close();
                                     FlushMemory();
                                     return;
@@ -3341,13 +3336,13 @@ namespace payment
                             {
                                 if (scPrintName.Contains("58mm Series Printer"))
                                 {
-                                    PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                           weddate, serialNum);
+                                    PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                           planDate, serialNum);
                                 }
                                 else
                                 {
-                                    bodyStr2 = PrintTicket.returnPrintTemp(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                       weddate);
+                                    bodyStr2 = PrintTicket.returnPrintTemp(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                       planDate);
                                     if (!string.IsNullOrEmpty(bodyStr2))
                                     {
                                         object obj;
@@ -3358,13 +3353,13 @@ namespace payment
                             }
                             else if (printPapearType.Equals("1"))
                             {
-                                PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                           weddate, serialNum);
+                                PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                           planDate, serialNum);
                             }
                             else if (printPapearType.Equals("3"))
                             {
-                                PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, wedurl,
-                                           weddate, serialNum);
+                                PrintTicket.returnPrint(partId, returnItemList, (Convert.ToDouble(((OutResReturn)reRes).shouldPay) * -1).ToString("F2"), "0.00", label_paid.Text, label1_change.Text, payList, salereturnCode, "13000000000", null, reserveFlag,
+                                           planDate, serialNum);
                             }
                             //返回主页面
                             object homeObj;

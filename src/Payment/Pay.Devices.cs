@@ -83,16 +83,16 @@ namespace payment
                         // A line is kept only if its time field is between now and now plus 10
                         // seconds, both ends included. For example, at 14:05:00 a line stamped
                         // 14:05:08 is kept and one stamped 14:04:59 is not.
-                        string dtime = dt.ToLongTimeString().ToString();//现在的时间
-                        TimeSpan ts = TimeSpan.Parse(dtime.ToString());
-                        ts = ts.Add(TimeSpan.FromSeconds(Convert.ToDouble(10)));
+                        string dtime = dt.ToLongTimeString();//现在的时间
+                        TimeSpan ts = TimeSpan.Parse(dtime);
+                        ts = ts.Add(TimeSpan.FromSeconds(10));
                         // Lines are expected as "date|time|..." with the time in the second field.
                         // A line with no '|' or an unparsable time throws and ends in the catch
                         // below.
-                        string[] item = temporaryList2[l].ToString().Split('|');
-                        if (TimeSpan.Parse(dtime) <= TimeSpan.Parse(item[1].ToString()))//过滤大于或等于当前时间的记录
+                        string[] item = temporaryList2[l].Split('|');
+                        if (TimeSpan.Parse(dtime) <= TimeSpan.Parse(item[1]))//过滤大于或等于当前时间的记录
                         {
-                            if (TimeSpan.Parse(item[1].ToString()) <= TimeSpan.Parse(ts.ToString()))//过滤小于10秒的记录
+                            if (TimeSpan.Parse(item[1]) <= ts)//过滤小于10秒的记录
                             {
                                 temporaryList.Add(temporaryList2[l]);
                             }
@@ -105,11 +105,11 @@ namespace payment
                         for (int m = 0; m < temporaryList.Count(); m++)
                         {
                             //判断DataText是成功还是失败的文本
-                            if (temporaryList[m].ToString().Contains(tempTxt2))
+                            if (temporaryList[m].Contains(failLineTag))
                             {
-                                // Each matching line overwrites tempTxt3, so the last match in
+                                // Each matching line overwrites failMessage, so the last match in
                                 // list order is the one shown.
-                                string[] item = temporaryList[m].ToString().Split('|');
+                                string[] item = temporaryList[m].Split('|');
                                 string datetime = "";
                                 string time = "";
                                 string Retrieval = "";
@@ -124,7 +124,7 @@ namespace payment
                                 {
                                     Fail = tempFail[1].Trim();
                                 }
-                                tempTxt3 = "支付失败时间：" + datetime + " " + time + "支付原因：" + Fail;
+                                failMessage = "支付失败时间：" + datetime + " " + time + "支付原因：" + Fail;
                             }
                         }
                     }
@@ -132,7 +132,7 @@ namespace payment
                     {
                         // When nothing falls in the 10-second window, a fixed generic failure text
                         // is shown instead.
-                        tempTxt3 = "   移动支付失败   ";
+                        failMessage = "   移动支付失败   ";
                     }
                 }
                 catch (Exception ex)
@@ -192,20 +192,20 @@ namespace payment
         {
             // The argument is expected as "number-portName", for example "3-COM4". That example
             // opens COM4 and sends MSG "080203".
-            string stteTemp = (string)obj;
-            string attr4 = "";
+            string portSpec = (string)obj;
+            string portName = "";
             string comNumber = "";
             // Fewer than two parts makes str[1] throw before the try block, so the exception
             // reaches the caller.
-            string[] str = stteTemp.Split(new string[] { "-" }, StringSplitOptions.RemoveEmptyEntries);
+            string[] str = portSpec.Split(new string[] { "-" }, StringSplitOptions.RemoveEmptyEntries);
             foreach (string s in str)
             {
                 comNumber = str[0];
-                attr4 = str[1];
+                portName = str[1];
             }
             // The port is fixed at 9600 baud, 8 data bits, no parity and one stop bit. The device
             // must use the same settings.
-            SerialPort serialPort = new SerialPort(attr4, 9600);
+            SerialPort serialPort = new SerialPort(portName, 9600);
             serialPort.Parity = Parity.None;
             serialPort.DataBits = 8;
             serialPort.StopBits = StopBits.One;

@@ -597,7 +597,7 @@ namespace payment
         public void getLog()
         {
             // Reads the payment component's log under DLLS in the working directory. Nothing
-            // happens when the file is absent, and tempTxt3 keeps its previous value.
+            // happens when the file is absent, and failMessage keeps its previous value.
             string path = Environment.CurrentDirectory + "\\DLLS\\log.txt";
             if (System.IO.File.Exists(path))
             {
@@ -635,15 +635,15 @@ namespace payment
                         // Keeps lines whose second '|' field, parsed as a time of day, falls
                         // between now and now plus 10 seconds. For example, at 14:05:00 it keeps
                         // 14:05:00 through 14:05:10.
-                        string currentTime = timeNow.ToLongTimeString().ToString();
-                        TimeSpan tsNew = TimeSpan.Parse(currentTime.ToString());//字符串转时间
+                        string currentTime = timeNow.ToLongTimeString();
+                        TimeSpan tsNew = TimeSpan.Parse(currentTime);//字符串转时间
                         tsNew = tsNew.Add(TimeSpan.FromSeconds(10));
-                        string[] lastTime = logsList[i].ToString().Split('|');
+                        string[] lastTime = logsList[i].Split('|');
                         // A line without a '|' or with an unparsable time field throws, and the
                         // error is shown through the catch below.
-                        if (TimeSpan.Parse(currentTime) <= TimeSpan.Parse(lastTime[1].ToString()))
+                        if (TimeSpan.Parse(currentTime) <= TimeSpan.Parse(lastTime[1]))
                         {
-                            if (TimeSpan.Parse(lastTime[1].ToString()) <= TimeSpan.Parse(tsNew.ToString()))
+                            if (TimeSpan.Parse(lastTime[1]) <= tsNew)
                             {
                                 // temporaryList is a field and is not cleared here, so matches
                                 // from earlier calls are kept.
@@ -655,33 +655,33 @@ namespace payment
                     {
                         for (int i = 0; i < temporaryList.Count(); i++)
                         {
-                            // Only lines that contain tempTxt2 are used, and the last such line
-                            // sets tempTxt3.
-                            if (temporaryList[i].ToString().Contains(tempTxt2))
+                            // Only lines that contain failLineTag are used, and the last such line
+                            // sets failMessage.
+                            if (temporaryList[i].Contains(failLineTag))
                             {
-                                string[] kLog = temporaryList[i].ToString().Split('|');
-                                string a = "";
-                                string b = "";
-                                string c = "";
-                                string e = "";
-                                a = kLog[0];
-                                b = kLog[1];
-                                c = kLog[2];
+                                string[] item = temporaryList[i].Split('|');
+                                string datetime = "";
+                                string time = "";
+                                string retrieval = "";
+                                string fail = "";
+                                datetime = item[0];
+                                time = item[1];
+                                retrieval = item[2];
                                 // The reason is whatever follows "STR_IN :"; it is empty when the
                                 // marker is missing.
-                                string[] dStr = temporaryList[i].Split(new string[] { "STR_IN :" }, StringSplitOptions.None);
-                                if (dStr.Length > 1)
+                                string[] failParts = temporaryList[i].Split(new string[] { "STR_IN :" }, StringSplitOptions.None);
+                                if (failParts.Length > 1)
                                 {
-                                    e = dStr[1].Trim();
+                                    fail = failParts[1].Trim();
                                 }
-                                tempTxt3 = "支付失败时间：" + a + " " + b + "支付原因：" + e;
+                                failMessage = "支付失败时间：" + datetime + " " + time + "支付原因：" + fail;
                             }
                         }
                     }
                     else
                     {
                         // Generic failure text, used when no log line fell inside the time window.
-                        tempTxt3 = "   移动支付退款失败   ";
+                        failMessage = "   移动支付退款失败   ";
                     }
                 }
                 catch (Exception ex)

@@ -23,12 +23,12 @@ Module COMMONMDL
 
     Public Declare Function GetSystemMenu Lib "user32.dll" _
        (ByVal hwnd As IntPtr, _
-        ByVal bRevert As Long) As IntPtr
+        ByVal bRevert As Integer) As IntPtr
 
     Public Declare Function RemoveMenu Lib "user32.dll" _
        (ByVal hMenu As IntPtr, _
-        ByVal nPosition As Long, _
-        ByVal wFlags As Long) As Long
+        ByVal nPosition As Integer, _
+        ByVal wFlags As Integer) As Integer
 
 
     ''' <summary>
@@ -684,7 +684,7 @@ errLog_Write_Err:
         Try
             If objFSO.FileExists(csvFilePath) = True Then
                 objTextS = objFSO.OpenTextFile(csvFilePath, IOMode.ForReading)
-                Do While objTextS.AtEndOfLine <> True
+                Do While objTextS.AtEndOfStream <> True
                     strRead = objTextS.ReadLine
 
                     ' Quotes are removed before splitting, so a comma inside a quoted field counts

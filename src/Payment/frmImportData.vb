@@ -11,6 +11,7 @@ Public Class frmImportData
     Private toolStripItemDel As New ToolStripButton
     Private toolStripSep As New ToolStripSeparator
     Private toolStripItemEnd As New ToolStripButton
+    Private ToolTip_text As New ToolTip
 
     Private Sub frmImportData_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
@@ -76,7 +77,6 @@ Public Class frmImportData
                                 ' テクストボックスへの表示
                                 txtCsv.Text = csvPathName
                                 ' ツールチップヒント
-                                Dim ToolTip_text As New ToolTip
                                 ToolTip_text.SetToolTip(txtCsv, csvPathName)
                                 ' アップデートボタン使用可
                                 toolStripItemUpd.Enabled = True
@@ -162,7 +162,11 @@ Public Class frmImportData
         strSQL = strSQL & "'" & Replace(csvArray(i, Me.cmb依頼人.SelectedIndex), "'", "''") & "',"
         ' Kana is converted to katakana before storing. Single quotes are doubled so the value
         ' stays inside its SQL string literal.
-        strSQL = strSQL & "'" & Replace(spaceSet(StrConv(csvArray(i, Me.cmbフリガナ.SelectedIndex - 1), VbStrConv.Katakana, 0)), "'", "''") & "',"
+        If Me.cmbフリガナ.Text = "--" Then
+            strSQL = strSQL & "' ',"
+        Else
+            strSQL = strSQL & "'" & Replace(spaceSet(StrConv(csvArray(i, Me.cmbフリガナ.SelectedIndex - 1), VbStrConv.Katakana, 0)), "'", "''") & "',"
+        End If
         ' 敬称
         strSQL = strSQL & "' ',"
         ' 郵便番号
@@ -197,7 +201,7 @@ Public Class frmImportData
         If IsNumeric(csvArray(i, Me.cmb金額.SelectedIndex)) Then
             ' The amount goes in unquoted as a number. A value IsNumeric rejects is written as 0,
             ' so the statement never carries raw text here.
-            strSQL = strSQL & csvArray(i, Me.cmb金額.SelectedIndex) & ","
+            strSQL = strSQL & CDec(csvArray(i, Me.cmb金額.SelectedIndex)).ToString(System.Globalization.CultureInfo.InvariantCulture) & ","
         Else
             strSQL = strSQL & CStr(0) & ","
         End If
@@ -251,6 +255,8 @@ Public Class frmImportData
         Catch ex As Exception
             ' Rethrown so the caller's errProc handles dialog errors.
             Throw
+        Finally
+            ofd.Dispose()
         End Try
         ' ファイル名を返す
         Return fileName
@@ -491,10 +497,10 @@ Public Class frmImportData
         ' every row rather than stopping at the first one.
         numCheck = True
         Try
-            ' With chkSkip set, row 0 is not checked. Example: rows 0 to 3 with skip checks only
-            ' rows 1, 2 and 3.
+            ' With chkSkip set, csvDataGet has already dropped the header, so every row from
+            ' the first one is checked.
             If Me.chkSkip.Checked = True Then
-                rowNo = 1
+                rowNo = LBound(csvArray, 1)
             End If
             For i = rowNo To UBound(csvArray, 1)
                 If Not IsNumeric(csvArray(i, Me.cmb金額.SelectedIndex)) Then

@@ -232,6 +232,7 @@ Public Class frmLabelPrint
             Next
             Cursor.Current = Cursors.Default
             startIc = 0
+            printIc = False
             Call toolBarClr()
             Cursor.Current = Cursors.Default
             ' Running past the last record also ends the job.
@@ -355,6 +356,7 @@ Public Class frmLabelPrint
             Next
             Cursor.Current = Cursors.Default
             startIc2 = 0
+            printIc2 = False
             Call toolBarClr()
             Cursor.Current = Cursors.Default
             Return False
@@ -370,13 +372,16 @@ Public Class frmLabelPrint
         Try
             ' A new PrintDocument per print means the PrintPage handler added below is attached
             ' only once per document.
+            If prtView IsNot Nothing Then prtView.Dispose()
+            If prtDoc IsNot Nothing Then prtDoc.Dispose()
+            If prtFont IsNot Nothing Then prtFont.Dispose()
             prtDoc = New PrintDocument() 'PrintDocumentオブジェクト作成
 
-            Dim prtPaper As New PaperSize()    '用紙サイズオブジェクト
+            Dim prtPaper As PaperSize = Nothing    '用紙サイズオブジェクト
             With prtDoc.PrinterSettings
                 For Each PS As Object In .PaperSizes    'PaperSizeCollectionコレクションのすべてのPaperSizeを順にPSに取得
                     ' The first paper size whose name contains A4 is used; if none matches, the
-                    ' PaperSize created above is assigned unchanged.
+                    ' printer's default size is kept.
                     If PS.PaperName Like "*A4*" Then '用紙名が"*A4*"に一致した場合
                         prtPaper = PS  'その用紙を採用
                         Exit For
@@ -384,7 +389,7 @@ Public Class frmLabelPrint
                 Next PS
             End With
 
-            prtDoc.DefaultPageSettings.PaperSize = prtPaper
+            If prtPaper IsNot Nothing Then prtDoc.DefaultPageSettings.PaperSize = prtPaper
 
             ' prtProc and prtLine measure rows with this font, so it must exist before the first
             ' PrintPage.

@@ -153,6 +153,12 @@ Public Class frmZipSearch
 
     End Sub
 
+    Private Sub listCho_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles listCho.SelectedIndexChanged
+        ' Once a code is shown, a town changed by keyboard or by another prefecture or city
+        ' gets its own code. (Mono raises this after Click, also for the same town.)
+        If cmdOk.Enabled Then listCho_Click(sender, e)
+    End Sub
+
     Private Sub listCho_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles listCho.Click
 
         Dim ary As New ArrayList

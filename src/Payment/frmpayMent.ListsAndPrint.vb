@@ -189,9 +189,12 @@ Partial Public Class frmpayMent
         Try
             ' A new document per call means the PrintPage handler added below is attached only
             ' once to it.
+            If prtView IsNot Nothing Then prtView.Dispose()
+            If prtDoc IsNot Nothing Then prtDoc.Dispose()
+            If prtFont IsNot Nothing Then prtFont.Dispose()
             prtDoc = New Printing.PrintDocument
-            ' If no paper name contains B4, this default-constructed size is what gets assigned.
-            Dim ps As PaperSize = New PaperSize
+            ' If no paper name contains B4, ps stays Nothing and the printer's default size is kept.
+            Dim ps As PaperSize = Nothing
             With prtDoc.PrinterSettings
                 Dim pSize As Object
                 For Each pSize In .PaperSizes
@@ -205,7 +208,7 @@ Partial Public Class frmpayMent
             End With
             'プリンタデフォルト設定を使用
 
-            prtDoc.DefaultPageSettings.PaperSize = ps
+            If ps IsNot Nothing Then prtDoc.DefaultPageSettings.PaperSize = ps
 
             '　印刷フォントの設定
             prtFont = New Font("ＭＳ Ｐゴシック", 12)

@@ -16,6 +16,7 @@ Partial Public Class frmpayMent
     ''' </summary>
     Private Sub objEnabled()
         Try
+            toolStripDel.Enabled = False
             If yubinTab.SelectedIndex = 0 Then
                 toolStripItemSave.Enabled = True
                 toolStripItemSearch.Enabled = False

@@ -201,8 +201,8 @@ Partial Public Class frmpayMent
         Dim 差出人名 As String = Nothing
 
         Try
-            ' 0 is the entry tab, 1 shows the sender settings from the ini file, 2 and 3 show
-            ' payer data, and any other index shows the history.
+            ' 0 is the entry tab, 1 shows the sender settings from the ini file, 2 shows payer
+            ' data, 3 shows the summary list, and any other index shows the history.
             Select Case yubinTab.SelectedIndex
                 Case 0
                     With Me.txt依頼人名
@@ -239,8 +239,13 @@ Partial Public Class frmpayMent
                     Me.txtName.Text = 差出人名
 
 
-                Case 2, 3
+                Case 2
                     If Not 依頼dataDisp() Then
+                        errProc("frmpayMent-yubinTab_Click", "データ再表示に失敗しました")
+
+                    End If
+                Case 3
+                    If Not 一覧表dataDisp() Then
                         errProc("frmpayMent-yubinTab_Click", "データ再表示に失敗しました")
 
                     End If

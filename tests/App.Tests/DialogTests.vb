@@ -247,7 +247,7 @@ Public Class DialogTests
     End Function
 
     ''' <summary>インポート画面で CSV を選び、列を対応付け、プレビューの行の色を colors に入れてからインポートする。</summary>
-    Private Function Import(ByVal file As String, ByRef colors As String()) As String()
+    Private Function Import(ByVal file As String, ByRef colors As String(), Optional ByVal kana As Integer = 2) As String()
         Dim previewColors As String() = Nothing
         Dim msgs = D.Open(Of frmImportData)(P.Press("btnImp_Click"),
                                             Sub(w)
@@ -256,7 +256,7 @@ Public Class DialogTests
                                                 w.cmdImp.PerformClick()
                                                 If w.txtCsv.Text <> "" Then
                                                     w.chkSkip.Checked = True
-                                                    w.cmbフリガナ.SelectedIndex = 2 : w.cmb郵便番号.SelectedIndex = 3 : w.cmb住所１.SelectedIndex = 4
+                                                    w.cmbフリガナ.SelectedIndex = kana : w.cmb郵便番号.SelectedIndex = 3 : w.cmb住所１.SelectedIndex = 4
                                                     w.cmb住所２.SelectedIndex = 5 : w.cmb電話番号.SelectedIndex = 6 : w.cmb金額.SelectedIndex = 6
                                                     w.tabPage.SelectedIndex = 1
                                                     Program.Handler(w, "tabPage_Click")
@@ -290,9 +290,25 @@ Public Class DialogTests
         Assert.Equal("金額に非数値タイプが存在する為インポートできません", msgs.Last())
         Assert.Empty(Names())
 
+        ' 見出しを飛ばしても最初のデータ行の金額を調べる
+        msgs = Import(Csv("bad-first-amount.csv", Head, "鈴木一郎,すずきいちろう,5300001,大阪府大阪市北区,梅田,06-0000-0000,千円", "山田太郎,やまだたろう,1000005,東京都千代田区,丸の内,03-1234-5678,1200"), colors)
+        Assert.Equal("金額に非数値タイプが存在する為インポートできません", msgs.Last())
+        Assert.Empty(Names())
+
+        ' 空行のあとの列の足りない行も見つける
+        msgs = Import(Csv("blank-line.csv", Head, "山田太郎,やまだたろう,1000005,東京都千代田区,丸の内,03-1234-5678,1200", "", "鈴木一郎,すずきいちろう"), colors)
+        Assert.EndsWith("のファイル構造が不正です、csvファイルを開いて確認して下さい。", msgs.Single())
+
         msgs = Import(Csv("good.csv", Head, "山田太郎,やまだたろう,1000005,東京都千代田区,丸の内,03-1234-5678,1200", "鈴木一郎,すずきいちろう,5300001,大阪府大阪市北区,梅田,06-0000-0000,3000"), colors)
         Assert.Equal("データインポート完了しました。", msgs.Last())
         Assert.Equal({"山田太郎 ヤマダタロウ 1200", "鈴木一郎 スズキイチロウ 3000"}, Names())
+
+        ' フリガナを対応付けず (--)、金額に円記号 (Shift_JIS の 81 8F、Mono では書けない) が付いていても取り込む
+        Dim sjis = Text.Encoding.GetEncoding(932), noKana = IO.Path.Combine(IO.Path.GetTempPath(), "no-kana.csv")
+        IO.File.WriteAllBytes(noKana, sjis.GetBytes(Head & vbLf & "後藤三郎,ごとうさぶろう,5420076,大阪府大阪市中央区,難波,06-0000-0000,").Concat({&H81, &H8F}).Concat(sjis.GetBytes("2500" & vbLf)).ToArray())
+        msgs = Import(noKana, colors, 0)
+        Assert.Equal("データインポート完了しました。", msgs.Last())
+        Assert.Equal("後藤三郎   2500", Names().Last())
     End Sub
 
     <Fact>
@@ -314,6 +330,15 @@ Public Class DialogTests
             End If
         Next
         P.SelectTab(0)
+        ' 町を選んだあと都道府県を変えると、書き込む郵便番号は新しく表示された町のもの
+        D.Open(Of frmZipSearch)(P.Press("btnSearch_Click"),
+                                Sub(w)
+                                    w.cmbKen.SelectedItem = "東京都" : w.cmbShi.SelectedItem = "千代田区" : w.listCho.SelectedItem = "丸の内"
+                                    Program.Handler(w, "listCho_Click")
+                                    w.cmbKen.SelectedItem = "大阪府"
+                                    w.cmdOk.PerformClick()
+                                End Sub)
+        Assert.Equal({"5420076", "大阪府大阪市中央区", "難波"}, P.Run(Function() New String() {F.txt郵便番号.Text, F.txt住所１.Text, F.txt住所２.Text}))
     End Sub
 
     ''' <summary>バックアップ画面で保存先を選び (選択画面の代わりに入力し)、上書きの指定をしてコピーする。</summary>

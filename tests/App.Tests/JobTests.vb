@@ -173,6 +173,12 @@ Public Class JobTests
         Dim names = P.Names(F.kanriView)
         Assert.Equal(names.Distinct().ToArray(), names)
         Assert.Contains("鈴木一郎", names)
+        ' 該当のない都道府県でタブを開き直すと、一覧表も空になる
+        P.SelectTab(2)
+        P.Run(Sub() F.cmbKen.SelectedItem = "北海道")
+        P.SelectTab(3)
+        Assert.Empty(P.Names(F.kanriView))
+        P.Run(Sub() F.cmbKen.SelectedItem = "全て")
 
         P.SelectTab(2)
         Dim index = Array.IndexOf(P.Names(F.yubinView), "佐藤花子")

@@ -492,17 +492,13 @@ Public Class frmImportData
     ''' <param name="csvArray">csvデータ</param>
     Private Function numCheck(ByRef csvArray(,) As String) As Boolean
         Dim i As Long = 0
-        Dim rowNo As Long = 0
         ' The result starts True and is set False by any non-numeric amount. The loop still scans
         ' every row rather than stopping at the first one.
         numCheck = True
         Try
             ' With chkSkip set, csvDataGet has already dropped the header, so every row from
             ' the first one is checked.
-            If Me.chkSkip.Checked = True Then
-                rowNo = LBound(csvArray, 1)
-            End If
-            For i = rowNo To UBound(csvArray, 1)
+            For i = LBound(csvArray, 1) To UBound(csvArray, 1)
                 If Not IsNumeric(csvArray(i, Me.cmb金額.SelectedIndex)) Then
                     numCheck = False
                 End If

@@ -34,11 +34,15 @@ Public Class Program
             Thread.Sleep(200)
             If Application.OpenForms.Count > 0 Then Form = TryCast(Application.OpenForms(0), frmpayMent)
         Loop
-        Run(Sub()
-                Dim t As New Windows.Forms.Timer With {.Interval = 200}
-                AddHandler t.Tick, AddressOf AnswerDialogs
-                t.Start()
-            End Sub)
+        ' Load の間の Invoke は呼んだスレッドで動くことがあるので、Load のあと画面のスレッドで動く BeginInvoke で始める
+        Dim started As New ManualResetEvent(False)
+        Form.BeginInvoke(New Action(Sub()
+                                        Dim t As New Windows.Forms.Timer With {.Interval = 200}
+                                        AddHandler t.Tick, AddressOf AnswerDialogs
+                                        t.Start()
+                                        started.Set()
+                                    End Sub))
+        If Not started.WaitOne(60000) Then Throw New TimeoutException("メイン画面が入力を受け付けません")
     End Sub
 
     ''' <summary>画面のスレッドで実行する。</summary>

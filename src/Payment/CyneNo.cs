@@ -171,7 +171,6 @@ namespace payment
                 payItem.paymentId = SetUpUUID.getPaymentUUID();
                 payItem.payMethodTypeId = payMethodTypeId;
                 payItem.payMethod = payMethod;
-                payItem.statusId = "PMNT_NOT_PAID";
                 // Card balance left after this payment. For example, 100.00 minus 35.50 gives
                 // "64.50".
                 payItem.payNote = (Convert.ToDecimal(this.textEdit1_cardAmount.Text) - payItem.maxAmount).ToString("F2");

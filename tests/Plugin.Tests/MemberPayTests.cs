@@ -91,6 +91,7 @@ namespace Plugin.Tests
 
             Assert.Equal(new[] { "该卡不存在!", "该卡未激活不能使用!", "密码错误！" }, cashier.Messages);
             Assert.Equal(new[] { "PRE_CARD 32.5" }, Till.Pays(HostSale.LastOrderId));
+            Assert.Equal("PMNT_RECEIVED", Till.Rows("SELECT STATUS_ID FROM PAYMENT WHERE ORDER_ID=@id", HostSale.LastOrderId).Rows[0][0]);
             Assert.Equal(87.5m, Till.Card());
         }
 

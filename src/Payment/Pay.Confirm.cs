@@ -2338,6 +2338,7 @@ namespace payment
                                     NewMessageDialog.showDialog("提示消息", NewMessageDialog.MessageDialogStyle.Affirm, "未获取到组合商品数据！");
                                     return;
                                 }
+                                returnItemListBack.Clear();
                                 foreach (var prod in listAssoc)
                                 {
                                     if (build.productId == prod.productId)

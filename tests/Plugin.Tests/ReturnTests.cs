@@ -111,16 +111,25 @@ namespace Plugin.Tests
             Assert.Equal(2, File.ReadAllLines("devices.log").Count(l => l.Contains("OpenCashDrawerEx")));
             Assert.Contains("银行卡: 15", File.ReadAllText(Directory.GetFiles("receipts", "return-*.txt").Single()));
         }
-        [Fact]
-        public void Confirm_ReturnsEachComponentOfTwoBundlesOnce()
+        /// <summary>Makes both teas of the sale bundles of one component each.</summary>
+        internal static void TwoBundles()
         {
             new DataBase().update(new List<string> { "INSERT INTO PRODUCT_ASSOC VALUES ('P001', 'C001', 'PRODUCT_COMPONENT', 1)",
                 "INSERT INTO PRODUCT_ASSOC VALUES ('P002', 'C002', 'PRODUCT_COMPONENT', 1)" },
                 new List<Dictionary<string, object>> { new Dictionary<string, object>(), new Dictionary<string, object>() });
+        }
+
+        /// <summary>The products that the returns took back into stock.</summary>
+        internal static string[] Received() => new DataBase().GetDataTable("SELECT PRODUCT_ID FROM RECEIVE_ITEM ORDER BY PRODUCT_ID").Rows.Cast<DataRow>().Select(r => r[0].ToString()).ToArray();
+
+        [Fact]
+        public void Confirm_ReturnsEachComponentOfTwoBundlesOnce()
+        {
+            TwoBundles();
             HostReturn ret = Refund(order, "returns", new Cashier(new[] { new[] { "退款", "EFT_POS" }, new[] { "退款", "CASH", "17.50" }, new[] { "确 认" } }));
 
             Assert.True(ret.saved);
-            Assert.Equal(new[] { "C001", "C002" }, new DataBase().GetDataTable("SELECT PRODUCT_ID FROM RECEIVE_ITEM ORDER BY PRODUCT_ID").Rows.Cast<DataRow>().Select(r => r[0].ToString()));
+            Assert.Equal(new[] { "C001", "C002" }, Received());
         }
 
         [Fact]
@@ -322,6 +331,7 @@ namespace Plugin.Tests
         public void PayInRefundMode_RestoresTheMemberLine_AndConfirmReversesTheBalanceAndSaves()
         {
             string order = MemberSale();
+            ReturnTests.TwoBundles();
             string restored = null;
             Cashier cashier = new Cashier(new string[0][]).Then(p => restored = string.Join(", ", p.payList.Select(i => i.payMethodTypeId + " " + i.maxAmount.ToString("0.##")))
                 + " | " + p.label_paid.Text + "/" + p.label_stillPay.Text);
@@ -332,6 +342,7 @@ namespace Plugin.Tests
             Assert.True(ret.saved);
             Assert.Equal(200m, Till.Balance("880000000001"));
             Assert.Equal(new[] { "CRMMEMBERPAYMENTS 32.5" }, ReturnTests.Refunds(order));
+            Assert.Equal(new[] { "C001", "C002" }, ReturnTests.Received());
         }
     }
 }

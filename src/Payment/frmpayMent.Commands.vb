@@ -353,6 +353,11 @@ Partial Public Class frmpayMent
         stBody = inp加入者Check()
 
         Try
+            ' Without the subscriber's name and account the slips are not printed.
+            If stBody <> Nothing Then
+                MsgBox(stBody, MsgBoxStyle.Exclamation, "払込取扱票")
+                Exit Sub
+            End If
             ' Flags are reset before the modal print dialog opens.
             flagSet()
             frmyubinPrint.ShowDialog()

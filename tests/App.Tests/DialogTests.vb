@@ -154,6 +154,17 @@ Public Class DialogTests
     <Fact>
     Public Sub Slip_PrintsTheCheckedRowsToPdfAndWritesTheirHistory()
         YamadaCheckedBesideSuzuki()
+        ' 加入者の口座番号がなければ印刷画面を開かない
+        Dim ini = IO.Path.Combine(Program.Dir, "payment_sys.ini")
+        IO.File.WriteAllText(ini, "[yubin]" & vbCrLf & "myouji=郵便" & vbCrLf & "kozakigou=001001" & vbCrLf, System.Text.Encoding.GetEncoding(932))
+        Dim opened = False
+        Assert.Equal({"口座番号が設定されていません"}, D.Open(Of frmyubinPrint)(P.Press("toolstripPrintyubin_Click"),
+                                                              Sub(w)
+                                                                  opened = True
+                                                                  w.btnEnd.PerformClick()
+                                                              End Sub, DialogResult.OK))
+        Assert.False(opened)
+        IO.File.AppendAllText(ini, "kozano=123456" & vbCrLf, System.Text.Encoding.GetEncoding(932))
         Dim since = Now
         Dim listed As String() = Nothing
         D.Open(Of frmyubinPrint)(P.Press("toolstripPrintyubin_Click"),

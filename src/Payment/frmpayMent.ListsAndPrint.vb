@@ -34,8 +34,8 @@ Partial Public Class frmpayMent
             ' Only tab index 2 fills the requester list; every other tab fills the management
             ' list.
             If Me.yubinTab.SelectedIndex = 2 Then
-                ' With no requesters the view is not cleared, so rows from the previous load stay
-                ' visible.
+                ' With no requesters nothing is shown here: the fetch then returns False, and
+                ' 依頼dataDisp clears the view itself.
                 If COMMONMDL.依頼人Array.Count > 0 Then
                     ' TmpView now refers to the form's own view, so Clear and Add change what is
                     ' on screen.

@@ -156,7 +156,8 @@ Public Class DialogTests
         YamadaCheckedBesideSuzuki()
         ' 加入者の口座番号がなければ印刷画面を開かない
         Dim ini = IO.Path.Combine(Program.Dir, "payment_sys.ini")
-        IO.File.WriteAllText(ini, "[yubin]" & vbCrLf & "myouji=郵便" & vbCrLf & "kozakigou=001001" & vbCrLf, System.Text.Encoding.GetEncoding(932))
+        Dim sjis = System.Text.Encoding.GetEncoding(932)
+        IO.File.WriteAllText(ini, "[yubin]" & vbCrLf & "myouji=郵便" & vbCrLf & "kozakigou=001001" & vbCrLf, sjis)
         Dim opened = False
         Assert.Equal({"口座番号が設定されていません"}, D.Open(Of frmyubinPrint)(P.Press("toolstripPrintyubin_Click"),
                                                               Sub(w)
@@ -164,7 +165,7 @@ Public Class DialogTests
                                                                   w.btnEnd.PerformClick()
                                                               End Sub, DialogResult.OK))
         Assert.False(opened)
-        IO.File.AppendAllText(ini, "kozano=123456" & vbCrLf, System.Text.Encoding.GetEncoding(932))
+        IO.File.AppendAllText(ini, "kozano=123456" & vbCrLf, sjis)
         Dim since = Now
         Dim listed As String() = Nothing
         D.Open(Of frmyubinPrint)(P.Press("toolstripPrintyubin_Click"),

@@ -111,6 +111,7 @@ namespace Plugin.Tests
             Assert.Equal(2, File.ReadAllLines("devices.log").Count(l => l.Contains("OpenCashDrawerEx")));
             Assert.Contains("银行卡: 15", File.ReadAllText(Directory.GetFiles("receipts", "return-*.txt").Single()));
         }
+
         /// <summary>Makes both teas of the sale bundles of one component each.</summary>
         internal static void TwoBundles()
         {
